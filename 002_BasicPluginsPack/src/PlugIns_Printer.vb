@@ -1,0 +1,5 @@
+Imports Microsoft.VisualBasic
+Imports System.Drawing.Printing
+
+Public Class PlugIns_Printer
+End Class

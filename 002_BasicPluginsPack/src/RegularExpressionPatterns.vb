@@ -1,0 +1,3 @@
+Public Class RegularExpressionPatterns
+
+End Class

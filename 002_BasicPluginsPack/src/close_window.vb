@@ -1,0 +1,16 @@
+<gfCore.Group("applications"), System.ComponentModel.Description("Close a window by sending a close message")> Public Class close_window
+    Inherits gfCore.gfAction
+    Public Overloads Function Execute(<System.ComponentModel.Description("Window handle")> ByVal Window_Handle As IntPtr) As eReturnCode
+        Execute = eReturnCode.NotOK
+        Try
+            Raise_Message(String.Format("{0} WINDOW {1}", ClassName, Window_Handle.ToString), gfInterface.egfMessageCodes.Loop_Message)
+            ' Sends the system close command, as the close box does. SendMessage waits for the
+            ' window's thread, and OK does not mean the window closed.
+            NativeWIN32.SendMessage(Window_Handle, &H112, &HF060, IntPtr.Zero)
+            Execute = eReturnCode.OK
+        Catch ex As System.Exception
+            Raise_Error(gfInterface.Utils.FormatError(ex))
+        End Try
+
+    End Function
+End Class

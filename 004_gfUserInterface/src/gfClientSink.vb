@@ -1,0 +1,3 @@
+Imports gfInterface.gfInterface
+Imports gfInterface.gfRemoting
+Imports gfInterface.gfComInterface

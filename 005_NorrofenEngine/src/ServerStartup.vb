@@ -1,0 +1,24 @@
+Imports System
+Imports System.Reflection
+Imports gfInterface
+
+Module ServerStartup
+
+
+    Private WithEvents moEngine As NORROFENEngine
+
+
+    Public Sub Main()
+
+
+        moEngine = New NORROFENEngine
+        Console.WriteLine("---- PRESS ENTER TO STOP ENGINE ----")
+        Console.ReadLine()
+        moEngine = Nothing
+
+    End Sub
+
+    Private Sub moEngine_ServerMessage(ByVal sMessage As String) Handles moEngine.ServerMessage
+        Console.WriteLine(sMessage)
+    End Sub
+End Module
