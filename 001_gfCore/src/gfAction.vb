@@ -35,7 +35,7 @@ Public MustInherit Class gfAction
             End If
 
         Catch e As Exception
-            Raise_Message(gfInterface.Utils.FormatError(e), egfMessageCodes.gfMessage_Error)
+            Raise_Message(gfInterface.Utils.FormatError(e), egfMessageCodes.Err)
         End Try
 
         Return lrRetVal

@@ -40,7 +40,7 @@ Public Class gfPluginManager
     ''' </summary>
     Public Sub New()
         PluginUtils.FullTrustPath = Me.PlugIns_Directory
-        PluginUtils.LoadPluginTypes(PluginTrustLevel.Full, PluginCriteria.BaseClass, GetType(gfInterface.gfTrigger), moTriggerPlugins, PluginCriteria.BaseClass, GetType(gfInterface.gfAction), moActionPlugins)
+        PluginUtils.LoadPluginTypes(PluginTrustLevel.Full, PluginCriteria.BaseClass, GetType(gfTrigger), moTriggerPlugins, PluginCriteria.BaseClass, GetType(gfAction), moActionPlugins)
     End Sub
 
     ''' <summary>
@@ -76,7 +76,7 @@ Public Class gfPluginManager
             'some kind of trigger in there. Supply a Dummy_trigger
             'from the BasicPluginsPack
 
-            oAssembly = Assembly.LoadFrom(PlugIns_Directory + "\BasicPluginsPack.dll")
+            oAssembly = Assembly.LoadFrom(IO.Path.Combine(PlugIns_Directory, "BasicPluginsPack.dll"))
             oType = oAssembly.GetType("BasicPluginsPack.dummy_trigger", False, True)
 
             moTriggerPlugins = New System.Type() {oType}
@@ -102,7 +102,7 @@ Public Class gfPluginManager
     Private ReadOnly Property PlugIns_Directory() As String
         Get
             ' The plugins folder sits beside the executable.
-            Return IO.Path.GetFullPath(IO.Path.GetDirectoryName(Application.ExecutablePath)) & "\plugins"
+            Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "plugins")
         End Get
     End Property
 
@@ -154,18 +154,18 @@ Public Class gfPluginManager
 
     End Function
 
-    Public Function CreateAction(ByVal sActionName As String) As gfInterface.gfAction
+    Public Function CreateAction(ByVal sActionName As String) As gfAction
         Dim oType As Type = FindType(sActionName, plugin_type.action)
         If Not oType Is Nothing Then
             ' The plugin needs a public parameterless constructor, or Activator throws.
-            CreateAction = DirectCast(Activator.CreateInstance(oType), gfInterface.gfAction)
+            CreateAction = DirectCast(Activator.CreateInstance(oType), gfAction)
         End If
     End Function
 
-    Public Function CreateTrigger(ByVal sTriggerName As String) As gfInterface.gfTrigger
+    Public Function CreateTrigger(ByVal sTriggerName As String) As gfTrigger
         Dim oType As Type = FindType(sTriggerName, plugin_type.trigger)
         If Not oType Is Nothing Then
-            CreateTrigger = DirectCast(Activator.CreateInstance(oType), gfInterface.gfTrigger)
+            CreateTrigger = DirectCast(Activator.CreateInstance(oType), gfTrigger)
         End If
     End Function
 
@@ -256,7 +256,7 @@ Public Class gfPluginManager
         Dim arrFields() As FieldInfo = oPlugIn.GetFields
         For Each fi As FieldInfo In arrFields
 
-            If fi.FieldType.Name = GetType(gfInterface.gfEventClass).Name Then
+            If fi.FieldType.Name = GetType(gfEventClass).Name Then
                 xmlWriter.WriteStartElement("event")
                 xmlWriter.WriteAttributeString("name", fi.Name)
 
@@ -266,7 +266,7 @@ Public Class gfPluginManager
                 Utils.WriteAttributeIfNotNull(xmlWriter, "value_hint", attributeLib.getHintsAttr(fi))
 
                 xmlWriter.WriteEndElement()
-            ElseIf fi.FieldType.Name = GetType(gfInterface.gfValueClass).Name Then
+            ElseIf fi.FieldType.Name = GetType(gfValueClass).Name Then
                 ' XML names are case-sensitive, so readers must look for "Value" here, not
                 ' "value".
                 xmlWriter.WriteStartElement("Value")

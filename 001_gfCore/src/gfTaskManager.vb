@@ -13,7 +13,7 @@ Public Class gfTaskManager
     Private moWorkloadXML As XmlDocument
     Private mdWorkloadLastModified As DateTime
     Private msServerName As String
-    Private muStatus As gfInterface.eServerStatus = gfInterface.eServerStatus.Stopped
+    Private muStatus As gfInterface.eServerStatus = gfInterface.eServerStatus.Not_Running
 
     Private moPluginManager As gfPluginManager
     Private mbTestBed As Boolean
@@ -22,7 +22,7 @@ Public Class gfTaskManager
     Public Sub New()
         System.Threading.Thread.CurrentThread().Priority = System.Threading.ThreadPriority.Highest
     End Sub
-    Public Sub Start(Optional ByVal sServer As String = Nothing)
+    Public Sub Start(Optional ByVal sServer As String = Nothing) Implements igfServerInterface.Start
         If sServer Is Nothing Then
             msServerName = System.Net.Dns.GetHostName
         Else
@@ -36,7 +36,7 @@ Public Class gfTaskManager
         End If
     End Sub
 
-    Public Sub Raise_Message(ByVal message As String, ByVal guidID As Guid, Optional ByVal eSeverity As gfInterface.egfMessageCodes = gfInterface.egfMessageCodes.Message_Info)
+    Public Sub Raise_Message(ByVal message As String, ByVal guidID As Guid, Optional ByVal eSeverity As gfInterface.egfMessageCodes = gfInterface.egfMessageCodes.Information)
         FireEvent(message, guidID, eSeverity)
     End Sub
     Public Sub Raise_Message(ByVal message As String, ByVal eSeverity As gfInterface.egfMessageCodes)
@@ -61,7 +61,7 @@ Public Class gfTaskManager
     Private Sub RequestStop()
         muStatus = eServerStatus.Stopping
         DisposeTaskList(30)
-        muStatus = eServerStatus.Stopped
+        muStatus = eServerStatus.Not_Running
     End Sub
     Public Function GetWorkloadXML() As String
         Return Workload.OuterXml
@@ -99,7 +99,7 @@ Public Class gfTaskManager
 
             DisposeTaskList = (moTaskList.Count = 0)
         Catch ex As Exception
-            Raise_Message(FormatError(ex), egfMessageCodes.Message_Error)
+            Raise_Message(FormatError(ex), egfMessageCodes.Err)
         End Try
     End Function
     Public Function GetStatus() As gfInterface.eServerStatus
@@ -110,7 +110,7 @@ Public Class gfTaskManager
         UpdateWorkloadXML = False
         Prev_uStatus = muStatus
 
-        If muStatus = gfInterface.eServerStatus.Started Then
+        If muStatus = gfInterface.eServerStatus.Running Then
             If Not StopServer() Then Exit Function
         End If
 
@@ -125,42 +125,41 @@ Public Class gfTaskManager
             moWorkloadXML.Save(WorkloadFilename)
         End If
         mdWorkloadLastModified = Now
-        If Not Prev_uStatus = gfInterface.eServerStatus.Stopped Then
+        If Not Prev_uStatus = gfInterface.eServerStatus.Not_Running Then
             StartServer()
         End If
         UpdateWorkloadXML = True
     End Function
     Public Function StopServer() As Boolean
         StopServer = False
-        If muStatus = gfInterface.eServerStatus.Started Then
+        If muStatus = gfInterface.eServerStatus.Running Then
 
             If DisposeTaskList(30) Then
-                muStatus = gfInterface.eServerStatus.Stopped
+                muStatus = gfInterface.eServerStatus.Not_Running
                 StopServer = True
-                Raise_Message("Server " & msServerName & " stopped.", gfInterface.egfMessageCodes.Message_ServerStopped)
+                Raise_Message("Server " & msServerName & " stopped.", gfInterface.egfMessageCodes.ServerStopped)
             End If
 
         Else
-            Raise_Message("StopServer: Server is not running", gfInterface.egfMessageCodes.Message_Warning)
+            Raise_Message("StopServer: Server is not running", gfInterface.egfMessageCodes.Warning)
             StopServer = True
         End If
     End Function
     Public Function StartServer() As Boolean
         StartServer = False
 
-        If muStatus = gfInterface.eServerStatus.Started Then
-            Raise_Message("StartServer: Server is already running", gfInterface.egfMessageCodes.Message_Warning)
+        If muStatus = gfInterface.eServerStatus.Running Then
+            Raise_Message("StartServer: Server is already running", gfInterface.egfMessageCodes.Warning)
         Else
             muStatus = gfInterface.eServerStatus.Starting
             If CreateTaskList() Then
                 StartServer = StartTaskList()
-                Raise_Message("Server " & msServerName & " started.", gfInterface.egfMessageCodes.Message_ServerStarted)
+                Raise_Message("Server " & msServerName & " started.", gfInterface.egfMessageCodes.ServerStarted)
             End If
         End If
     End Function
     Public Function RestartServer() As Boolean
-        StopServer()
-        StartServer()
+        Return StopServer() AndAlso StartServer()
     End Function
     Public Function GetSettingsGroupHTML(ByVal sToolName As String, ByRef oMessages As SettingsGroupMessage, ByRef oBuffer() As Object, ByRef bValid As Boolean) As String
         Dim oTool As gfTool
@@ -192,7 +191,7 @@ Public Class gfTaskManager
     End Sub
     Private ReadOnly Property WorkloadFilename() As String
         Get
-            Return IO.Path.GetFullPath(IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath)) & "\" & msServerName & "-workload.xml"
+            Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, msServerName & "-workload.xml")
         End Get
     End Property
 
@@ -223,7 +222,7 @@ Public Class gfTaskManager
             Next sTrigger
 
         Catch ex As Exception
-            Raise_Message(FormatError(ex), gfInterface.egfMessageCodes.Message_Error)
+            Raise_Message(FormatError(ex), gfInterface.egfMessageCodes.Err)
             CreateTaskList = False
         End Try
     End Function
@@ -235,7 +234,7 @@ Public Class gfTaskManager
             oTrigger.Initialise(oTask, dWorkloadLastModified, oPlugInManager, Me)
             CreateTask = oTrigger
         Catch ex As Exception
-            Raise_Message(FormatError(ex), gfInterface.egfMessageCodes.Message_Error)
+            Raise_Message(FormatError(ex), gfInterface.egfMessageCodes.Err)
         End Try
     End Function
 
@@ -248,11 +247,11 @@ Public Class gfTaskManager
                 objTask.StartThread()
             Next objTask
 
-            muStatus = gfInterface.eServerStatus.Started
+            muStatus = gfInterface.eServerStatus.Running
             StartTaskList = True
 
         Catch ex As Exception
-            Raise_Message(FormatError(ex), gfInterface.egfMessageCodes.Message_Error)
+            Raise_Message(FormatError(ex), gfInterface.egfMessageCodes.Err)
         End Try
     End Function
     Private Function disposeTaskThread(ByVal oTaskThread As gfTrigger) As Boolean
@@ -261,14 +260,14 @@ Public Class gfTaskManager
 
             disposeTaskThread = False
 
-            If muStatus = gfInterface.eServerStatus.Started AndAlso oTaskThread.IsStopped = False Then
+            If muStatus = gfInterface.eServerStatus.Running AndAlso oTaskThread.IsStopped = False Then
 
             Else
                 disposeTaskThread = True
             End If
 
         Catch ex As Exception
-            Raise_Message(FormatError(ex), gfInterface.egfMessageCodes.Message_Error)
+            Raise_Message(FormatError(ex), gfInterface.egfMessageCodes.Err)
         End Try
 
     End Function
@@ -281,7 +280,7 @@ Public Class gfTaskManager
     Public Function rem_RestartServer() As Boolean Implements igfServerInterface.RestartServer
         rem_RestartServer = RestartServer()
     End Function
-    Public Function rem_GetStatus() As String Implements igfServerInterface.GetStatus
+    Public Function rem_GetStatus() As gfInterface.eServerStatus Implements igfServerInterface.GetStatus
         rem_GetStatus = GetStatus()
     End Function
     Public Function GetConfig() As String Implements igfServerInterface.GetConfig
@@ -314,19 +313,19 @@ Public Class gfTaskManager
     End Function
 
 #Region "COM INTERFACE"
-    Public Function Connect() As gfInterface.eServerStatus
+    Public Function Connect() As gfInterface.eServerStatus Implements igfServerInterface.Connect
         Try
             Connect = muStatus
         Catch ex As Exception
             System.Diagnostics.EventLog.WriteEntry("Remote Server", ex.Message)
         End Try
     End Function
-    Public Function Disconnect(ByVal client As gfInterface.gfComInterface.IClient) As Boolean
+    Public Function Disconnect(ByVal client As gfInterface.gfComInterface.IClient) As Boolean Implements igfServerInterface.Disconnect
         m_Clients.Remove(client)
-        FireEventClient(client, "Engine Watcher removed.", Nothing, gfInterface.egfMessageCodes.Message_Info)
+        FireEventClient(client, "Engine Watcher removed.", Nothing, gfInterface.egfMessageCodes.Information)
         Return True
     End Function
-    Public Sub FireEvent(ByVal message As String, ByVal guidID As System.Guid, ByVal eMessageCode As gfInterface.egfMessageCodes)
+    Public Sub FireEvent(ByVal message As String, ByVal guidID As System.Guid, ByVal eMessageCode As gfInterface.egfMessageCodes) Implements igfServerInterface.FireEvent
         Dim i As Integer
         Dim o As gfInterface.gfComInterface.IClient
 
@@ -355,10 +354,10 @@ Public Class gfTaskManager
     Private Sub asyncFireEventClient(ByRef oClient As gfInterface.gfComInterface.IClient, ByVal message As String, ByVal guidID As System.Guid, ByVal eMessageCode As gfInterface.egfMessageCodes)
         oClient.ReceiveMessage(message, guidID, eMessageCode)
     End Sub
-    Public Function SubscribeForEvents(ByRef client As gfInterface.gfComInterface.IClient) As Boolean
+    Public Function SubscribeForEvents(ByRef client As gfInterface.gfComInterface.IClient) As Boolean Implements igfServerInterface.SubscribeForEvents
         Try
             m_Clients.Add(client)
-            FireEventClient(client, "Engine Watcher accepted.", Nothing, gfInterface.egfMessageCodes.Message_Info)
+            FireEventClient(client, "Engine Watcher accepted.", Nothing, gfInterface.egfMessageCodes.Information)
             System.Console.WriteLine("New client registered " & client.Name)
             SubscribeForEvents = True
         Catch ex As Exception
@@ -366,22 +365,22 @@ Public Class gfTaskManager
         End Try
     End Function
     Public Sub CloseServer()
-        Raise_Message("Server " & msServerName & " shutting down.", gfInterface.egfMessageCodes.Message_ServerShuttingDown)
+        Raise_Message("Server " & msServerName & " shutting down.", gfInterface.egfMessageCodes.ServerClosed)
     End Sub
-    Public Function GetAutoStart() As Boolean
+    Public Function GetAutoStart() As Boolean Implements igfServerInterface.GetAutoStart
         Return mbAutoStart
     End Function
-    Public Sub SetAutoStart(ByVal bAutoStart As Boolean)
+    Public Sub SetAutoStart(ByVal bAutoStart As Boolean) Implements igfServerInterface.SetAutoStart
         mbAutoStart = bAutoStart
         addAttribute(moWorkloadXML.SelectSingleNode("/norrofen"), "auto_start", mbAutoStart)
     End Sub
-    Public Function GetLicenceStatus() As String
+    Public Function GetLicenceStatus() As String Implements igfServerInterface.GetLicenceStatus
         Return Nothing
     End Function
-    Public Function GetRegistrationNumber() As Double
+    Public Function GetRegistrationNumber() As Double Implements igfServerInterface.GetRegistrationNumber
         Return Nothing
     End Function
-    Public Sub SetReleaseCode(ByVal sReleaseCode As String)
+    Public Sub SetReleaseCode(ByVal sReleaseCode As String) Implements igfServerInterface.SetReleaseCode
     End Sub
 
 #End Region

@@ -81,7 +81,7 @@ Public MustInherit Class gfTool
         Return "There is no handler defined for settings group " & oMessages.GroupId
     End Function
     Public Sub Raise_Error(ByVal sMessage As String)
-        Raise_Message(sMessage, egfMessageCodes.Message_Error)
+        Raise_Message(sMessage, egfMessageCodes.Err)
         Raise_Event(on_error, sMessage)
     End Sub
     Public MustOverride Sub Raise_Message(ByVal sMessage As String, ByVal eSeverity As egfMessageCodes)

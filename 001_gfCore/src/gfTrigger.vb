@@ -85,6 +85,7 @@ Public MustInherit Class gfTrigger
 
         moThread = New System.Threading.Thread(oThreadStart)
         moThread.Name = msLabel
+        moThread.IsBackground = True
         moThread.Start()
     End Function
 
@@ -128,9 +129,8 @@ Public MustInherit Class gfTrigger
                     ' When it's time to do some work do it. 
                     If mdNextRun > Now Then
                         ' DateDiff counts whole seconds. A run due in 30 seconds sleeps 30000 ms
-                        ' plus Utils.RandomNumber(1000). A gap above about 24 days no longer fits
-                        ' an Integer, so CInt throws and the Catch ends the thread.
-                        lnSleepInterval = CInt(DateDiff(DateInterval.Second, Now, mdNextRun) * 1000 + Utils.RandomNumber(1000))
+                        ' plus Utils.RandomNumber(1000); a longer gap is slept a minute at a time.
+                        lnSleepInterval = CInt(Math.Min(DateDiff(DateInterval.Second, Now, mdNextRun), 60) * 1000 + Utils.RandomNumber(1000))
                         ' RequestStop interrupts this sleep. The ThreadInterruptedException lands
                         ' in the Catch, so on_stop and Stopping are skipped on that path.
                         System.Threading.Thread.Sleep(lnSleepInterval)
@@ -138,13 +138,13 @@ Public MustInherit Class gfTrigger
                         ' It's time to do some work. Only allow one thread to do this at once
                         If Not (meStatus = eTaskThreadStatus.working Or mbStopRequested) Then
                             meStatus = eTaskThreadStatus.working
-                            Raise_Message("Task Timer Started", egfMessageCodes.gfMessage_Internal_Debug)
+                            Raise_Message("Task Timer Started", egfMessageCodes.Task_Start)
                             OnTimer() ' Do some work
                             ' The next run is measured from when OnTimer finished, not from when
                             ' it started.
                             mdLastRun = Now
                             mdNextRun = Utils.CalcNextRunTime(mdLastRun, msWhen)
-                            Raise_Message("Task Timer Finished", egfMessageCodes.gfMessage_Internal)
+                            Raise_Message("Task Timer Finished", egfMessageCodes.Task_Finish)
                             meStatus = eTaskThreadStatus.started
                         End If
                     End If
@@ -154,7 +154,7 @@ Public MustInherit Class gfTrigger
                     GC.Collect() ' Free up resources 
                     ' If we do a quit then return
                     If mbStopRequested Then
-                        Raise_Message("Task stopping - as requested", egfMessageCodes.gfMessage_FYI)
+                        Raise_Message("Task stopping - as requested", egfMessageCodes.Information_Low)
                         Exit Do
                     End If
 
@@ -168,7 +168,7 @@ Public MustInherit Class gfTrigger
             Stopping()
 
         Catch e As Exception
-            Raise_Message(Utils.FormatError(e), egfMessageCodes.gfMessage_Error)
+            Raise_Message(Utils.FormatError(e), egfMessageCodes.Err)
         Finally
             ' Set status to say we've quit
             meStatus = eTaskThreadStatus.stopped
@@ -194,7 +194,7 @@ Public MustInherit Class gfTrigger
         ' Uses this trigger's own ID as the message source.
         Raise_Message(sMessage, ID, eSeverity)
     End Sub
-    Public Overloads Sub Raise_Message(ByVal sMessage As String, ByVal guidID As Guid, Optional ByVal eSeverity As egfMessageCodes = egfMessageCodes.gfMessage_Normal)
+    Public Overloads Sub Raise_Message(ByVal sMessage As String, ByVal guidID As Guid, Optional ByVal eSeverity As egfMessageCodes = egfMessageCodes.Information)
         ' moTaskManager is only set by Initialise.
         moTaskManager.Raise_Message(sMessage, guidID, eSeverity)
     End Sub

@@ -348,9 +348,9 @@ End Class
 			' The earliest Date value, so the first timer tick checks at once.
 			msDontCheckUntil = #12:00:00 AM#
 			miCheckAgainAfter = Check_Again_After
-			Raise_Message(String.Format("{0}: Checking for {1} every {2} secs", ClassName, Application_Name, RunWhen), egfMessageCodes.eDebug)
+			Raise_Message(String.Format("{0}: Checking for {1} every {2} secs", ClassName, Application_Name, RunWhen), egfMessageCodes.Information_Low)
 		Catch ex As Exception
-			Raise_Message(gfInterface.FormatError(ex), egfMessageCodes.eError)
+			Raise_Message(gfInterface.FormatError(ex), egfMessageCodes.Err)
 		End Try
 
 	End Function
@@ -401,9 +401,9 @@ End Class
 			RunWhen = "EVERY " & Run_Every & "s"
 			msDontCheckUntil = #12:00:00 AM#
 			miCheckAgainAfter = Check_Again_After
-			Raise_Message(String.Format("{0}: Checking for {1} every {2} secs", ClassName, Application_Name, RunWhen), egfMessageCodes.eDebug)
+			Raise_Message(String.Format("{0}: Checking for {1} every {2} secs", ClassName, Application_Name, RunWhen), egfMessageCodes.Information_Low)
 		Catch ex As Exception
-			Raise_Message(gfInterface.FormatError(ex), egfMessageCodes.eError)
+			Raise_Message(gfInterface.FormatError(ex), egfMessageCodes.Err)
 		End Try
 
 	End Function
@@ -449,9 +449,9 @@ End Class
 			msDontCheckUntil = #12:00:00 AM#
 			miCheckAgainAfter = Check_Again_After
 			RunWhen = "EVERY " & Run_Every & "s"
-			Raise_Message(String.Format("{0}: Checking for {1}", ClassName, msProcessName), egfMessageCodes.eDebug)
+			Raise_Message(String.Format("{0}: Checking for {1}", ClassName, msProcessName), egfMessageCodes.Information_Low)
 		Catch ex As Exception
-			Raise_Message(gfInterface.FormatError(ex), egfMessageCodes.eError)
+			Raise_Message(gfInterface.FormatError(ex), egfMessageCodes.Err)
 		End Try
 
 	End Function
@@ -495,9 +495,9 @@ End Class
 			If msProcessName.LastIndexOf(".") > -1 Then msProcessName = msProcessName.Substring(0, msProcessName.LastIndexOf("."))
 			RunWhen = "EVERY " & Run_Every & "s"
 			miMaximum_Run_Time = Maximum_Run_Time
-			Raise_Message(String.Format("{0}: Checking for {1} every {2} secs", ClassName, Application_Name, RunWhen), egfMessageCodes.eDebug)
+			Raise_Message(String.Format("{0}: Checking for {1} every {2} secs", ClassName, Application_Name, RunWhen), egfMessageCodes.Information_Low)
 		Catch ex As Exception
-			Raise_Message(gfInterface.FormatError(ex), egfMessageCodes.eError)
+			Raise_Message(gfInterface.FormatError(ex), egfMessageCodes.Err)
 		End Try
 
 	End Function
@@ -536,7 +536,7 @@ End Class
 
 		Execute = gfAction.eReturnCode.eError
 		Try
-			Raise_Message(String.Format("{0} PROCESS {1}{2} WAIT FOR {3}secs", ClassName, Application_Name, Process_Id, Wait_For), egfMessageCodes.eRunDetail)
+			Raise_Message(String.Format("{0} PROCESS {1}{2} WAIT FOR {3}secs", ClassName, Application_Name, Process_Id, Wait_For), egfMessageCodes.Information)
 			Dim aoProcess() As Process
 			' A non-zero Process_Id takes priority over Application_Name. GetProcessById
 			' throws when no such process exists, and the catch turns that into eError. A name
@@ -586,7 +586,7 @@ End Class
 
 		Execute = gfAction.eReturnCode.eError
 		Try
-			Raise_Message(String.Format("{0} PROCESS {1} {2} IN {3}", ClassName, Application, Arguments, Working_Directory), egfMessageCodes.eRunDetail)
+			Raise_Message(String.Format("{0} PROCESS {1} {2} IN {3}", ClassName, Application, Arguments, Working_Directory), egfMessageCodes.Information)
 			Dim po As New ProcessStartInfo
 			po.FileName = Application
 			po.Arguments = Arguments

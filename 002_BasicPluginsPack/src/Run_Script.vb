@@ -78,7 +78,7 @@ Public Class run_script
         <Description("Value used to store the result")> ByVal Value_Name As gfValue) As eReturnCode
             Execute = eReturnCode.generalFailure
             Try
-                Raise_Message(String.Format("{0} EXPRESSION={1} VALUE={2}", ClassName, Expression, Value_Name), egfMessageCodes.StandardMessage)
+                Raise_Message(String.Format("{0} EXPRESSION={1} VALUE={2}", ClassName, Expression, Value_Name), egfMessageCodes.Information)
                 Dim tmp As Object
                 tmp = run_script.Eval(Expression)
                 Raise_SetValue(New gfValueClass(Value_Name.Name), tmp, False, False)

@@ -23,7 +23,7 @@ convert_text_to_xml_with_simple_template : Inherits gfAction
         Execute = eReturnCode.generalFailure
         Try
             Dim i As Integer
-            Raise_Message(String.Format("{0} TEXT '{1}' TEMPLATE '{2}'", ClassName, PrettySubstring(Text, 50), PrettySubstring(Match_Template, 50)), egfMessageCodes.StandardMessage)
+            Raise_Message(String.Format("{0} TEXT '{1}' TEMPLATE '{2}'", ClassName, PrettySubstring(Text, 50), PrettySubstring(Match_Template, 50)), egfMessageCodes.Information)
             Dim oResults As XmlDocument = TextAnalysis_functions.parseText2XML(Text, Match_Template, i)
             Raise_SetValue(matched_xml, oResults, False, False)
             If i > 0 Then

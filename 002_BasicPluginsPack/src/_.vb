@@ -21,7 +21,7 @@ extract_text_with_simple_template : Inherits gfAction
         Try
             Dim i As Integer
             Dim ret As eReturnCode
-            Raise_Message(String.Format("{0} TEXT '{1}' TEMPLATE '{2}'", ClassName, PrettySubstring(Text, 50), PrettySubstring(Match_Template, 50)), egfMessageCodes.StandardMessage)
+            Raise_Message(String.Format("{0} TEXT '{1}' TEMPLATE '{2}'", ClassName, PrettySubstring(Text, 50), PrettySubstring(Match_Template, 50)), egfMessageCodes.Information)
             Dim oResults As XmlDocument = TextAnalysis_functions.parseText(Text, Match_Template, i)
             If i > 0 Then
                 For Each node As XmlNode In oResults.SelectNodes("root/match")

@@ -13,7 +13,7 @@ Imports System.ComponentModel
     Public Function Execute(<Handler("client-WHEN"), Description("Schedule NYI")> ByVal Schedule As String) As eReturnCode
         Execute = eReturnCode.generalFailure
         Try
-            Raise_Message(String.Format("{0} FROM {1} TO {2}", ClassName, Schedule), egfMessageCodes.StandardMessage)
+            Raise_Message(String.Format("{0} FROM {1} TO {2}", ClassName, Schedule), egfMessageCodes.Information)
             Execute = eReturnCode.generalSuccess
         Catch ex As Exception
             Raise_Error(gfInterface.Utils.FormatError(ex))

@@ -16,7 +16,7 @@ Public Class choose
     Public Function Execute(<Description("This is the value that will be raised in the on_choice event.  Eg. {ext} to choose actions based on a file extension.")> ByVal Value As String) As eReturnCode
 
         Try
-            Raise_Message(String.Format("{0} VALUE={1}", ClassName, Value), egfMessageCodes.INFO)
+            Raise_Message(String.Format("{0} VALUE={1}", ClassName, Value), egfMessageCodes.Information)
             Raise_Event(on_choice, Value)
 
             Return eReturnCode.OK

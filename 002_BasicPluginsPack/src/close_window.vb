@@ -3,7 +3,7 @@
     Public Overloads Function Execute(<System.ComponentModel.Description("Window handle")> ByVal Window_Handle As IntPtr) As eReturnCode
         Execute = eReturnCode.NotOK
         Try
-            Raise_Message(String.Format("{0} WINDOW {1}", ClassName, Window_Handle.ToString), gfInterface.egfMessageCodes.Loop_Message)
+            Raise_Message(String.Format("{0} WINDOW {1}", ClassName, Window_Handle.ToString), gfInterface.egfMessageCodes.Information_Low)
             ' Sends the system close command, as the close box does. SendMessage waits for the
             ' window's thread, and OK does not mean the window closed.
             NativeWIN32.SendMessage(Window_Handle, &H112, &HF060, IntPtr.Zero)

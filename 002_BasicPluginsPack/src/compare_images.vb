@@ -23,7 +23,7 @@ Public Class compare_images
         Dim bMatched As Boolean = False
         Dim nReturn As eReturnCode
         Try
-            Raise_Message(String.Format("{0} COMPARE {1} WITH {2}", ClassName, Image_File, Compare_With), egfMessageCodes.INFO)
+            Raise_Message(String.Format("{0} COMPARE {1} WITH {2}", ClassName, Image_File, Compare_With), egfMessageCodes.Information)
 
             Dim abyImageToTest As Byte() = LoadImageToByteArray(Image_File)
             If abyImageToTest Is Nothing Then

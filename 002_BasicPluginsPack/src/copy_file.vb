@@ -23,7 +23,7 @@ Public Class copy_file
 
             ' Failure is logged as a message, not raised as an error, and returns Unknown.
             If Not gfInterface.Utils.CreateAllDirectories(To_File) Then
-                Raise_Message(ClassName & " Could not create destination directory.", gfInterface.egfMessageCodes.Error)
+                Raise_Message(ClassName & " Could not create destination directory.", gfInterface.egfMessageCodes.Err)
                 Exit Function
             End If
 

@@ -22,7 +22,7 @@ Public Class dummy_action
                   <ComponentModel.Description("Value")> ByVal Value As String _
                   ) As gfAction.eReturnCode
         Try
-            Raise_Message(String.Format("{0} VALUE={1}", ClassName, Value), egfMessageCodes.Debug)
+            Raise_Message(String.Format("{0} VALUE={1}", ClassName, Value), egfMessageCodes.Information_Low)
             Return eReturnCode.Success
         Catch ex As Exception
             ' A failure while logging is passed to Raise_Error instead of being thrown to the

@@ -197,7 +197,7 @@ Public Class file_arrives
          msRoot_Directory = Root_Directory
          'Dont start if root directory doesnt exist
          If Not System.IO.Directory.Exists(msRoot_Directory) Then
-            Me.Raise_Message(String.Format("Cannot start! The root directory {0} does not exist.", msRoot_Directory), egfMessageCodes.ConfigurationError)
+            Me.Raise_Message(String.Format("Cannot start! The root directory {0} does not exist.", msRoot_Directory), egfMessageCodes.Failure)
             Exit Function
          End If
 
@@ -219,13 +219,13 @@ Public Class file_arrives
          mbQueueDirectory = Directory_Type.ToUpper <> "BIN"
          Me.RunWhen = Process_List_When
          mbMakeReadOnly = Make_ReadOnly
-         Me.Raise_Message(String.Format("{0}: {1}\{2} {3}", Me.ClassName, Root_Directory, Extensions, IIf(Not_In.Length > 0, " EXCLUDE=" & Not_In, "")), egfMessageCodes.Starting)
+         Me.Raise_Message(String.Format("{0}: {1}\{2} {3}", Me.ClassName, Root_Directory, Extensions, IIf(Not_In.Length > 0, " EXCLUDE=" & Not_In, "")), egfMessageCodes.Task_Start)
          If mbQueueDirectory Then
             GetFiles2Process(msRoot_Directory, 1, mlDir_Level_From, mlDir_Level_To, malFileList)
          End If
          StartWatchingFolder()
       Catch ex As Exception
-         Me.Raise_Message(gfInterface.Utils.FormatError(ex), egfMessageCodes.Exception)
+         Me.Raise_Message(gfInterface.Utils.FormatError(ex), egfMessageCodes.Err)
       End Try
    End Function
 
@@ -237,7 +237,7 @@ Public Class file_arrives
       Dim eAction_Status As gfAction.eReturnCode
       dLateStart = Now.AddSeconds(30)
       Try
-         Raise_Message(String.Format("Processing {0} pending files", malFileList.Count), egfMessageCodes.Starting)
+         Raise_Message(String.Format("Processing {0} pending files", malFileList.Count), egfMessageCodes.Task_Start)
          ' Sorting ascending by LastModifiedDate and walking backwards handles the most recently
          ' modified file first. Each removal only shifts entries that were already visited.
          malFileList.Sort(New compareByFileDate)
@@ -273,7 +273,7 @@ Public Class file_arrives
                   Try
                      eAction_Status = Me.Raise_Event(for_each, Nothing)
                   Catch ex As Exception
-                     Me.Raise_Message(String.Format("{0}: Could not process {1} this will be skipped:{2}", Me.ClassName, tFile.FullFilename, gfInterface.Utils.FormatError(ex)), egfMessageCodes.Exception)
+                     Me.Raise_Message(String.Format("{0}: Could not process {1} this will be skipped:{2}", Me.ClassName, tFile.FullFilename, gfInterface.Utils.FormatError(ex)), egfMessageCodes.Err)
                      eAction_Status = gfAction.eReturnCode.InternalError
                   End Try
 
@@ -288,7 +288,7 @@ Public Class file_arrives
                   ' "Processed" message is raised.
                   If eAction_Status = gfAction.eReturnCode.Terminate Then Exit Sub
                Else
-                  Me.Raise_Message(String.Format("{0}: Couldn't set file parameters", Me.ClassName), egfMessageCodes.Exception)
+                  Me.Raise_Message(String.Format("{0}: Couldn't set file parameters", Me.ClassName), egfMessageCodes.Err)
                End If
             End If
 
@@ -304,9 +304,9 @@ Public Class file_arrives
 
 
          Next
-         Me.Raise_Message(String.Format("Processed {0} files", lCount), egfMessageCodes.Status)
+         Me.Raise_Message(String.Format("Processed {0} files", lCount), egfMessageCodes.Information)
       Catch ex As Exception
-         Me.Raise_Message("Error processing " & tFile.Filename & " " & gfInterface.Utils.FormatError(ex), egfMessageCodes.Status)
+         Me.Raise_Message("Error processing " & tFile.Filename & " " & gfInterface.Utils.FormatError(ex), egfMessageCodes.Err)
       End Try
    End Sub
 
@@ -426,7 +426,7 @@ ByVal e As System.IO.FileSystemEventArgs)
          ' This is reached only when nothing threw. After an exception the function returns False.
          SetFileParams = True
       Catch ex As Exception
-         Me.Raise_Message(gfInterface.Utils.FormatError(ex), egfMessageCodes.Exception)
+         Me.Raise_Message(gfInterface.Utils.FormatError(ex), egfMessageCodes.Err)
       End Try
    End Function
 

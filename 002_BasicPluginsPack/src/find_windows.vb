@@ -25,7 +25,7 @@
         ' The result stays NotOK if anything below throws.
         Execute = eReturnCode.NotOK
         Try
-            Raise_Message(String.Format("{0} {1}", ClassName, Window_Caption), gfInterface.egfMessageCodes.Loop_Message)
+            Raise_Message(String.Format("{0} {1}", ClassName, Window_Caption), gfInterface.egfMessageCodes.Information_Low)
 
             moFindWindows = New FindWindows(Application_Name, Window_Caption, Window_Class, Window_Text, Parent_Window_Text, Text_Delimiter)
             Dim oFoundWindows As ArrayList = moFindWindows.Find

@@ -21,7 +21,7 @@ Imports gfInterface.Utils
 
         Dim mReturn As eReturnCode = eReturnCode.OK
 
-        Raise_Message(System.String.Format("{0}: {1}\{2}", ClassName, Root_Directory, Extensions), gfInterface.egfMessageCodes.Trace)
+        Raise_Message(System.String.Format("{0}: {1}\{2}", ClassName, Root_Directory, Extensions), gfInterface.egfMessageCodes.Information_Low)
 
         ' Strips line breaks and tabs so a multi-line list still splits on ";".
         Root_Directory = Root_Directory.Replace(Chr(10), "").Replace(Chr(13), "").Replace(Chr(9), "")

@@ -4,7 +4,7 @@ Public Class reboot
     Inherits gfCore.gfAction
     Public Overloads Function Execute() As eReturnCode
         Try
-            Raise_Message(String.Format("{0}", ClassName), gfInterface.egfMessageCodes.Loop_Message)
+            Raise_Message(String.Format("{0}", ClassName), gfInterface.egfMessageCodes.Information_Low)
             ' Windows refuses the shutdown request unless SeShutdownPrivilege is enabled on this
             ' process's token, so this has to run first.
             AdjustToken()

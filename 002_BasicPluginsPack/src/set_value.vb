@@ -11,7 +11,7 @@ Public Class set_value
 
     Public Function Execute(<Description("Value Type to set")> ByVal Value_Name As String, <Description("Value")> ByVal Value As String) As eReturnCode
         Try
-            Raise_Message(String.Format("{0} {1}={2}", ClassName, Value_Name, Value), egfMessageCodes.INFO)
+            Raise_Message(String.Format("{0} {1}={2}", ClassName, Value_Name, Value), egfMessageCodes.Information)
 
             Raise_SetValue(New gfValueClass(Value_Name), Value)
 

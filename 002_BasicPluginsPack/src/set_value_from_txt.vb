@@ -19,7 +19,7 @@ Public Class set_value_from_txt
         Dim sValues() As String
         Dim s As String
         Try
-            Raise_Message(String.Format("{0} {1} FROM {2}", ClassName, Value_Name, Filename), egfMessageCodes.INFO)
+            Raise_Message(String.Format("{0} {1} FROM {2}", ClassName, Value_Name, Filename), egfMessageCodes.Information)
             Dim asValueName As String() = Value_Name.Split(",")
             Dim asDefaults As String() = Defaults.Split(",")
             ' A missing file is not an error; the defaults become the values.

@@ -11,7 +11,7 @@ Public Class set_value_from_xml
     Public Function Execute(<Description("Value Type to set")> ByVal Value_Name As String, <Description("The XML file to pull the value from")> ByVal Filename As String, <Description("Xpath which will return Value's new value")> ByVal XPath As String, <Description("True indicates the value should be updated globally.")> Optional ByVal [Global] As Boolean = False) As eReturnCode
 
         Try
-            Raise_Message(String.Format("{0} {1} {2} FROM {3}", ClassName, Value_Name, XPath, Filename), egfMessageCodes.INFO)
+            Raise_Message(String.Format("{0} {1} {2} FROM {3}", ClassName, Value_Name, XPath, Filename), egfMessageCodes.Information)
             Dim oDoc As New XmlDocument
             ' Loading will not fetch external DTDs or entities.
             oDoc.XmlResolver = Nothing

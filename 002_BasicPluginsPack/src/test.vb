@@ -11,7 +11,7 @@ Public Class test
 
     Public Function Execute(<Description("Value to test")> ByVal Value1 As String, <Description("Operator (=,>,>=,<,<=,exists (tests if a value exists), fileexists (tests if a file exists) "), SettingsFormat("DropDownValues=eq,gt,gte,lt,lte,not,exists,fileexists|DropDownLabels=Equals,Greater Than,Greater Than or Equal,Less Than,Less Than or Equal,Not,Exists,File Exists")> ByVal [Operator] As String, <Description("Value to test against")> ByVal Value2 As String) As eReturnCode
         Try
-            Raise_Message(String.Format("{0} {1}{2}{3}", ClassName, Value1, [Operator], Value2), egfMessageCodes.INFO)
+            Raise_Message(String.Format("{0} {1}{2}{3}", ClassName, Value1, [Operator], Value2), egfMessageCodes.Information)
 
             If CBool(do_test(Value1, [Operator], Value2)) Then
                 Me.Raise_Event(on_true)

@@ -20,9 +20,9 @@ Imports System.ComponentModel
         Try
             Me.RunWhen = "EVERY " & Run_Every & "s"
             mlThreshold = Uptime_Threshold
-            Raise_Message(String.Format("{0} {1}", ClassName), egfMessageCodes.StandardMessage)
+            Raise_Message(String.Format("{0} {1}", ClassName), egfMessageCodes.Information)
         Catch ex As Exception
-            Raise_Message(gfInterface.Utils.FormatError(ex), egfMessageCodes.DeveloperErrorMessage)
+            Raise_Message(gfInterface.Utils.FormatError(ex), egfMessageCodes.Err)
         End Try
 
     End Function

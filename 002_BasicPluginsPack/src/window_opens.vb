@@ -37,9 +37,9 @@
             miCheckAgainAfter = Check_Again_After
             ' Run_Every becomes the schedule string. For example, 10 gives "EVERY 10s".
             RunWhen = ("EVERY " & Run_Every & "s")
-            Raise_Message(String.Format("{0}: Checking for {1}", ClassName, Application_Name), gfInterface.egfMessageCodes.Detail_Message)
+            Raise_Message(String.Format("{0}: Checking for {1}", ClassName, Application_Name), gfInterface.egfMessageCodes.Information_Low)
         Catch ex As System.Exception
-            Raise_Message(gfInterface.Utils.FormatError(ex), gfInterface.egfMessageCodes.Error_Message)
+            Raise_Message(gfInterface.Utils.FormatError(ex), gfInterface.egfMessageCodes.Err)
 
         End Try
     End Function

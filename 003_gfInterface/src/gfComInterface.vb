@@ -16,7 +16,7 @@ Public Class gfComInterface
         Function RestartServer() As Boolean
 
         Function GetConfig() As String  ' retrieves the config in its present state as XML
-        Function GetStatus() As String ' gets current status in XML
+        Function GetStatus() As eServerStatus ' gets the current status
         Function GetPluginsXML() As String
         Function GetSettingsGroupHTML(ByVal sToolName As String, ByRef oMessages As SettingsGroupMessage, _
                                       ByRef oBuffer() As Object, ByRef bValid As Boolean) As String

@@ -863,7 +863,7 @@ Public Class frmMain
         Try
             bSave = False
             ' Every state change except tasks_changed is written to the log.
-            If Not eState = server_states.tasks_changed Then Me.moServerManager_gfMessage("Server " & sServer & " " & Utils.GetEnumName(eState) & ".", egfMessageCodes.informational)
+            If Not eState = server_states.tasks_changed Then Me.moServerManager_gfMessage("Server " & sServer & " " & Utils.GetEnumName(eState) & ".", egfMessageCodes.Information)
 
             Select Case eState
                 Case server_states.stopped, server_states.started
@@ -950,19 +950,19 @@ Public Class frmMain
                     oItem = Nothing
                 End If
                 Select Case oItem.MessageCode
-                    Case egfMessageCodes.alteration_error, egfMessageCodes.execution_failed
+                    Case egfMessageCodes.Warning, egfMessageCodes.Failure
                         oBrush = Brushes.Orange
                         bForeColor = True
 
-                    Case egfMessageCodes.cacheInvalid, egfMessageCodes.runtimeError, egfMessageCodes.unhandledEvent
+                    Case egfMessageCodes.Err, egfMessageCodes.Err, egfMessageCodes.Err
                         oBrush = Brushes.Red
                         bForeColor = True
 
-                    Case egfMessageCodes.informational, egfMessageCodes.runtimeMessage, egfMessageCodes.status_changed
+                    Case egfMessageCodes.Information, egfMessageCodes.Information, egfMessageCodes.Information_Low
                         oBrush = Brushes.Gray
                         bForeColor = True
 
-                    Case egfMessageCodes.execution_succeeded, egfMessageCodes.success
+                    Case egfMessageCodes.Success, egfMessageCodes.success
                         oBrush = Brushes.Green
                         bForeColor = True
 

@@ -146,7 +146,7 @@ Public NotInheritable Class uiServer
 					mexConnectionErr = New Exception("Unable to connect to the server in a reasonable ammount of time.  Please check NORROFEN is running on this server.")
                     mbTimedOut = True
 					mbConnectionReturned = True
-					RaiseMessage("Timed-out connecting to " & MyBase.Name, gfInterface.egfMessageCodes.gfMESSAGECODE_ERROR1)
+					RaiseMessage("Timed-out connecting to " & MyBase.Name, gfInterface.egfMessageCodes.Failure)
 				End If
                 Return mbConnectionReturned
             End If
@@ -199,7 +199,7 @@ Public NotInheritable Class uiServer
         Catch ex As Exception
             mexConnectionErr = ex
             mbConnectionReturned = True
-            RaiseEvent gfMessage("Could not connect to Server " & MyBase.Name & " because of the following error:" & vbNewLine & gfInterface.Utils.FormatError(mexConnectionErr), gfInterface.egfMessageCodes.gfMESSAGECODE_ERROR2)
+            RaiseEvent gfMessage("Could not connect to Server " & MyBase.Name & " because of the following error:" & vbNewLine & gfInterface.Utils.FormatError(mexConnectionErr), gfInterface.egfMessageCodes.Err)
         End Try
 
     End Function
@@ -236,7 +236,7 @@ Public NotInheritable Class uiServer
             mexConnectionErr = ex
             mbConnectionReturned = True
             meConnectionStatus = eConnectionStatus.could_not_connect
-            RaiseMessage("Couldn't connect to " & MyBase.Name & " - " & mexConnectionErr.Message & vbNewLine & gfInterface.Utils.FormatError(mexConnectionErr), gfInterface.egfMessageCodes.gfMESSAGECODE_ERROR2)
+            RaiseMessage("Couldn't connect to " & MyBase.Name & " - " & mexConnectionErr.Message & vbNewLine & gfInterface.Utils.FormatError(mexConnectionErr), gfInterface.egfMessageCodes.Err)
             RaiseStateChanged(Name, server_states.disconnected)
         End Try
     End Function
@@ -263,7 +263,7 @@ Public NotInheritable Class uiServer
             mexConnectionErr = ex
             mbConnectionReturned = True
             meConnectionStatus = eConnectionStatus.could_not_connect
-            RaiseMessage("Couldn't connect to " & MyBase.Name & " - " & ex.Message & vbNewLine & gfInterface.Utils.FormatError(ex), gfInterface.egfMessageCodes.gfMESSAGECODE_ERROR2)
+            RaiseMessage("Couldn't connect to " & MyBase.Name & " - " & ex.Message & vbNewLine & gfInterface.Utils.FormatError(ex), gfInterface.egfMessageCodes.Err)
             RaiseStateChanged(Name, server_states.disconnected)
         End Try
 
@@ -275,14 +275,14 @@ Public NotInheritable Class uiServer
             RaiseEvent gfMessage("Updating Toolbox", 1)
             moParentServerManager.PlugInManager.UpdateToolbox()
             RaiseEvent gfMessage("Updating Workload", 1)
-            RaiseEvent gfMessage("Connection to " & MyBase.Name & " complete.", gfInterface.egfMessageCodes.gfMESSAGECODE_OK)
+            RaiseEvent gfMessage("Connection to " & MyBase.Name & " complete.", gfInterface.egfMessageCodes.Success)
 
             RaiseEvent gfServerStateChanged(MyBase.Name, server_states.connected)
         Catch ex As Exception
             mexConnectionErr = ex
             mbConnectionReturned = True
             meConnectionStatus = eConnectionStatus.could_not_connect
-            RaiseEvent gfMessage("Couldn't finish connection to " & MyBase.Name & " - " & ex.Message & vbNewLine & gfInterface.Utils.FormatError(mexConnectionErr), gfInterface.egfMessageCodes.gfMESSAGECODE_ERROR2)
+            RaiseEvent gfMessage("Couldn't finish connection to " & MyBase.Name & " - " & ex.Message & vbNewLine & gfInterface.Utils.FormatError(mexConnectionErr), gfInterface.egfMessageCodes.Err)
 
             RaiseEvent gfServerStateChanged(MyBase.Name, server_states.disconnected)
         End Try
@@ -350,14 +350,14 @@ Public NotInheritable Class uiServer
 		' windows UI.
         Dim aobjParams() As Object = {message, guidID, eMessageCode}
         Try
-            If eMessageCode = gfInterface.egfMessageCodes.gfMESSAGECODE_SERVER_DISCONNECTED Then
+            If eMessageCode = gfInterface.egfMessageCodes.ServerClosed Then
                 meConnectionStatus = eConnectionStatus.disconnected
                 meLastKnowServerStatus = gfInterface.eServerStatus.STOPPED
                 RaiseEvent gfServerStateChanged(MyBase.Name, server_states.disconnected)
-            ElseIf eMessageCode = gfInterface.egfMessageCodes.gfMESSAGECODE_SERVER_STARTED Then
+            ElseIf eMessageCode = gfInterface.egfMessageCodes.ServerStarted Then
                 meLastKnowServerStatus = gfInterface.eServerStatus.RUNNING
                 RaiseEvent gfServerStateChanged(MyBase.Name, server_states.started)
-            ElseIf eMessageCode = gfInterface.egfMessageCodes.gfMESSAGECODE_SERVER_STOPPED Then
+            ElseIf eMessageCode = gfInterface.egfMessageCodes.ServerStopped Then
                 meLastKnowServerStatus = gfInterface.eServerStatus.IDLE
                 RaiseEvent gfServerStateChanged(MyBase.Name, server_states.stopped)
             End If
@@ -756,7 +756,7 @@ Public NotInheritable Class uiServer
 #Region "Blinking Elements"
     Private Sub RaiseError(ByVal ex As Exception)
 
-        RaiseEvent gfMessage(gfInterface.Utils.FormatError(ex), gfInterface.egfMessageCodes.gfMESSAGECODE_ERROR2)
+        RaiseEvent gfMessage(gfInterface.Utils.FormatError(ex), gfInterface.egfMessageCodes.Err)
     End Sub
     Private malBlinkElements As ArrayList
     ''' <summary>
@@ -809,7 +809,7 @@ Public NotInheritable Class uiServer
 
     Public Sub StopServer()
         If Not moRemoteServer.StopServer() Then
-            RaiseMessage("Could not stop server " & MyBase.Name, gfInterface.egfMessageCodes.gfMESSAGECODE_ERROR2)
+            RaiseMessage("Could not stop server " & MyBase.Name, gfInterface.egfMessageCodes.Err)
         End If
     End Sub
 
@@ -838,7 +838,7 @@ Public NotInheritable Class uiServer
             ' Revert to server definition
             RevertToServerWorkload()
         Else
-            RaiseMessage("Could not start server " & MyBase.Name, gfInterface.egfMessageCodes.gfMESSAGECODE_ERROR2)
+            RaiseMessage("Could not start server " & MyBase.Name, gfInterface.egfMessageCodes.Err)
         End If
 
     End Sub
@@ -848,7 +848,7 @@ Public NotInheritable Class uiServer
         If moRemoteServer.RestartServer() Then
             RaiseEvent gfServerStateChanged(MyBase.Name, server_states.started)
         Else
-            RaiseMessage("Could not restart server " & MyBase.Name, gfInterface.egfMessageCodes.gfMESSAGECODE_ERROR2)
+            RaiseMessage("Could not restart server " & MyBase.Name, gfInterface.egfMessageCodes.Err)
         End If
 
     End Sub

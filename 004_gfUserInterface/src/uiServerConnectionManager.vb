@@ -525,7 +525,7 @@ Friend Class uiServerConnectionManager
     End Function
 
     Private Sub RaiseError(ByVal ex As System.Exception)
-        RaiseEvent gfMessage(gfInterface.Utils.FormatError(ex), gfInterface.egfMessageCodes.MessageError)
+        RaiseEvent gfMessage(gfInterface.Utils.FormatError(ex), gfInterface.egfMessageCodes.Err)
     End Sub
 
     Public Sub RegisterRemotingEventsChannels()

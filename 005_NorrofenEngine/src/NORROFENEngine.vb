@@ -17,7 +17,7 @@ Public Class NORROFENEngine
     Dim moChannel As Object
 
 
-    Sub New()
+    Sub Run()
 
         Try
 
@@ -31,7 +31,7 @@ Public Class NORROFENEngine
 
             moTaskManager = New gfTaskManager
             moTaskManager.Start(Nothing)
-            RemotingServices.Marshal(moTaskManager, "NORROFENEngine")
+            RemotingServices.Marshal(moTaskManager, gfComInterface.gfRemotingSettings.engine_name)
 
             RaiseEvent ServerMessage("Engine running.")
 
@@ -39,6 +39,12 @@ Public Class NORROFENEngine
             ProcessError(ex)
         End Try
 
+    End Sub
+
+    ''' <summary>Stops the tasks and tells the clients that the engine is shutting down.</summary>
+    Sub Close()
+        moTaskManager.StopServer()
+        moTaskManager.CloseServer()
     End Sub
 
     Private Sub ProcessError(ByVal ex As Exception)
@@ -57,31 +63,22 @@ Public Class NORROFENEngine
 
         ' Create a Dictionary to add channel properties
         Dim objProps As Hashtable = New Hashtable
-        objProps.Add("port", 59153)
-        objProps.Add("name", "NORROFENEngine")
+        objProps.Add("port", gfComInterface.gfRemotingSettings.engine_port)
+        objProps.Add("name", gfComInterface.gfRemotingSettings.engine_name)
+        ' Engine events go back to clients over HTTP; the default of 2 connections per host stalls them.
+        System.Net.ServicePointManager.DefaultConnectionLimit = 100
 
         ' Create the channel
         Dim objChannel As HttpChannel = New HttpChannel(objProps, objCSP, objSFSP)
 
         ' Register the channel
         ChannelServices.RegisterChannel(objChannel)
+        Return objChannel
     End Function
 
-    Private Function setCustomErrors()
-        ' set remoting to not use custom error modes by altering the value of the internal member
-        Dim rcAssem As System.Reflection.Assembly
-        Dim rChConfigHandlerType As System.Type
-        Dim rChCustomErrorsCurrentModeType As System.Type
-        Dim rChErrorMode As FieldInfo
-        Dim rChErrorModeOFF As FieldInfo
-        Dim rcErrorsCurrentModeOFF As Object
-        rcAssem = System.Reflection.Assembly.GetAssembly(GetType(RemotingConfiguration))
-        rChConfigHandlerType = rcAssem.GetType("System.Runtime.Remoting.RemotingConfigHandler")
-        rChCustomErrorsCurrentModeType = rcAssem.GetType("System.Runtime.Remoting.CustomErrorsModes")
-        rChErrorMode = rChConfigHandlerType.GetField("_errorMode", BindingFlags.Static Or BindingFlags.NonPublic)
-        rChErrorModeOFF = rChCustomErrorsCurrentModeType.GetField("Off")
-        rcErrorsCurrentModeOFF = rChErrorModeOFF.GetValue(Nothing)
-        rChErrorMode.SetValue(Nothing, rcErrorsCurrentModeOFF)
-    End Function
+    Private Sub setCustomErrors()
+        ' set remoting to not use custom error modes, so clients get the full exception
+        RemotingConfiguration.CustomErrorsMode = CustomErrorsModes.Off
+    End Sub
 
 End Class

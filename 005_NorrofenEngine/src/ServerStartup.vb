@@ -12,8 +12,10 @@ Module ServerStartup
 
 
         moEngine = New NORROFENEngine
+        moEngine.Run()
         Console.WriteLine("---- PRESS ENTER TO STOP ENGINE ----")
         Console.ReadLine()
+        moEngine.Close()
         moEngine = Nothing
 
     End Sub
