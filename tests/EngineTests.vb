@@ -6,6 +6,9 @@ Public Class EngineFixture
     Public ReadOnly Messages As New List(Of String)
 
     Public Sub New()
+        For Each sFile As String In IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*-workload.xml*")
+            IO.File.Delete(sFile)
+        Next
         AddHandler Engine.ServerMessage, Sub(s) Messages.Add(s)
         Engine.Run()
     End Sub
@@ -13,6 +16,32 @@ Public Class EngineFixture
     ''' <summary>The engine's task manager as a client on this machine gets it.</summary>
     Public Function Client() As igfServerInterface
         Return CType(Activator.GetObject(GetType(igfServerInterface), gfRemotingSettings.getClientToEngineConnectionString("localhost")), igfServerInterface)
+    End Function
+
+    Public ReadOnly Property WorkloadFile() As String
+        Get
+            Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Net.Dns.GetHostName & "-workload.xml")
+        End Get
+    End Property
+End Class
+
+''' <summary>An engine watcher as the designer subscribes one: it keeps what the engine sends.</summary>
+Public Class MessageSink
+    Inherits RemotingEventsClient
+    Public ReadOnly Received As New Concurrent.ConcurrentQueue(Of Tuple(Of String, Guid, egfMessageCodes))
+
+    Public Overrides Function ReceiveMessage(ByVal message As String, ByVal guidID As Guid, ByVal eMessageCode As egfMessageCodes) As Object
+        Received.Enqueue(Tuple.Create(message, guidID, eMessageCode))
+        Return Nothing
+    End Function
+
+    Public Function WaitFor(ByVal fTest As Func(Of Tuple(Of String, Guid, egfMessageCodes), Boolean), Optional ByVal iSeconds As Integer = 10) As Boolean
+        Dim dEnd As Date = Now.AddSeconds(iSeconds)
+        Do
+            If Received.Any(fTest) Then Return True
+            Threading.Thread.Sleep(50)
+        Loop Until Now > dEnd
+        Return False
     End Function
 End Class
 
@@ -34,7 +63,72 @@ Public Class EngineTests
         Assert.Contains("Engine running.", moFixture.Messages)
         Dim oServer As igfServerInterface = moFixture.Client()
         Assert.Equal(eServerStatus.Not_Running, oServer.Connect())
-        Assert.Equal(eServerStatus.Not_Running, oServer.GetStatus())
         Assert.StartsWith("<norrofen", oServer.GetWorkloadXML())
+    End Sub
+
+    <Fact>
+    Public Sub UpdateWorkloadSavesKeepsBackupAndStartStopFollowStatus()
+        Dim oServer As igfServerInterface = moFixture.Client()
+        Dim oSink As New MessageSink
+        Assert.True(oServer.SubscribeForEvents(oSink))
+        ' A disabled trigger is skipped, so its unknown plug-in does not stop the start.
+        Dim sWorkload As String = "<norrofen><trigger name='no_such_trigger' status='disabled' /></norrofen>"
+        Assert.True(oServer.UpdateWorkloadXML(sWorkload))
+        Assert.True(IO.File.Exists(moFixture.WorkloadFile))
+        Threading.Thread.Sleep(1100)
+        Assert.True(oServer.UpdateWorkloadXML(sWorkload))
+        Assert.NotEmpty(IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*-workload.xml.backup*"))
+        Assert.Contains("no_such_trigger", oServer.GetWorkloadXML())
+
+        Assert.True(oServer.StartServer())
+        Assert.Equal(eServerStatus.Running, oServer.GetStatus())
+        Assert.True(oSink.WaitFor(Function(m) m.Item3 = egfMessageCodes.ServerStarted))
+        Assert.True(oServer.RestartServer())
+        Assert.Equal(eServerStatus.Running, oServer.Connect())
+        Assert.True(oServer.StopServer())
+        Assert.Equal(eServerStatus.Not_Running, oServer.GetStatus())
+        Assert.True(oSink.WaitFor(Function(m) m.Item3 = egfMessageCodes.ServerStopped))
+        Assert.True(oServer.Disconnect(oSink))
+    End Sub
+
+    <Fact>
+    Public Sub StartWithUnknownPluginFailsAndLeavesNothingRunning()
+        Dim oServer As igfServerInterface = moFixture.Client()
+        Assert.True(oServer.UpdateWorkloadXML("<norrofen><trigger name='no_such_trigger' /></norrofen>"))
+        Assert.False(oServer.StartServer())
+        Assert.Equal(eServerStatus.Not_Running, oServer.GetStatus())
+        Assert.False(oServer.StartServer())
+        Assert.Equal(eServerStatus.Not_Running, oServer.GetStatus())
+    End Sub
+
+    <Fact>
+    Public Sub SettingsGroupOfUnknownToolAnswersNotFound()
+        Dim oMessages As New SettingsGroupMessage("no_such_tool", "PC", "category", "", "change")
+        Dim aBuffer() As Object = {""}
+        Assert.Contains("Could not find tool", moFixture.Client().GetSettingsGroupHTML("no_such_tool", oMessages, aBuffer, False))
+    End Sub
+End Class
+
+Public Class TaskManagerTests
+    <Fact>
+    Public Sub AutoStartWorkloadStartsTheServerOnStart()
+        Dim sName As String = "autostart-test"
+        IO.File.WriteAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sName & "-workload.xml"), "<norrofen auto_start='True' />")
+        Dim oManager As New gfCore.gfTaskManager
+        oManager.Start(sName)
+        Assert.True(oManager.GetAutoStart())
+        Assert.Equal(eServerStatus.Running, oManager.GetStatus())
+        oManager.SetAutoStart(False)
+        Assert.Contains("auto_start=""False""", oManager.GetWorkloadXML())
+        Assert.True(oManager.StopServer())
+    End Sub
+
+    <Fact>
+    Public Sub PathFromNodeIndexesSiblings()
+        Dim oDoc As New Xml.XmlDocument
+        oDoc.LoadXml("<norrofen><trigger/><trigger><param name='a'/></trigger></norrofen>")
+        Dim oParam As Xml.XmlNode = oDoc.SelectSingleNode("//param")
+        Assert.Equal("/norrofen[1]/trigger[2]/param[1]", gfCore.gfHelper.GetPathFromNode(oParam))
+        Assert.Equal("/norrofen[1]/trigger[2]/param[1]/name", gfCore.gfHelper.GetPathFromNode(oParam.Attributes("name")))
     End Sub
 End Class

@@ -155,6 +155,10 @@ Public Class gfTaskManager
             If CreateTaskList() Then
                 StartServer = StartTaskList()
                 Raise_Message("Server " & msServerName & " started.", gfInterface.egfMessageCodes.ServerStarted)
+            Else
+                ' Nothing was started: drop the tasks built so far, so the next start does not double them.
+                moTaskList.Clear()
+                muStatus = gfInterface.eServerStatus.Not_Running
             End If
         End If
     End Function
@@ -163,7 +167,7 @@ Public Class gfTaskManager
     End Function
     Public Function GetSettingsGroupHTML(ByVal sToolName As String, ByRef oMessages As SettingsGroupMessage, ByRef oBuffer() As Object, ByRef bValid As Boolean) As String
         Dim oTool As gfTool
-        oTool = moPluginManager.CreateTool(sToolName)
+        oTool = PlugInManager.CreateTool(sToolName)
         If oTool IsNot Nothing Then
             Return oTool.HandleSettingsGroup(oMessages, oBuffer, bValid)
         Else

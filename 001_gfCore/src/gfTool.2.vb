@@ -60,6 +60,7 @@ Public MustInherit Class gfTool
         Else
             mhtValues = htValues
         End If
+        If getAttribute(oObjectNode, "guid").Length > 0 Then mguidID = New Guid(getAttribute(oObjectNode, "guid"))
         addAttribute(oObjectNode, "guid", mguidID.ToString)
 
         For Each ParamNode In oObjectNode.SelectNodes("param")

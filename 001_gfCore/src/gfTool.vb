@@ -85,9 +85,9 @@ Public Class gfEventHandler
         ' throws.
         moEventClass = getEvent(oParentObj, Utils.getAttribute(oEventNode, "name"))
 
-        msLabel = Utils.getAttribute(oEventNode, "msLabel")
-        msValue = Utils.getAttribute(oEventNode, "msValue")
-        msComment = Utils.getAttribute(oEventNode, "msComment")
+        msLabel = Utils.getAttribute(oEventNode, "label")
+        msValue = Utils.getAttribute(oEventNode, "value")
+        msComment = Utils.getAttribute(oEventNode, "comment")
 
         Dim layParams() As Object = {Nothing}
         Dim loAction As gfAction

@@ -131,9 +131,11 @@ Public MustInherit Class gfTrigger
                         ' DateDiff counts whole seconds. A run due in 30 seconds sleeps 30000 ms
                         ' plus Utils.RandomNumber(1000); a longer gap is slept a minute at a time.
                         lnSleepInterval = CInt(Math.Min(DateDiff(DateInterval.Second, Now, mdNextRun), 60) * 1000 + Utils.RandomNumber(1000))
-                        ' RequestStop interrupts this sleep. The ThreadInterruptedException lands
-                        ' in the Catch, so on_stop and Stopping are skipped on that path.
-                        System.Threading.Thread.Sleep(lnSleepInterval)
+                        ' RequestStop interrupts this sleep; the loop then sees the stop request.
+                        Try
+                            System.Threading.Thread.Sleep(lnSleepInterval)
+                        Catch ex As System.Threading.ThreadInterruptedException
+                        End Try
                     Else
                         ' It's time to do some work. Only allow one thread to do this at once
                         If Not (meStatus = eTaskThreadStatus.working Or mbStopRequested) Then
