@@ -70,7 +70,7 @@ Public Module Utils
 
     Public Function RandomNumber(ByVal iMax As Integer) As Integer
         SyncLock moRandom
-            Return moRandom.Next(0, iMax + 1)
+            Return moRandom.Next(1, iMax + 1)
         End SyncLock
     End Function
 

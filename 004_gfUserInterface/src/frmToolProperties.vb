@@ -16,7 +16,7 @@ Public Class frmToolProperties
     Public Shared dwCookie2 As Integer
 
     'Client settings handler
-    Private moSettingsDoc As HTMLDocument
+    Private moSettingsDoc As mshtml.HTMLDocument
 
     Private moClientSettings As ClientSettingsHandler
 

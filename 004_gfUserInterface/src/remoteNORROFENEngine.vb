@@ -235,10 +235,10 @@ Class remoteNORROFENEngine
         Return moRemoteServer.GetSettingsGroupHTML(sToolName, oMessages, oBuffer, bValid)
     End Function
 
-    Public Function GetStatus() As String Implements gfInterface.gfComInterface.igfServerInterface.GetStatus
+    Public Function GetStatus() As gfInterface.eServerStatus Implements gfInterface.gfComInterface.igfServerInterface.GetStatus
 
         Dim ar As IAsyncResult
-        Dim RemGetStatus As New delgtRemoteCall_ret_string(AddressOf GetStatus_async)
+        Dim RemGetStatus As New Func(Of gfInterface.eServerStatus)(AddressOf GetStatus_async)
 
         'end call when the server comes back
         ar = RemGetStatus.BeginInvoke(Nothing, Nothing)
@@ -247,7 +247,7 @@ Class remoteNORROFENEngine
 
     End Function
 
-    Private Function GetStatus_async() As String
+    Private Function GetStatus_async() As gfInterface.eServerStatus
         ui.SetThreadName("Getting GetStatus")
         Return moRemoteServer.GetStatus()
     End Function

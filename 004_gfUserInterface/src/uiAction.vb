@@ -20,6 +20,16 @@ Partial Public NotInheritable Class uiAction
   End Function
 #End Region
 
+  Public Sub New(ByRef oParentEventHandler As uiEventHandler, ByRef oPlugIn As uiPlugInClass, ByVal sLabel As String, ByVal sComment As String)
+    MyBase.New(oParentEventHandler.ParentTask, oParentEventHandler, oPlugIn, sLabel, sComment, "")
+    action_new_shared(oParentEventHandler, Nothing)
+  End Sub
+
+  Public Sub New(ByRef oParentEventHandler As uiEventHandler, ByRef oNode As XmlNode)
+    MyBase.New(oParentEventHandler.ParentTask, oParentEventHandler, oNode)
+    action_new_shared(oParentEventHandler, oNode)
+  End Sub
+
   Private Sub action_new_shared(ByRef oParentEventHandler As uiEventHandler, ByRef oNode As XmlNode)
 
 

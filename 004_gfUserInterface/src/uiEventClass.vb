@@ -50,7 +50,7 @@ Public NotInheritable Class uiEventClass
             If i > -1 Then
                 j = msValueHint.IndexOf("}")
                 sParam = msValueHint.Substring(i + 1, j - i - 1)
-                sValueHint = oParentObj.Item(sParam)
+                sValueHint = oParentObj.GetParameterValue(sParam)
                 Return msValueHint.Substring(0, i) & sValueHint & msValueHint.Substring(j + 1)
             Else
                 Return msValueHint

@@ -17,6 +17,28 @@ Public Class uiMenuItem
     Dim meCommandSource As eCommandSource
 
     ''' <summary>
+    ''' An empty caption takes GetCaption's. Only items of a plug-in are drawn by this class, with
+    ''' the plug-in's icon.
+    ''' </summary>
+    Public Sub New(ByVal oContextMenu As uiContextMenu, ByVal oEventClass As uiEventClass, ByVal oEventHandler As uiEventHandler, ByVal eMode As eUiMenuCommand, ByVal eSource As eCommandSource, ByVal bTopLevel As Boolean, ByVal oPlugIn As uiPlugInClass, ByVal sCaption As String)
+        moContextMenu = oContextMenu
+        moEventClass = oEventClass
+        moEventHandler = oEventHandler
+        meMode = eMode
+        meCommandSource = eSource
+        mbTopLevel = bTopLevel
+        moPlugIn = oPlugIn
+        If sCaption = "" Then sCaption = GetCaption(eMode, oPlugIn, eSource)
+        Text = sCaption
+        AddHandler Click, AddressOf oContextMenu.On_Click
+        If oPlugIn IsNot Nothing Then
+            OwnerDraw = True
+            AddHandler MeasureItem, AddressOf On_MeasureItem
+            AddHandler DrawItem, AddressOf On_DrawItem
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Without a plug-in, clipboard and file sources get fixed captions. Otherwise the caption
     ''' comes from the command name.
     ''' </summary>

@@ -23,6 +23,14 @@ Public NotInheritable Class uiParameterHandler
         moParentTool = oParentTool
     End Sub
 
+    ''' <summary>
+    ''' Reads &lt;param name label comment&gt;value&lt;/param&gt;; the plug-in gives the parameter's class.
+    ''' </summary>
+    Public Sub New(ByRef oNode As XmlNode, ByRef oUiPlugIn As uiPlugInClass, ByVal oParentTool As uiTool)
+        Me.New(oUiPlugIn.GetParameter(gfInterface.Utils.getAttribute(oNode, "name")), oNode.InnerText, _
+               gfInterface.Utils.getAttribute(oNode, "comment"), gfInterface.Utils.getAttribute(oNode, "label"), oUiPlugIn, oParentTool)
+    End Sub
+
     Public ReadOnly Property Name() As String
         Get
             Return moParameterClass.Name

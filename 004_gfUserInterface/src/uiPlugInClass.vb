@@ -74,7 +74,7 @@ Public NotInheritable Class uiPlugInClass
             moImage = oTempImage
         End If
 
-        Utils.SetEnumByName(Me.Type, oNode.Name)
+        moType = Utils.SetEnumByName(moType, oNode.Name)
 
         ' Children are added in document order. Element names are case sensitive, so "Value"
         ' matches but "value" is ignored, as is any other child name.

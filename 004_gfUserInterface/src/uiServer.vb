@@ -41,7 +41,7 @@ Public NotInheritable Class uiServer
 		Me.shared_new(frmMainForm, panFlowchart)
 
         meConnectionStatus = eConnectionStatus.initialised
-        meLastKnowServerStatus = gfInterface.eServerStatus.STOPPED
+        meLastKnowServerStatus = gfInterface.eServerStatus.Unkown
 	End Sub
 
     ' A faked up server for self test (LOCAL)
@@ -342,8 +342,8 @@ Public NotInheritable Class uiServer
 #Region "Asynchronous Events from the Server"
     ''' <summary>
     ''' Arrives on a remoting thread. State changes are applied and gfServerStateChanged is raised
-    ''' on this thread; only the logged text is marshalled to the form. SERVER_STOPPED maps to IDLE,
-    ''' meaning the server is reachable but not running, while SERVER_DISCONNECTED maps to STOPPED.
+    ''' on this thread; only the logged text is marshalled to the form. ServerStopped maps to
+    ''' Not_Running, meaning the server is reachable but not running, while ServerClosed maps to Unkown.
     ''' </summary>
     Private Sub Handle_gfMessageEvent(ByVal message As String, ByVal guidID As Guid, ByVal eMessageCode As gfInterface.egfMessageCodes) Handles moEventHandlerClient.MessageReceived
 		' Allow this to be executed inside the thread that created the
@@ -352,13 +352,13 @@ Public NotInheritable Class uiServer
         Try
             If eMessageCode = gfInterface.egfMessageCodes.ServerClosed Then
                 meConnectionStatus = eConnectionStatus.disconnected
-                meLastKnowServerStatus = gfInterface.eServerStatus.STOPPED
+                meLastKnowServerStatus = gfInterface.eServerStatus.Unkown
                 RaiseEvent gfServerStateChanged(MyBase.Name, server_states.disconnected)
             ElseIf eMessageCode = gfInterface.egfMessageCodes.ServerStarted Then
-                meLastKnowServerStatus = gfInterface.eServerStatus.RUNNING
+                meLastKnowServerStatus = gfInterface.eServerStatus.Running
                 RaiseEvent gfServerStateChanged(MyBase.Name, server_states.started)
             ElseIf eMessageCode = gfInterface.egfMessageCodes.ServerStopped Then
-                meLastKnowServerStatus = gfInterface.eServerStatus.IDLE
+                meLastKnowServerStatus = gfInterface.eServerStatus.Not_Running
                 RaiseEvent gfServerStateChanged(MyBase.Name, server_states.stopped)
             End If
             ' Without a form there is no UI thread to marshal to, and the text is not logged.

@@ -539,7 +539,7 @@ Public MustInherit Class uiTool
             If oEvent.AllowMultiple Then
                 Dim sPrompt As String = "Please enter the "
                 Dim sValueName As String
-                sValueName = oEvent.GetValue(Me)
+                sValueName = oEvent.ValueHint(Me)
                 If sValueName.Length > 0 Then
                     sPrompt &= sValueName
                 Else
@@ -591,6 +591,23 @@ Public MustInherit Class uiTool
         ' Passing True keeps the XML on the clipboard after the application exits.
         System.Windows.Forms.Clipboard.SetDataObject(getXML(), True)
     End Sub
+
+    ''' <summary>
+    ''' The tool as a library fragment: &lt;norrofen_fragment type="Action"&gt; around the action, or
+    ''' type="Trigger" around the trigger's whole task, as paste, load and New Task read them.
+    ''' </summary>
+    Public Function getXML() As String
+        Dim oXMLout As Xml.XmlTextWriter = gfInterface.Utils.GetInMemoryXMLWriter
+        oXMLout.WriteStartElement("norrofen_fragment")
+        oXMLout.WriteAttributeString("type", TypeName)
+        If IsTrigger Then
+            ParentTask.writeXML(oXMLout)
+        Else
+            writeXML(oXMLout)
+        End If
+        oXMLout.WriteEndElement()
+        Return gfInterface.Utils.ConvertXmlTextWriterToString(oXMLout)
+    End Function
 
     Friend Function SaveFragment()
 

@@ -13,6 +13,16 @@ Partial Public NotInheritable Class uiTrigger
 
   Private meTriggerType As trigger_type
 
+  Public Sub New(ByRef oTask As uiTask, ByRef oPlugIn As uiPlugInClass)
+    MyBase.New(oTask, Nothing, oPlugIn, "", "", "")
+    trigger_shared_new(Nothing, oTask)
+  End Sub
+
+  Public Sub New(ByRef oTask As uiTask, ByRef oNode As XmlNode)
+    MyBase.New(oTask, Nothing, oNode)
+    trigger_shared_new(oNode, oTask)
+  End Sub
+
   Private Sub trigger_shared_new(ByRef oNode As XmlNode, ByRef oTask As uiTask)
     ' Every trigger built through here starts as standard.
     meTriggerType = trigger_type.standard
