@@ -33,7 +33,7 @@ Namespace Global.ToolboxControl
             Public Items As New List(Of ToolboxItem)
         End Class
 
-        Private Const RowHeight As Integer = 20
+        Private Const TabHeight As Integer = 20
         Private ReadOnly mTabs As New List(Of ToolboxTab)
         Private ReadOnly mToolTip As New ToolTip
         Private miSelectedTab As Integer
@@ -99,13 +99,20 @@ Namespace Global.ToolboxControl
             Invalidate()
         End Sub
 
+        ' An item row fits its icon.
+        Private ReadOnly Property RowHeight As Integer
+            Get
+                Return If(ImageList Is Nothing, TabHeight, Math.Max(TabHeight, ImageList.ImageSize.Height + 4))
+            End Get
+        End Property
+
         ' The tabs stand as a column of buttons; the items of the selected tab are listed under its
-        ' button. Each row is RowHeight high; Rows yields what each row holds.
+        ' button. Rows yields each row's place and what it holds.
         Private Iterator Function Rows() As IEnumerable(Of KeyValuePair(Of Rectangle, Object))
             Dim iY As Integer = 0
             For iTab As Integer = 0 To mTabs.Count - 1
-                Yield New KeyValuePair(Of Rectangle, Object)(New Rectangle(0, iY, Width, RowHeight), iTab)
-                iY += RowHeight
+                Yield New KeyValuePair(Of Rectangle, Object)(New Rectangle(0, iY, Width, TabHeight), iTab)
+                iY += TabHeight
                 If iTab = miSelectedTab Then
                     For Each oItem As ToolboxItem In mTabs(iTab).Items
                         Yield New KeyValuePair(Of Rectangle, Object)(New Rectangle(0, iY, Width, RowHeight), oItem)
@@ -141,9 +148,9 @@ Namespace Global.ToolboxControl
                         ControlPaint.DrawBorder3D(e.Graphics, rc, If(oItem Is moSelected, ItemSelectionBorder, ItemHoverBorder))
                     End If
                     If ImageList IsNot Nothing AndAlso oItem.ImageIndex >= 0 AndAlso oItem.ImageIndex < ImageList.Images.Count Then
-                        e.Graphics.DrawImage(ImageList.Images(oItem.ImageIndex), rc.X + 2, rc.Y + (RowHeight - ImageList.ImageSize.Height) \ 2)
+                        e.Graphics.DrawImage(ImageList.Images(oItem.ImageIndex), rc.X + 2, rc.Y + 2)
                     End If
-                    TextRenderer.DrawText(e.Graphics, oItem.Caption, Font, New Rectangle(rc.X + RowHeight + 2, rc.Y, rc.Width - RowHeight - 2, rc.Height), oItem.TextColor, TextFormatFlags.VerticalCenter Or TextFormatFlags.EndEllipsis)
+                    TextRenderer.DrawText(e.Graphics, oItem.Caption, Font, New Rectangle(rc.X + RowHeight, rc.Y, rc.Width - RowHeight, rc.Height), oItem.TextColor, TextFormatFlags.VerticalCenter Or TextFormatFlags.EndEllipsis)
                 End If
             Next
             If BorderStyle <> BorderStyle.None Then ControlPaint.DrawBorder3D(e.Graphics, ClientRectangle, If(BorderStyle = BorderStyle.Fixed3D, Border3DStyle.Sunken, Border3DStyle.Flat))

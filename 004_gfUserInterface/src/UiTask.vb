@@ -167,7 +167,7 @@ Public Class ui
     ''' </summary>
     Public Shared Function GetLibraryDirectory() As String
         Dim sLibraryDir As String
-        sLibraryDir = ApplicationPath() & "\library"
+        sLibraryDir = IO.Path.Combine(ApplicationPath(), "library")
         If Not IO.Directory.Exists(sLibraryDir) Then IO.Directory.CreateDirectory(sLibraryDir)
         GetLibraryDirectory = sLibraryDir
     End Function
@@ -312,7 +312,7 @@ Public Class ui
         For Each oProcess In p
             ' Like with no wildcards compares the whole name. ProcessName has no ".exe", and it is
             ' lower-cased first. Processes of every session on the machine are seen.
-            If oProcess.ProcessName.ToLower Like ("goflowengine") Then
+            If oProcess.ProcessName.ToLower Like ("norrofenengine") OrElse IsEngineUnderMono(oProcess) Then
                 bIsEngineRunning = True
                 frm.Cursor = Cursors.Default
                 Return bIsEngineRunning
@@ -321,6 +321,19 @@ Public Class ui
         frm.Cursor = Cursors.Default
         Return bIsEngineRunning
 
+    End Function
+
+    ''' <summary>
+    ''' Under Mono the engine's process is mono itself; its command line names the engine's exe.
+    ''' </summary>
+    Private Shared Function IsEngineUnderMono(ByVal oProcess As Process) As Boolean
+        Try
+            Dim sCmdLine As String = "/proc/" & oProcess.Id & "/cmdline"
+            Return oProcess.ProcessName.StartsWith("mono") AndAlso IO.File.Exists(sCmdLine) _
+                AndAlso IO.File.ReadAllText(sCmdLine).ToLower.Contains("norrofenengine.exe")
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     ''' <summary>
@@ -334,7 +347,7 @@ Public Class ui
         Dim bStarted As Boolean = False
 
         Try
-            Dim sEngine As String = ApplicationPath() & "\NorrofenEngine.exe"
+            Dim sEngine As String = IO.Path.Combine(ApplicationPath(), "NorrofenEngine.exe")
             If IO.File.Exists(sEngine) Then
 
                 psi = New ProcessStartInfo()

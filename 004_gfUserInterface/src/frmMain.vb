@@ -663,11 +663,16 @@ Public Class frmMain
     '
     'Help Menu
     '
+    Private Sub mnuExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
+        ' Closing runs frmMain_Closing, which saves the settings and disconnects the servers.
+        Me.Close()
+    End Sub
+
     Private Sub mnuHelpToolbox_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHelpToolbox.Click
         Try
             ' The plug-in list is regenerated into the docs folder beside the executable on every
             ' call, so that folder must be writable.
-            Dim sPath As String = IO.Path.GetFullPath(IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath)) & "\docs\plugins.htm"
+            Dim sPath As String = IO.Path.Combine(IO.Path.GetFullPath(IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath)), "docs", "plugins.htm")
 
             moServerManager.PluginManager.WriteToHTML(sPath, False)
             System.Diagnostics.Process.Start(sPath)
@@ -678,7 +683,7 @@ Public Class frmMain
 
     Private Sub mnuHelpManual_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHelpManual.Click
         Try
-            Dim sPath As String = IO.Path.GetFullPath(IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath)) & "\docs\NORROFEN User Guide.pdf"
+            Dim sPath As String = IO.Path.Combine(IO.Path.GetFullPath(IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath)), "docs", "NORROFEN User Guide.pdf")
 
             If IO.File.Exists(sPath) Then
                 System.Diagnostics.Process.Start(sPath)

@@ -64,7 +64,7 @@ Friend Class uiServerConnectionManager
 
     Private ReadOnly Property ConfigFilename() As String
         Get
-            Return System.IO.Path.GetFullPath(System.IO.Path.GetDirectoryName(Application.ExecutablePath)) & "\" & msMachineName & "-config.xml"
+            Return System.IO.Path.Combine(System.IO.Path.GetFullPath(System.IO.Path.GetDirectoryName(Application.ExecutablePath)), msMachineName & "-config.xml")
         End Get
     End Property
 
@@ -534,6 +534,9 @@ Friend Class uiServerConnectionManager
         Dim oServerSinkProvider As New System.Runtime.Remoting.Channels.BinaryServerFormatterSinkProvider
 
         oServerSinkProvider.TypeFilterLevel = System.Runtime.Serialization.Formatters.TypeFilterLevel.Full
+        ' Mono's HTTP client allows two connections per host; calls and event subscriptions to one
+        ' engine need more at once, or the later ones wait until they time out.
+        System.Net.ServicePointManager.DefaultConnectionLimit = 100
 
         ' create a channel for this consumer
         Dim oProperties As New Hashtable
