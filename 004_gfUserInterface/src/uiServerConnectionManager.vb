@@ -304,6 +304,12 @@ Friend Class uiServerConnectionManager
 
     Private Sub moServer_gfServerStateChanged(ByVal sServer As String, ByVal eState As server_states)
         Try
+            ' Servers raise this on remoting and pool threads too; the window's handlers draw, so
+            ' they run on the window's thread.
+            If moMainForm IsNot Nothing AndAlso moMainForm.InvokeRequired Then
+                moMainForm.BeginInvoke(New Action(Of String, server_states)(AddressOf moServer_gfServerStateChanged), sServer, eState)
+                Return
+            End If
 
             RaiseEvent gfServerStateChanged(sServer, eState)
 
