@@ -337,7 +337,7 @@ End Class
 	  <Units("seconds")> <Description("How often to check processes")> Optional ByVal Run_Every As Integer = 10, _
 	  <Units("seconds")> <Description("If the application has closed, how long to wait before checking again")> Optional ByVal Check_Again_After As Integer = 5) As gfTrigger.eReturnCode
 
-		Start = gfTrigger.eReturnCode.eSuccess
+		Start = gfTrigger.eReturnCode.Started_OK
 		Try
 			msProcessName = ToCaseInsensitiveWildcard(Application_Name)
 			' Process.ProcessName carries no extension, so everything from the last dot is
@@ -394,7 +394,7 @@ End Class
 	  <Units("seconds")> <Description("How often to check processes")> Optional ByVal Run_Every As Integer = 10, _
 	  <Units("seconds")> <Description("If the application has stopped, how long to wait before checking again")> Optional ByVal Check_Again_After As Integer = 5) As gfTrigger.eReturnCode
 
-		Start = gfTrigger.eReturnCode.eSuccess
+		Start = gfTrigger.eReturnCode.Started_OK
 		Try
 			msProcessName = ToCaseInsensitiveWildcard(Application_Name)
 			If msProcessName.LastIndexOf(".") > -1 Then msProcessName = msProcessName.Substring(0, msProcessName.LastIndexOf("."))
@@ -417,7 +417,7 @@ End Class
 				' on_stopped is raised once for each matching process that is not responding.
 				' An eStop result leaves the loop before the back-off time is set.
 				If oProcess.ProcessName.ToLower Like msProcessName AndAlso Not oProcess.Responding Then
-					If Raise_Event(on_stopped, Nothing) = gfAction.eReturnCode.eStop Then Exit For
+					If Raise_Event(on_stopped, Nothing) = gfAction.eReturnCode.Return_StopProcessingAll Then Exit For
 					msDontCheckUntil = Now().AddSeconds(miCheckAgainAfter)
 				End If
 			Next
@@ -442,7 +442,7 @@ End Class
 	  <Units("seconds")> <Description("How often to check processes")> Optional ByVal Run_Every As Integer = 10,
 	  <Units("seconds")> <Description("When the process has stopped, how long to wait before checking again")> Optional ByVal Check_Again_After As Integer = 5) As gfTrigger.eReturnCode
 
-		Start = gfTrigger.eReturnCode.eSuccess
+		Start = gfTrigger.eReturnCode.Started_OK
 		Try
 			msProcessName = ToCaseInsensitiveWildcard(Application_Name)
 			If msProcessName.LastIndexOf(".") > -1 Then msProcessName = msProcessName.Substring(0, msProcessName.LastIndexOf("."))
@@ -466,7 +466,7 @@ End Class
 					' The back-off is set before raising the event, so it still applies when
 					' the handler answers eStop.
 					msDontCheckUntil = Now().AddSeconds(miCheckAgainAfter)
-					If Raise_Event(on_started, Nothing) = gfAction.eReturnCode.eStop Then Exit For
+					If Raise_Event(on_started, Nothing) = gfAction.eReturnCode.Return_StopProcessingAll Then Exit For
 				End If
 			Next
 		End If
@@ -489,7 +489,7 @@ End Class
 	  <Units("seconds")> <Description("The maximum time the application can run for.")> ByVal Maximum_Run_Time As Integer, _
 	  <Units("seconds")> <Description("How often to check processes")> Optional ByVal Run_Every As Integer = 10) As gfTrigger.eReturnCode
 
-		Start = gfTrigger.eReturnCode.eSuccess
+		Start = gfTrigger.eReturnCode.Started_OK
 		Try
 			msProcessName = ToCaseInsensitiveWildcard(Application_Name)
 			If msProcessName.LastIndexOf(".") > -1 Then msProcessName = msProcessName.Substring(0, msProcessName.LastIndexOf("."))
@@ -513,7 +513,7 @@ End Class
 				' DateDiff counts whole seconds, so the event fires only once the run time
 				' strictly exceeds Maximum_Run_Time.
 				If DateDiff(DateInterval.Second, oProcess.StartTime, Now) > miMaximum_Run_Time Then
-					If Raise_Event(on_timed_out, Nothing) = gfAction.eReturnCode.eStop Then Exit For
+					If Raise_Event(on_timed_out, Nothing) = gfAction.eReturnCode.Return_StopProcessingAll Then Exit For
 				End If
 			End If
 		Next
@@ -534,7 +534,7 @@ End Class
 						 <Description("OR: The Process Id of the application.")> Optional ByVal Process_Id As Integer = 0,
 						 <Units("seconds")> <Description("How long to wait for the application to close.")> Optional ByVal Wait_For As Integer = 10) As eReturnCode
 
-		Execute = gfAction.eReturnCode.eError
+		Execute = gfAction.eReturnCode.Return_StopProcessingThis
 		Try
 			Raise_Message(String.Format("{0} PROCESS {1}{2} WAIT FOR {3}secs", ClassName, Application_Name, Process_Id, Wait_For), egfMessageCodes.Information)
 			Dim aoProcess() As Process
@@ -566,7 +566,7 @@ End Class
 
 				End If
 			Next
-			Execute = gfAction.eReturnCode.eSuccess
+			Execute = gfAction.eReturnCode.Return_KeepProcessing
 
 		Catch ex As System.Exception
 			Raise_Error(gfInterface.FormatError(ex))
@@ -584,7 +584,7 @@ End Class
 							<Description("True if the action should wait for the application to finish")> Optional ByVal Wait_For_Finish As Boolean = False, _
 							<Description("How long to wait for the application to finish")> <gfCore.Units("seconds")> Optional ByVal Wait_For_TimeOut As Integer = 10) As eReturnCode
 
-		Execute = gfAction.eReturnCode.eError
+		Execute = gfAction.eReturnCode.Return_StopProcessingThis
 		Try
 			Raise_Message(String.Format("{0} PROCESS {1} {2} IN {3}", ClassName, Application, Arguments, Working_Directory), egfMessageCodes.Information)
 			Dim po As New ProcessStartInfo
@@ -608,7 +608,7 @@ End Class
 			Else
 				Raise_SetValue(new_process_id, op.Id, False, False)
 			End If
-			Execute = gfAction.eReturnCode.eSuccess
+			Execute = gfAction.eReturnCode.Return_KeepProcessing
 		Catch ex As System.Exception
 			Raise_Error(gfInterface.FormatError(ex))
 		End Try

@@ -10,7 +10,7 @@ Public Class PlugIn_Clipboard
         Inherits gfAction
 
         Public Function Execute(<System.ComponentModel.Description("Name of Value to set.")> ByVal Value_Type As gfInterface.gfValue) As [read_from_clipboard].eReturnCode
-            Dim mReturn As eReturnCode = eReturnCode.Unknown
+            Dim mReturn As eReturnCode = eReturnCode.Return_StopProcessingThis
             Dim sContents As String
             Dim oDataObject As System.Windows.Forms.IDataObject
 
@@ -28,7 +28,7 @@ Public Class PlugIn_Clipboard
                 End If
                 Raise_SetValue(New gfValueClass(Value_Type.Name), sContents, False, False)
 
-                mReturn = eReturnCode.OK
+                mReturn = eReturnCode.Return_KeepProcessing
             Catch ex As Exception
 
                 Raise_Error(FormatError(ex))
@@ -44,7 +44,7 @@ Public Class PlugIn_Clipboard
         Inherits gfAction
 
         Public Function Execute(<System.ComponentModel.Description("Text to be pasted to the clipboard")> ByVal Value As String) As [paste_to_clipboard].eReturnCode
-            Dim mReturn As eReturnCode = eReturnCode.Unknown
+            Dim mReturn As eReturnCode = eReturnCode.Return_StopProcessingThis
 
             Try
 
@@ -52,7 +52,7 @@ Public Class PlugIn_Clipboard
                 ' True keeps the copied text on the clipboard after this process exits.
                 System.Windows.Forms.Clipboard.SetDataObject(Value, True)
 
-                mReturn = eReturnCode.OK
+                mReturn = eReturnCode.Return_KeepProcessing
             Catch ex As Exception
 
                 Raise_Error(FormatError(ex))

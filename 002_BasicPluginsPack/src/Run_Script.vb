@@ -76,13 +76,13 @@ Public Class run_script
     Public Class calculate :Inherits gfCore.gfAction
         Public Function Execute(<Description("The calculation - can include mathematical functions")> ByVal Expression As String, _
         <Description("Value used to store the result")> ByVal Value_Name As gfValue) As eReturnCode
-            Execute = eReturnCode.generalFailure
+            Execute = eReturnCode.Return_StopProcessingThis
             Try
                 Raise_Message(String.Format("{0} EXPRESSION={1} VALUE={2}", ClassName, Expression, Value_Name), egfMessageCodes.Information)
                 Dim tmp As Object
                 tmp = run_script.Eval(Expression)
                 Raise_SetValue(New gfValueClass(Value_Name.Name), tmp, False, False)
-                Execute = eReturnCode.generalSuccess
+                Execute = eReturnCode.Return_KeepProcessing
             Catch ex As Exception
                 Raise_Error(gfInterface.Utils.FormatError(ex))
             End Try

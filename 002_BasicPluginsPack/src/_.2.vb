@@ -20,7 +20,7 @@ convert_text_to_xml_with_simple_template : Inherits gfAction
     Public Function Execute(<Description("The text to be processed")> ByVal Text As String, _
     <Description("The template to use.  A regular expression, with named fields.")> ByVal Match_Template As String) As eReturnCode
 
-        Execute = eReturnCode.generalFailure
+        Execute = eReturnCode.Return_StopProcessingThis
         Try
             Dim i As Integer
             Raise_Message(String.Format("{0} TEXT '{1}' TEMPLATE '{2}'", ClassName, PrettySubstring(Text, 50), PrettySubstring(Match_Template, 50)), egfMessageCodes.Information)
@@ -30,7 +30,7 @@ convert_text_to_xml_with_simple_template : Inherits gfAction
                 Execute = Raise_Event(matches_found, Nothing)
                 Exit Function
             End If
-            Execute = eReturnCode.generalSuccess
+            Execute = eReturnCode.Return_KeepProcessing
         Catch ex As Exception
             Raise_Error(FormatError(ex))
         End Try

@@ -17,7 +17,7 @@ extract_text_with_simple_template : Inherits gfAction
     Public Function Execute(<Description("The text to be processed")> ByVal Text As String, _
     <Description("The template to use.  A regular expression, with named fields.")> ByVal Match_Template As String) As eReturnCode
 
-        Execute = eReturnCode.generalFailure
+        Execute = eReturnCode.Return_StopProcessingThis
         Try
             Dim i As Integer
             Dim ret As eReturnCode
@@ -28,7 +28,7 @@ extract_text_with_simple_template : Inherits gfAction
                     SetValuesFromXML(node)
                     ret = Raise_Event(matches_found, Nothing)
                     ClearValuesFromXML(node)
-                    If ret = eReturnCode.generalSuccess Then Exit For
+                    If ret = eReturnCode.Return_StopProcessingAll Then Exit For
                 Next
             Else
                 ret = Raise_Event(no_matches, Nothing)

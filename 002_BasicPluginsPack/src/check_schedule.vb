@@ -11,10 +11,10 @@ Imports System.ComponentModel
     <Description("Raised if current time is allowed by the schedule")> Public on_time_not_ok As New gfEventClass("on_time_not_ok")
 
     Public Function Execute(<Handler("client-WHEN"), Description("Schedule NYI")> ByVal Schedule As String) As eReturnCode
-        Execute = eReturnCode.generalFailure
+        Execute = eReturnCode.Return_StopProcessingThis
         Try
             Raise_Message(String.Format("{0} FROM {1} TO {2}", ClassName, Schedule), egfMessageCodes.Information)
-            Execute = eReturnCode.generalSuccess
+            Execute = eReturnCode.Return_KeepProcessing
         Catch ex As Exception
             Raise_Error(gfInterface.Utils.FormatError(ex))
         End Try

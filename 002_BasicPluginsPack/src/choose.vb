@@ -19,7 +19,7 @@ Public Class choose
             Raise_Message(String.Format("{0} VALUE={1}", ClassName, Value), egfMessageCodes.Information)
             Raise_Event(on_choice, Value)
 
-            Return eReturnCode.OK
+            Return eReturnCode.Return_KeepProcessing
 
         Catch ex As Exception
             Raise_Error(Utils.FormatError(ex))

@@ -15,7 +15,7 @@ Public Class copy_file
                       <System.ComponentModel.Description("If the file already exists, just overwrite it.")> Optional ByVal Overwrite As Boolean = False
                       ) As copy_file.eReturnCode
 
-        Dim mReturn As eReturnCode = eReturnCode.Unknown
+        Dim mReturn As eReturnCode = eReturnCode.Return_StopProcessingThis
 
         Try
 
@@ -39,7 +39,7 @@ Public Class copy_file
 
             System.IO.File.Copy(From_File, To_File)
 
-            mReturn = eReturnCode.OK
+            mReturn = eReturnCode.Return_KeepProcessing
 
         Catch ex As Exception
             Raise_Error(FormatError(ex))

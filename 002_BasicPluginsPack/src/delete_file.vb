@@ -10,7 +10,7 @@ Public Class delete_file
                             <System.ComponentModel.Description("If true, if the file cannot be deleted no errors are raised.")> ByVal Skip_Errors As Boolean
                             ) As delete_file.eReturnCode
 
-        Dim mReturn As eReturnCode = eReturnCode.Unknown
+        Dim mReturn As eReturnCode = eReturnCode.Return_StopProcessingThis
         Dim mas() As String
         Dim msFile As String
 
@@ -34,7 +34,7 @@ Public Class delete_file
 
 
             ' OK even when some deletes failed.
-            mReturn = eReturnCode.OK
+            mReturn = eReturnCode.Return_KeepProcessing
 
         Catch ex As Exception
             Raise_Error(FormatError(ex))

@@ -23,7 +23,7 @@ Public Class dummy_action
                   ) As gfAction.eReturnCode
         Try
             Raise_Message(String.Format("{0} VALUE={1}", ClassName, Value), egfMessageCodes.Information_Low)
-            Return eReturnCode.Success
+            Return eReturnCode.Return_KeepProcessing
         Catch ex As Exception
             ' A failure while logging is passed to Raise_Error instead of being thrown to the
             ' caller.

@@ -191,7 +191,7 @@ Public Class file_arrives
 
       ' The result is OK even when the root is missing or setup throws. Failures are reported only
       ' through Raise_Message.
-      Start = eReturnCode.OK
+      Start = eReturnCode.Started_OK
 
       Try
          msRoot_Directory = Root_Directory
@@ -274,11 +274,11 @@ Public Class file_arrives
                      eAction_Status = Me.Raise_Event(for_each, Nothing)
                   Catch ex As Exception
                      Me.Raise_Message(String.Format("{0}: Could not process {1} this will be skipped:{2}", Me.ClassName, tFile.FullFilename, gfInterface.Utils.FormatError(ex)), egfMessageCodes.Err)
-                     eAction_Status = gfAction.eReturnCode.InternalError
+                     eAction_Status = gfAction.eReturnCode.Return_StopProcessingThis
                   End Try
 
                   Select Case eAction_Status
-                     Case gfAction.eReturnCode.InternalError, gfAction.eReturnCode.Terminate
+                     Case gfAction.eReturnCode.Return_StopProcessingThis, gfAction.eReturnCode.Return_StopProcessingAll
                         Me.Raise_Event(processing_failed, Nothing)
                   End Select
                   malFileList.Remove(tFile)
@@ -286,7 +286,7 @@ Public Class file_arrives
                   ClearFileParams(msRoot_Directory, tFile, moLevel_Names)
                   ' On Terminate the pass ends at once. The remaining files stay queued and no
                   ' "Processed" message is raised.
-                  If eAction_Status = gfAction.eReturnCode.Terminate Then Exit Sub
+                  If eAction_Status = gfAction.eReturnCode.Return_StopProcessingAll Then Exit Sub
                Else
                   Me.Raise_Message(String.Format("{0}: Couldn't set file parameters", Me.ClassName), egfMessageCodes.Err)
                End If

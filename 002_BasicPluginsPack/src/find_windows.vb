@@ -23,7 +23,7 @@
       ) As eReturnCode
         Dim eResult As eReturnCode
         ' The result stays NotOK if anything below throws.
-        Execute = eReturnCode.NotOK
+        Execute = eReturnCode.Return_StopProcessingThis
         Try
             Raise_Message(String.Format("{0} {1}", ClassName, Window_Caption), gfInterface.egfMessageCodes.Information_Low)
 
@@ -46,9 +46,9 @@
                     ' Kill aborts at once. NotOK stops the loop but is still returned. Any other
                     ' result continues, and the last handler's result is returned.
                     Select Case eResult
-                        Case eReturnCode.Kill
-                            Return eReturnCode.Kill
-                        Case eReturnCode.NotOK
+                        Case eReturnCode.Return_StopProcessingAll
+                            Return eReturnCode.Return_StopProcessingAll
+                        Case eReturnCode.Return_StopProcessingThis
                             Exit For
                     End Select
                 Next

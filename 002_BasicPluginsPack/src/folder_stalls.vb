@@ -19,7 +19,7 @@ Imports gfInterface.Utils
     Public Function Start(<System.ComponentModel.Description("The directories to watch (separated by ;)")> ByVal Root_Directory As String, <System.ComponentModel.Description("File extensions (separated by ;)")> ByVal Extensions As String, <Units("seconds"), HandlerAttribute("client-WHEN"), System.ComponentModel.Description("How often to watch the folder")> ByVal Run_When As String) As folder_stalls.eReturnCode
 
 
-        Dim mReturn As eReturnCode = eReturnCode.OK
+        Dim mReturn As eReturnCode = eReturnCode.Started_OK
 
         Raise_Message(System.String.Format("{0}: {1}\{2}", ClassName, Root_Directory, Extensions), gfInterface.egfMessageCodes.Information_Low)
 

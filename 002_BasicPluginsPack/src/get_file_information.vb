@@ -24,7 +24,7 @@ Public Class get_file_information
 
     Public Function Execute(<System.ComponentModel.Description("Filename")> ByVal File As String) As get_file_information.eReturnCode
 
-        Dim mReturn As eReturnCode = eReturnCode.Unknown
+        Dim mReturn As eReturnCode = eReturnCode.Return_StopProcessingThis
 
         Dim moVersionInfo As System.Diagnostics.FileVersionInfo
 
@@ -50,7 +50,7 @@ Public Class get_file_information
             Raise_SetValue(product_version, moVersionInfo.ProductVersion, False, True)
             Raise_SetValue(special_build, moVersionInfo.SpecialBuild, False, True)
 
-            mReturn = eReturnCode.OK
+            mReturn = eReturnCode.Return_KeepProcessing
 
         Catch ex As Exception
             Raise_Error(FormatError(ex))

@@ -19,7 +19,7 @@ Public Class move_file
                       <System.ComponentModel.Description("If a file already exists, just overwrite it.")> Optional ByVal Overwrite As Boolean = True
                       ) As move_file.eReturnCode
 
-        Dim mReturn As eReturnCode = eReturnCode.Unknown
+        Dim mReturn As eReturnCode = eReturnCode.Return_StopProcessingThis
 
         Dim masSourceFile() As String
         Dim masDestinationFile() As String
@@ -102,7 +102,7 @@ Public Class move_file
 
                     System.IO.File.Move(msSourceFile, msDestinationFile)
 
-                    mReturn = eReturnCode.OK
+                    mReturn = eReturnCode.Return_KeepProcessing
 
                 Catch ex As Exception
                     Raise_Error(FormatError(ex))

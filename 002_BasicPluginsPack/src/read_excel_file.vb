@@ -29,7 +29,7 @@ Imports gfInterface.Utils
             <System.ComponentModel.Description("Sheet to import data from")> Optional ByVal Sheet_Name As String = SHEET_NAME
             ) As read_excel_file.eReturnCode
 
-        Dim mReturn As eReturnCode = eReturnCode.Unknown
+        Dim mReturn As eReturnCode = eReturnCode.Return_StopProcessingThis
 
         Try
 

@@ -9,7 +9,7 @@ Public Class reboot
             ' process's token, so this has to run first.
             AdjustToken()
             NativeWIN32.ExitWindowsEx(7, &HFFFF)
-            Execute = eReturnCode.OK
+            Execute = eReturnCode.Return_KeepProcessing
         Catch ex As System.Exception
             Raise_Error(gfInterface.Utils.FormatError(ex))
         End Try

@@ -15,7 +15,7 @@ Public Class set_value
 
             Raise_SetValue(New gfValueClass(Value_Name), Value)
 
-            Return eReturnCode.OK
+            Return eReturnCode.Return_KeepProcessing
 
         Catch ex As Exception
             Raise_Error(Utils.FormatError(ex))

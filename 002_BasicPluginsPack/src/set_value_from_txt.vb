@@ -54,7 +54,7 @@ Public Class set_value_from_txt
             Next
 
 
-            Return eReturnCode.OK
+            Return eReturnCode.Return_KeepProcessing
 
         Catch ex As Exception
             Raise_Message(String.Format("{0} {1}", ClassName, Utils.FormatError(ex)), egfMessageCodes.ERR)

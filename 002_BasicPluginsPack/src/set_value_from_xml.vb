@@ -21,7 +21,7 @@ Public Class set_value_from_xml
             Dim oNode As XmlNode = oDoc.SelectSingleNode(XPath)
             Raise_SetValue(New gfValueClass(Value_Name), oNode.InnerText)
 
-            Return gfAction.eReturnCode.OK
+            Return gfAction.eReturnCode.Return_KeepProcessing
 
         Catch ex As XmlException
             ' Both handlers log at ERR level and return the default code, without raising an

@@ -20,7 +20,7 @@ Public Class test
             End If
 
 
-            Return eReturnCode.OK
+            Return eReturnCode.Return_KeepProcessing
 
         Catch ex As Exception
             Raise_Error(Utils.FormatError(ex))

@@ -16,7 +16,7 @@ Imports System.ComponentModel
     Private mlThreshold As Long
     Public Function Start(<Units("seconds"), Description("How often to check uptime")> Optional ByVal Run_Every As Integer = 10, <Description("Uptime threshold"), Units("hours")> Optional ByVal Uptime_Threshold As Integer = 10) As eReturnCode
         'Nb. This function starts the timer
-        Start = eReturnCode.generalSuccess
+        Start = eReturnCode.Started_OK
         Try
             Me.RunWhen = "EVERY " & Run_Every & "s"
             mlThreshold = Uptime_Threshold

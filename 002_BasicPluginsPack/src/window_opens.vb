@@ -28,7 +28,7 @@
      ) As eReturnCode
 
 
-        Start = eReturnCode.OK
+        Start = eReturnCode.Started_OK
         Try
             ' The finder is built once and reused on every tick. Find starts a fresh result list
             ' on each call, so matches never pile up between ticks.
@@ -63,7 +63,7 @@
                     Raise_SetValue(found_parent_window_text, oWindow.msParentWindowText, False, False)
                     ' Kill from a handler skips the remaining windows for this tick. Any other
                     ' result goes on to the next window.
-                    If Raise_Event(for_each_window, Nothing) = gfCore.gfAction.eReturnCode.Kill Then
+                    If Raise_Event(for_each_window, Nothing) = gfCore.gfAction.eReturnCode.Return_StopProcessingAll Then
                         Exit For
                     End If
                 Next

@@ -250,7 +250,7 @@ Public Class SettingsHander
         End If
     End Sub
 
-    Public Function WriteComboOption(ByVal sCode As String, ByVal sValue As String, ByVal sCurrValue As String) As Boolean
+    Public Function WriteComboOption(ByVal sCode As String, ByVal sValue As String, Optional ByVal sCurrValue As String = Nothing) As Boolean
         Dim bSelected As Boolean = sCurrValue = sCode
 
         msbOutput.Append("<option value='" & HtmlText(sCode) & "'" & IIf(bSelected, " SELECTED ", "") & ">" & HtmlText(sValue) & "</option>" & vbCrLf)
