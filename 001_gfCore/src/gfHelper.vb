@@ -50,7 +50,7 @@ Public Class gfHelper
                 If InStr(btype.ToString, "[]") <= 0 Then
                     If oParams.ContainsKey(param.Name) Then
 
-                        btype = Type.GetType(param.ParameterType.FullName)
+                        btype = param.ParameterType
                         bvalue = checkValue(oParams.Item(param.Name), htValues)
 
                         Try
@@ -59,6 +59,9 @@ Public Class gfHelper
                             ' keeping the type of a whole-token variable.
                             If btype.Name = "Object" Then
                                 oArgs(i) = bvalue
+                            ElseIf btype Is GetType(gfInterface.gfValue) Then
+                                ' A value-name setting such as "result" names the value to set.
+                                oArgs(i) = New gfInterface.gfValue With {.Name = CStr(bvalue)}
                             Else
                                 ' For example, the setting "3" becomes Int32 3 when the parameter
                                 ' is Integer.
@@ -80,12 +83,12 @@ Public Class gfHelper
                             Throw New Exception(String.Format("{0} missing, but has no default.", param.Name))
                         End If
 
-                        btype = Type.GetType(param.ParameterType.FullName)
+                        btype = param.ParameterType
                         ' Defaults go through the same {name} substitution as supplied settings.
                         bvalue = checkValue(param.DefaultValue, htValues)
 
                         Try
-                            If btype.Name = "Object" Then
+                            If btype.Name = "Object" OrElse bvalue Is Nothing Then
                                 oArgs(i) = bvalue
                             Else
                                 oArgs(i) = Convert.ChangeType(bvalue, btype)
@@ -111,9 +114,10 @@ Public Class gfHelper
     End Function
 
     ''' <summary>
-    ''' Replaces {name} tokens with entries from htValues, looked up by the lower-cased name. A
+    ''' Replaces {name} tokens with entries from htValues, whose names match ignoring case. A
     ''' value that is exactly one token becomes the stored object and keeps its type. Otherwise the
     ''' tokens are replaced as text. With count=5, "{Count}" gives 5 and "n={count}" gives "n=5".
+    ''' Braces that name no value, such as the regex quantifier \d{3}, are left as they are.
     ''' </summary>
     Private Shared Function checkValue(ByVal tocheck As Object, ByVal htValues As Hashtable) As Object
 
@@ -122,13 +126,15 @@ Public Class gfHelper
         Dim varname As String = ""
 
         ' With no value table the input is returned unchanged.
-        If Not htValues Is Nothing Then
+        If Not htValues Is Nothing AndAlso TypeOf tocheck Is String Then
             For Each m In vars.Matches(tocheck)
-                varname = m.ToString.Substring(1, Len(m.ToString) - 2)
-                If m.ToString = tocheck Then
-                    tocheck = htValues.Item(LCase(varname))
+                varname = findValueName(htValues, m.ToString.Substring(1, Len(m.ToString) - 2))
+                If varname Is Nothing Then
+                    ' No value has that name: the braces stay.
+                ElseIf m.ToString = tocheck Then
+                    tocheck = htValues.Item(varname)
                 Else
-                    tocheck = Replace(tocheck, m.ToString, htValues.Item(LCase(varname)))
+                    tocheck = Replace(tocheck, m.ToString, htValues.Item(varname))
                 End If
             Next
         End If
@@ -138,6 +144,17 @@ Public Class gfHelper
 
         checkValue = tocheck
 
+    End Function
+
+    ''' <summary>
+    ''' The key of htValues equal to sName ignoring case (Raise_SetValue keeps names as written),
+    ''' or Nothing.
+    ''' </summary>
+    Private Shared Function findValueName(ByVal htValues As Hashtable, ByVal sName As String) As String
+        For Each sKey As String In htValues.Keys
+            If String.Compare(sKey, sName, True) = 0 Then Return sKey
+        Next
+        Return Nothing
     End Function
 
     ''' <summary>

@@ -37,10 +37,13 @@ Public Class TextAnalysis_functions
                     For i = 0 To s.Length - 1
                         If s(i) = "0" Then
                             sTag = "all"
+                        ElseIf IsNumeric(s(i)) Then
+                            ' An unnamed group is no field, and "1" is no XML name.
+                            Continue For
                         Else
                             sTag = s(i)
                         End If
-                        sValue = oMatch.Groups(i).Value
+                        sValue = oMatch.Groups(s(i)).Value
                         .WriteStartElement(sTag)
                         .WriteString(sValue)
                         .WriteEndElement()

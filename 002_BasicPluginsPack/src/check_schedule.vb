@@ -13,7 +13,7 @@ Imports System.ComponentModel
     Public Function Execute(<Handler("client-WHEN"), Description("Schedule NYI")> ByVal Schedule As String) As eReturnCode
         Execute = eReturnCode.Return_StopProcessingThis
         Try
-            Raise_Message(String.Format("{0} FROM {1} TO {2}", ClassName, Schedule), egfMessageCodes.Information)
+            Raise_Message(String.Format("{0} SCHEDULE {1}", ClassName, Schedule), egfMessageCodes.Information)
             Execute = eReturnCode.Return_KeepProcessing
         Catch ex As Exception
             Raise_Error(gfInterface.Utils.FormatError(ex))

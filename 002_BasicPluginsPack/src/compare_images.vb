@@ -34,12 +34,12 @@ Public Class compare_images
 
             ' With no dot, Compare_With is taken as a folder, e.g. "C:\imgs" becomes
             ' "C:\imgs\*.*". A dot anywhere, even in a folder name, makes it a file pattern.
-            If Compare_With.IndexOf(".") = -1 Then Compare_With += "\*.*"
+            If Compare_With.IndexOf(".") = -1 Then Compare_With = IO.Path.Combine(Compare_With, "*.*")
             Dim sFile As String
             Dim sFilenames() As String = IO.Directory.GetFiles(IO.Path.GetDirectoryName(Compare_With), IO.Path.GetFileName(Compare_With))
             For Each sFile In sFilenames
                 Dim abyCurrentComparisonImage As Byte() = LoadImageToByteArray(sFile)
-                If CompareByteArrays(abyCurrentComparisonImage, abyImageToTest) Then
+                If abyCurrentComparisonImage IsNot Nothing AndAlso CompareByteArrays(abyCurrentComparisonImage, abyImageToTest) Then
                     bMatched = True
                     Exit For
                 End If

@@ -41,7 +41,7 @@ Public Class file_arrives
 
       Public ReadOnly Property FullFilename() As String
          Get
-            Return msPath & "\" & msFilename
+            Return IO.Path.Combine(msPath, msFilename)
          End Get
       End Property
 
@@ -251,14 +251,14 @@ Public Class file_arrives
             ' for.
             If Not testIncludeFile(tFile) Then
                Me.Raise_Event(excluded_file, Nothing)
-               malFileList.Remove(tFile)
+               malFileList.RemoveAt(iIndex)
             ElseIf Not testValidateFile(tFile) Then
                Me.Raise_Event(invalid_file, Nothing)
-               malFileList.Remove(tFile)
+               malFileList.RemoveAt(iIndex)
             ElseIf Not testFileReady(tFile) Then
                If testReadyTimeoutExpired(mlReadyTimeOut, tFile) Then
                   Me.Raise_Event(ready_timed_out, Nothing)
-                  malFileList.Remove(tFile)
+                  malFileList.RemoveAt(iIndex)
                Else
                   ' tFileRec is a Structure, so tFile is a copy; writing it back keeps the
                   ' FirstProcessedDate that testReadyTimeoutExpired set, so the timeout keeps
@@ -281,7 +281,7 @@ Public Class file_arrives
                      Case gfAction.eReturnCode.Return_StopProcessingThis, gfAction.eReturnCode.Return_StopProcessingAll
                         Me.Raise_Event(processing_failed, Nothing)
                   End Select
-                  malFileList.Remove(tFile)
+                  malFileList.RemoveAt(iIndex)
                   lCount += 1
                   ClearFileParams(msRoot_Directory, tFile, moLevel_Names)
                   ' On Terminate the pass ends at once. The remaining files stay queued and no
@@ -361,7 +361,7 @@ ByVal e As System.IO.FileSystemEventArgs)
          If Microsoft.VisualBasic.Strings.Right(dirType, 1) = "\" Then
             dirType = Mid(dirType, 1, Len(dirType) - 1)
          End If
-         Me.Raise_SetValue(filepath, dirType & "\" & uFile.Filename, False, True)
+         Me.Raise_SetValue(filepath, IO.Path.Combine(dirType, uFile.Filename), False, True)
          Me.Raise_SetValue(filename, uFile.Filename, False, True)
          iPos = uFile.Filename.LastIndexOf(".")
          If iPos > -1 Then
@@ -489,7 +489,7 @@ ByVal e As System.IO.FileSystemEventArgs)
       testValidateFile = isFileSizeNonZero(uFile) AndAlso isFilenameValid(uFile) AndAlso isDateInRange(uFile, mdDated_After, mdDated_Before) AndAlso isFileNotIn(uFile, msNot_In)
    End Function
 
-   Private Function testFileReady(ByVal uFile As tFileRec) As Boolean
+   Private Function testFileReady(ByRef uFile As tFileRec) As Boolean
       ' This is true only when the file is stable, not modified and openable. The checks
       ' short-circuit, so the exclusive open is tried last.
       testFileReady = If(Not CBool(isStable(uFile, mlStable_For)) OrElse _
@@ -538,7 +538,7 @@ ByVal e As System.IO.FileSystemEventArgs)
    End Function
 
    Private Function isFileSizeNonZero(ByVal uFile As tFileRec) As Boolean
-      Dim oFile As New System.IO.FileInfo(uFile.Path & "\" & uFile.Filename)
+      Dim oFile As New System.IO.FileInfo(uFile.FullFilename)
       ' The size is reread from disk, because the size held in the record may be stale.
       isFileSizeNonZero = oFile.Length > 0
       oFile = Nothing
@@ -561,7 +561,7 @@ ByVal e As System.IO.FileSystemEventArgs)
       Next lLoopVar
 
       If s <> uFile.Filename Then
-         System.IO.File.Move(uFile.Path & "\" & uFile.Filename, uFile.Path & "\" & s)
+         System.IO.File.Move(uFile.FullFilename, IO.Path.Combine(uFile.Path, s))
          uFile.updateFilename(s)
       End If
 
@@ -580,7 +580,7 @@ ByVal e As System.IO.FileSystemEventArgs)
    End Function
 
    Private Function isStable(ByRef uFile As tFileRec, ByVal lStable_For As Long) As Object
-      Dim oFile As New System.IO.FileInfo(uFile.Path & "\" & uFile.Filename)
+      Dim oFile As New System.IO.FileInfo(uFile.FullFilename)
 
       If oFile.Length <> uFile.Size Then uFile.updateSize(oFile.Length)
       If oFile.LastWriteTime <> uFile.LastModifiedDate Then uFile.updateModifiedDate(oFile.LastWriteTime)
@@ -645,7 +645,7 @@ ByVal e As System.IO.FileSystemEventArgs)
 
    ''' <summary>
    ''' Files are added to atFilesToProcess recursively. Subdirectory paths are passed with a
-   ''' trailing backslash.
+   ''' trailing separator.
    ''' </summary>
    Private Function GetFiles2Process(ByVal sRootDir As String, ByVal lLevel As Long, ByVal lDirLevelFrom As Long, ByVal lDirLevelTo As Long, ByVal atFilesToProcess As ArrayList) As Boolean
 
@@ -669,7 +669,7 @@ ByVal e As System.IO.FileSystemEventArgs)
 
       aoDirectories = oDirectory2Scan.GetDirectories()
       For Each oDirectory In aoDirectories
-         If Not GetFiles2Process(oDirectory.FullName & "\", lLevel + 1, lDirLevelFrom, lDirLevelTo, atFilesToProcess) Then Exit Function
+         If Not GetFiles2Process(oDirectory.FullName & IO.Path.DirectorySeparatorChar, lLevel + 1, lDirLevelFrom, lDirLevelTo, atFilesToProcess) Then Exit Function
       Next
 
       oDirectory = Nothing

@@ -73,7 +73,7 @@ Imports gfInterface.Utils
                         mayLastDirectory = New ArrayList
                     Else
                         ' Matches the trimmed directory text exactly.
-                        mxmlDirectory = moDirectory_List.SelectSingleNode("directory_snapshot/dir[@name='" & msDir & "']")
+                        mxmlDirectory = moDirectory_List.SelectSingleNode("dir[@name='" & msDir & "']")
                         mayLastDirectory = convertXMLtoStringArray(mxmlDirectory)
                     End If
 
@@ -106,6 +106,7 @@ Imports gfInterface.Utils
             ' Set only when at least one directory warned; all warnings share one string.
             If mayWatchedDirectories.Count > 0 Then
                 Raise_SetValue(stalled_directories, ConvertStringArrayToString(mayWatchedDirectories.ToArray), False, False)
+                Raise_Event(directory_stalled, Nothing)
             End If
 
             ' Replaced whole, so a directory dropped from the list loses its count.

@@ -58,6 +58,7 @@ Public Class move_file
                     Next
                 Else
                     Raise_Error("Cannot move one file into multiple directories")
+                    Exit Function
                 End If
             End If
 

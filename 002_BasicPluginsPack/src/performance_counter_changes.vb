@@ -23,6 +23,7 @@ Public Class performance_counter_changes
     ''' checks until Now passes it.
     ''' </summary>
     Private mdResumeChecksAt As Date
+    Private moCounter As PerformanceCounter
 
     <Description("Raised when performace counter meets the test.")> Public counter_fires As New gfEventClass("counter_fires")
 
@@ -52,10 +53,9 @@ Public Class performance_counter_changes
         ' delay rather than once per tick.
         If mdResumeChecksAt = #12:00:00 AM# OrElse Now > mdResumeChecksAt Then
 
-            ' A counter is created and disposed on each tick, so no counter object is kept between
-            ' checks.
-            Dim pc As New PerformanceCounter(msCategory, msCounter, msInstance)
-            Dim nValue As Single = pc.NextValue
+            ' The counter is kept between ticks: a rate counter's first NextValue is always 0.
+            If moCounter Is Nothing Then moCounter = New PerformanceCounter(msCategory, msCounter, msInstance)
+            Dim nValue As Single = moCounter.NextValue
 
             ' GTE and LTE are accepted here and offered on the settings page. Any other operator
             ' text leaves bConditionMet False, so the event never fires.
@@ -81,8 +81,6 @@ Public Class performance_counter_changes
                 ' Recheck_Delay text.
                 mdResumeChecksAt = gfInterface.Utils.CalcNextRunTime_Duration(Now, msRecheckDelay)
             End If
-            pc.Dispose()
-            pc = Nothing
         End If
     End Sub
 

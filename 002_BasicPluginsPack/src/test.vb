@@ -84,12 +84,12 @@ Public Class test
     End Function
 
     ''' <summary>
-    ''' Splits at the last backslash into folder and pattern, e.g. "C:\in\*.csv" gives "C:\in" and
-    ''' "*.csv". With no backslash Substring throws, and Execute reports an error.
+    ''' Splits at the last backslash or slash into folder and pattern, e.g. "C:\in\*.csv" gives "C:\in" and
+    ''' "*.csv". With neither, Substring throws, and Execute reports an error.
     ''' </summary>
     Private Function FileExistsWildcard(ByVal sSearchFor As String) As Boolean
-        Dim sPath As String = sSearchFor.Substring(0, sSearchFor.LastIndexOf("\"))
-        Dim sFilename As String = sSearchFor.Substring(sSearchFor.LastIndexOf("\") + 1)
+        Dim sPath As String = sSearchFor.Substring(0, sSearchFor.LastIndexOfAny("\/".ToCharArray))
+        Dim sFilename As String = sSearchFor.Substring(sSearchFor.LastIndexOfAny("\/".ToCharArray) + 1)
 
         Return System.IO.Directory.GetFiles(sPath, sFilename).Length > 0
 

@@ -20,7 +20,7 @@ Imports System.ComponentModel
         Try
             Me.RunWhen = "EVERY " & Run_Every & "s"
             mlThreshold = Uptime_Threshold
-            Raise_Message(String.Format("{0} {1}", ClassName), egfMessageCodes.Information)
+            Raise_Message(String.Format("{0} {1}", ClassName, Uptime_Threshold), egfMessageCodes.Information)
         Catch ex As Exception
             Raise_Message(gfInterface.Utils.FormatError(ex), egfMessageCodes.Err)
         End Try
@@ -28,7 +28,7 @@ Imports System.ComponentModel
     End Function
 
     Public Overrides Sub OnTimer()
-        Dim up As Long = WMIServices.GetUpTime().Hours
+        Dim up As Long = Int(WMIServices.GetUpTime().TotalHours)
         Raise_SetValue(uptime, up, False, False)
         If up > mlThreshold Then
             Raise_Event(exceeded, Nothing)
