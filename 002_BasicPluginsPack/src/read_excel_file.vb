@@ -53,6 +53,8 @@ Imports gfInterface.Utils
             Dim rcd_item As System.Xml.XmlNode
             Dim rcd_items As System.Xml.XmlNodeList
 
+            ' Mono has no OLE DB: a connection made there throws again from its finalizer, which ends the process.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then Throw New PlatformNotSupportedException("The Jet OLE DB provider needs Windows.")
             cnnctn = New System.Data.OleDb.OleDbConnection(cnnctnStr)
             adaptr = New System.Data.OleDb.OleDbDataAdapter("select * from " & table, cnnctn)
 
