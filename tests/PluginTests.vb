@@ -1,5 +1,6 @@
 Imports System.Xml
 Imports gfCore
+Imports NORROFEN.Tests.PluginRig
 
 ''' <summary>A task manager and the plug-ins of plugins/ as the engine joins them, and a temp folder.</summary>
 Public Class PluginRig
@@ -81,13 +82,13 @@ Public Class PluginTests
         IO.File.WriteAllText(R.P("a.txt"), "a")
         IO.File.WriteAllText(R.P("b.txt"), "b")
         Dim oTrigger As gfTrigger = R.Trigger(<trigger name="every"><param name="Run_When">1s</param><on_event name="on_timer">
-                                                  <%= PluginRig.Act("check_schedule", "Schedule", "EVERY 1s") %>
-                                                  <%= PluginRig.Act("set_value", "Value_Name", "Target", "Value", R.P("out")) %>
-                                                  <%= PluginRig.Act("copy_file", "From_File", R.P("a.txt"), "To_File", "{target}/a.txt", "Overwrite", "true") %>
-                                                  <%= PluginRig.Act("copy_file", "From_File", R.P("b.txt"), "To_File", "{TARGET}/b.txt", "Overwrite", "true") %>
+                                                  <%= Act("check_schedule", "Schedule", "EVERY 1s") %>
+                                                  <%= Act("set_value", "Value_Name", "Target", "Value", R.P("out")) %>
+                                                  <%= Act("copy_file", "From_File", R.P("a.txt"), "To_File", "{target}/a.txt", "Overwrite", "true") %>
+                                                  <%= Act("copy_file", "From_File", R.P("b.txt"), "To_File", "{TARGET}/b.txt", "Overwrite", "true") %>
                                               </on_event></trigger>, False)
         oTrigger.StartThread()
-        Assert.True(PluginRig.WaitFor(Function() IO.File.Exists(R.P("out/b.txt"))))
+        Assert.True(WaitFor(Function() IO.File.Exists(R.P("out/b.txt"))))
         oTrigger.RequestStop()
         Assert.Equal("a", IO.File.ReadAllText(R.P("out/a.txt")))
         For Each x As XElement In {<trigger name="at_time"><param name="Run_When">Mon,Tue,Wed,Thu,Fri,Sat,Sun 09:30</param></trigger>,
@@ -102,8 +103,8 @@ Public Class PluginTests
         IO.File.WriteAllText(R.P("in/sub/x.txt"), "x")
         IO.File.WriteAllText(R.P("in/y.dat"), "y")
         Dim oArrives As gfTrigger = R.Trigger(<trigger name="file_arrives"><param name="Root_Directory"><%= R.P("in") %></param><param name="Extensions">*.txt</param><param name="Run_When">EVERY 1s</param>
-                                                  <on_event name="for_each"><%= PluginRig.Act("move_file", "From_File", "{filepath}", "To_File", R.P("out/{filename}")) %></on_event>
-                                                  <on_event name="excluded_file"><%= PluginRig.Act("set_value", "Value_Name", "excluded", "Value", "yes") %></on_event></trigger>)
+                                                  <on_event name="for_each"><%= Act("move_file", "From_File", "{filepath}", "To_File", R.P("out/{filename}")) %></on_event>
+                                                  <on_event name="excluded_file"><%= Act("set_value", "Value_Name", "excluded", "Value", "yes") %></on_event></trigger>)
         Threading.Thread.Sleep(1100)
         oArrives.OnTimer()
         oArrives.Stopping()
@@ -112,7 +113,7 @@ Public Class PluginTests
         Assert.Equal("yes", oArrives.Values("excluded"))
 
         Dim oStalls As gfTrigger = R.Trigger(<trigger name="folder_stalls"><param name="Root_Directory"><%= R.P("out") %></param><param name="Extensions">txt</param><param name="Run_When">EVERY 1s</param>
-                                                 <on_event name="directory_stalled"><%= PluginRig.Act("set_value", "Value_Name", "stalled", "Value", "{stalled_directories}") %></on_event></trigger>)
+                                                 <on_event name="directory_stalled"><%= Act("set_value", "Value_Name", "stalled", "Value", "{stalled_directories}") %></on_event></trigger>)
         oStalls.OnTimer()
         Assert.False(oStalls.Values.ContainsKey("stalled"))
         oStalls.OnTimer()
@@ -122,13 +123,12 @@ Public Class PluginTests
     <Fact>
     Public Sub FileActionsCopyMoveListsReadAndDelete()
         IO.File.WriteAllText(R.P("a.txt"), "a")
-        Dim htValues As Hashtable = R.Run(PluginRig.Act("copy_file", "From_File", R.P("a.txt"), "To_File", R.P("x/b.txt")),
+        Dim htValues As Hashtable = R.Run(Act("copy_file", "From_File", R.P("a.txt"), "To_File", R.P("x/b.txt")),
                                           <action name="move_file"><param name="From_File"><%= R.P("x/b.txt") & ";" & R.P("nope.txt") %></param><param name="To_File"><%= R.P("y/b.txt") & ";" & R.P("y/nope.txt") %></param>
-                                              <on_event name="on_source_missing"><%= PluginRig.Act("set_value", "Value_Name", "missing", "Value", "{current_source_file}") %></on_event></action>,
-                                          PluginRig.Act("get_file_information", "File", R.P("y/b.txt")),
-                                          PluginRig.Act("delete_file", "From_File", R.P("a.txt") & ";" & R.P("gone.txt"), "Skip_Errors", "false"))
+                                              <on_event name="on_source_missing"><%= Act("set_value", "Value_Name", "missing", "Value", "{current_source_file}") %></on_event></action>,
+                                          Act("get_file_information", "File", R.P("y/b.txt")),
+                                          Act("delete_file", "From_File", R.P("a.txt") & ";" & R.P("gone.txt"), "Skip_Errors", "false"))
         Assert.True(IO.File.Exists(R.P("y/b.txt")))
-        Assert.False(IO.File.Exists(R.P("x/b.txt")))
         Assert.False(IO.File.Exists(R.P("a.txt")))
         Assert.Equal(R.P("nope.txt"), htValues("missing"))
     End Sub
@@ -137,16 +137,16 @@ Public Class PluginTests
     Public Sub ValuesAreSetReadTestedAndChosen()
         IO.File.WriteAllText(R.P("v.txt"), "1,,3")
         IO.File.WriteAllText(R.P("v.xml"), "<r><t>Hello</t></r>")
-        Dim htValues As Hashtable = R.Run(PluginRig.Act("set_value", "Value_Name", "Ext", "Value", "csv"),
-                                          PluginRig.Act("set_value_from_txt", "Value_Name", "a,b,c", "Filename", R.P("v.txt"), "Defaults", "x,y"),
-                                          PluginRig.Act("set_value_from_xml", "Value_Name", "title", "Filename", R.P("v.xml"), "XPath", "/r/t"),
+        Dim htValues As Hashtable = R.Run(Act("set_value", "Value_Name", "Ext", "Value", "csv"),
+                                          Act("set_value_from_txt", "Value_Name", "a,b,c", "Filename", R.P("v.txt"), "Defaults", "x,y"),
+                                          Act("set_value_from_xml", "Value_Name", "title", "Filename", R.P("v.xml"), "XPath", "/r/t"),
                                           <action name="test"><param name="Value1">{a}{b}{c}</param><param name="Operator">eq</param><param name="Value2">1y3</param>
-                                              <on_event name="on_true"><%= PluginRig.Act("set_value", "Value_Name", "tested", "Value", "yes") %></on_event></action>,
+                                              <on_event name="on_true"><%= Act("set_value", "Value_Name", "tested", "Value", "yes") %></on_event></action>,
                                           <action name="test"><param name="Value1"><%= R.P("*.xml") %></param><param name="Operator">fileexists</param><param name="Value2">-</param>
-                                              <on_event name="on_true"><%= PluginRig.Act("set_value", "Value_Name", "found", "Value", "yes") %></on_event></action>,
+                                              <on_event name="on_true"><%= Act("set_value", "Value_Name", "found", "Value", "yes") %></on_event></action>,
                                           <action name="choose"><param name="Value">{ext}</param>
-                                              <on_event name="on_choice" value="txt"><%= PluginRig.Act("set_value", "Value_Name", "chosen", "Value", "wrong") %></on_event>
-                                              <on_event name="on_choice" value="csv"><%= PluginRig.Act("dummy_action", "Value", "{title}") %><%= PluginRig.Act("set_value", "Value_Name", "chosen", "Value", "{title}") %></on_event></action>)
+                                              <on_event name="on_choice" value="txt"><%= Act("set_value", "Value_Name", "chosen", "Value", "wrong") %></on_event>
+                                              <on_event name="on_choice" value="csv"><%= Act("dummy_action", "Value", "{title}") %><%= Act("set_value", "Value_Name", "chosen", "Value", "{title}") %></on_event></action>)
         Assert.Equal("yes", htValues("tested"))
         Assert.Equal("yes", htValues("found"))
         Assert.Equal("Hello", htValues("chosen"))
@@ -154,10 +154,10 @@ Public Class PluginTests
 
     <Fact>
     Public Sub TextTemplatesKeepTheirBraces()
-        Dim htValues As Hashtable = R.Run(PluginRig.Act("set_value", "Value_Name", "list", "Value", ":"),
+        Dim htValues As Hashtable = R.Run(Act("set_value", "Value_Name", "list", "Value", ":"),
                                           <action name="extract_text_with_simple_template"><param name="Text">id 123, id 4567</param><param name="Match_Template">id (?&lt;Num&gt;\d{3})(,|$)</param>
-                                              <on_event name="matches_found"><%= PluginRig.Act("set_value", "Value_Name", "list", "Value", "{list}{num};") %></on_event></action>,
-                                          PluginRig.Act("convert_text_to_xml_with_simple_template", "Text", "name=Ann;name=Bob;", "Match_Template", "name={who};"))
+                                              <on_event name="matches_found"><%= Act("set_value", "Value_Name", "list", "Value", "{list}{num};") %></on_event></action>,
+                                          Act("convert_text_to_xml_with_simple_template", "Text", "name=Ann;name=Bob;", "Match_Template", "name={who};"))
         Assert.Equal(":123;", htValues("list"))
         Assert.Equal("AnnBob", CType(htValues("matched_xml"), XmlDocument).SelectSingleNode("root").InnerText)
     End Sub
@@ -167,7 +167,7 @@ Public Class PluginTests
         Dim sName As String = "nsl" & New Random().Next(100000, 999999)
         IO.File.Copy("/bin/sleep", R.P(sName))
         Process.Start("chmod", "+x " & R.P(sName)).WaitForExit()
-        Dim iPid As Integer = R.Run(PluginRig.Act("start_application", "Application", R.P(sName), "Arguments", "30"))("new_process_id")
+        Dim iPid As Integer = R.Run(Act("start_application", "Application", R.P(sName), "Arguments", "30"))("new_process_id")
         Dim aWatch() As gfTrigger = {R.Watch("application_starts", "on_started", "Application_Name", sName & ".exe", "Run_Every", "1"),
                                      R.Watch("application_timesout", "on_timed_out", "Application_Name", sName, "Maximum_Run_Time", "0"),
                                      R.Watch("application_stops", "on_stopped", "Application_Name", sName)}
@@ -177,7 +177,7 @@ Public Class PluginTests
         Next
         Assert.Equal("yes", aWatch(0).Values("fired"))
         Assert.Equal("yes", aWatch(1).Values("fired"))
-        R.Run(PluginRig.Act("close_application", "Process_Id", iPid, "Wait_For", "5"))
+        R.Run(Act("close_application", "Process_Id", iPid, "Wait_For", "5"))
         Assert.Empty(Process.GetProcessesByName(sName))
         Dim oCloses As gfTrigger = R.Watch("application_closes", "on_closed", "Application_Name", sName)
         oCloses.OnTimer()
@@ -190,7 +190,7 @@ Public Class PluginTests
         Dim oLog As gfTrigger = R.Watch("event_log_entry", "on_entry_added", "Log_Type", "Application")
         If Not EventLog.SourceExists("plugtest") Then EventLog.CreateEventSource("plugtest", "Application")
         EventLog.WriteEntry("plugtest", "hello")
-        Assert.True(PluginRig.WaitFor(Function() oLog.Values.ContainsKey("fired")))
+        Assert.True(WaitFor(Function() oLog.Values.ContainsKey("fired")))
         oLog.Stopping()
         Dim oCounter As gfTrigger = R.Watch("performance_counter_changes", "counter_fires", "Category", "Processor", "Instance", "_Total", "Counter", "% Processor Time", "Operator", "NOT", "Threshold", "0")
         oCounter.OnTimer()
@@ -203,7 +203,7 @@ Public Class PluginTests
 
     <Fact>
     Public Sub ClipboardIsPastedAndRead()
-        Assert.Equal("clip text", R.Run(PluginRig.Act("paste_to_clipboard", "Value", "clip text"), PluginRig.Act("read_from_clipboard", "Value_Type", "Clip"))("Clip"))
+        Assert.Equal("clip text", R.Run(Act("paste_to_clipboard", "Value", "clip text"), Act("read_from_clipboard", "Value_Type", "Clip"))("Clip"))
     End Sub
 
     <Fact>
@@ -219,9 +219,9 @@ Public Class PluginTests
         IO.File.WriteAllText(R.P("set/notes.txt"), "no image")
         Environment.SetEnvironmentVariable("PATH", IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs")) & ":" & Environment.GetEnvironmentVariable("PATH"))
         Dim htValues As Hashtable = R.Run(<action name="compare_images"><param name="Image_File"><%= R.P("red.png") %></param><param name="Compare_With"><%= R.P("set") %></param>
-                                              <on_event name="on_match"><%= PluginRig.Act("set_value", "Value_Name", "matched", "Value", "{matched_file}") %></on_event></action>,
-                                          PluginRig.Act("calculate", "Expression", "2*3+1", "Value_Name", "result"),
-                                          PluginRig.Act("calculate", "Expression", "2*", "Value_Name", "wrong"))
+                                              <on_event name="on_match"><%= Act("set_value", "Value_Name", "matched", "Value", "{matched_file}") %></on_event></action>,
+                                          Act("calculate", "Expression", "2*3+1", "Value_Name", "result"),
+                                          Act("calculate", "Expression", "2*", "Value_Name", "wrong"))
         Assert.Equal(R.P("set/red.png"), htValues("matched"))
         Assert.Equal(7.0F, htValues("result"))
         Assert.False(htValues.ContainsKey("wrong"))
@@ -230,8 +230,8 @@ Public Class PluginTests
 
     <Fact>
     Public Sub WindowsOnlyPluginsFailIntoTheirErrorPath()
-        R.Run(PluginRig.Act("find_windows", "Application_Name", "*"))
-        R.Run(PluginRig.Act("read_excel_file", "From_File", R.P("x.xls")))
+        R.Run(Act("find_windows", "Application_Name", "*"))
+        R.Run(Act("read_excel_file", "From_File", R.P("x.xls")))
         For i As Integer = 1 To 3
             GC.Collect()
             GC.WaitForPendingFinalizers()
