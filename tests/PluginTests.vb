@@ -105,10 +105,16 @@ Public Class PluginTests
         Dim oArrives As gfTrigger = R.Trigger(<trigger name="file_arrives"><param name="Root_Directory"><%= R.P("in") %></param><param name="Extensions">*.txt</param><param name="Run_When">EVERY 1s</param>
                                                   <on_event name="for_each"><%= Act("move_file", "From_File", "{filepath}", "To_File", R.P("out/{filename}")) %></on_event>
                                                   <on_event name="excluded_file"><%= Act("set_value", "Value_Name", "excluded", "Value", "yes") %></on_event></trigger>)
-        Threading.Thread.Sleep(1100)
-        oArrives.OnTimer()
+        IO.File.Create(R.P("in/late.txt")).Close()
+        Threading.Thread.Sleep(1000)
+        IO.File.WriteAllText(R.P("in/late.txt"), "grown after its Created event")
+        For i As Integer = 1 To 2
+            Threading.Thread.Sleep(1100)
+            oArrives.OnTimer()
+        Next
         oArrives.Stopping()
         Assert.True(IO.File.Exists(R.P("out/x.txt")))
+        Assert.True(IO.File.Exists(R.P("out/late.txt")))
         Assert.False(IO.File.Exists(R.P("in/sub/x.txt")))
         Assert.Equal("yes", oArrives.Values("excluded"))
 
