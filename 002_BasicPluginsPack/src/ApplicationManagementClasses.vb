@@ -364,7 +364,7 @@ End Class
 		If msDontCheckUntil < Now Then
 			Dim oProcess As Process
 			For Each oProcess In Process.GetProcesses
-				If oProcess.ProcessName.ToLower Like msProcessName Then
+				If ProcessNameMatches(oProcess, msProcessName) Then
 					lbIsRunning = True
 					Exit For
 				End If
@@ -416,7 +416,7 @@ End Class
 			For Each oProcess In Process.GetProcesses
 				' on_stopped is raised once for each matching process that is not responding.
 				' An eStop result leaves the loop before the back-off time is set.
-				If oProcess.ProcessName.ToLower Like msProcessName AndAlso Not oProcess.Responding Then
+				If ProcessNameMatches(oProcess, msProcessName) AndAlso Not oProcess.Responding Then
 					If Raise_Event(on_stopped, Nothing) = gfAction.eReturnCode.Return_StopProcessingAll Then Exit For
 					msDontCheckUntil = Now().AddSeconds(miCheckAgainAfter)
 				End If
@@ -462,7 +462,7 @@ End Class
 		If msDontCheckUntil < Now Then
 			Dim oProcess As Process
 			For Each oProcess In Process.GetProcesses
-				If oProcess.ProcessName.ToLower Like msProcessName Then
+				If ProcessNameMatches(oProcess, msProcessName) Then
 					' The back-off is set before raising the event, so it still applies when
 					' the handler answers eStop.
 					msDontCheckUntil = Now().AddSeconds(miCheckAgainAfter)
@@ -509,7 +509,7 @@ End Class
 		' There is no back-off here. Every tick raises on_timed_out again for each matching
 		' process still over the limit.
 		For Each oProcess In Process.GetProcesses
-			If oProcess.ProcessName.ToLower Like msProcessName Then
+			If ProcessNameMatches(oProcess, msProcessName) Then
 				' DateDiff counts whole seconds, so the event fires only once the run time
 				' strictly exceeds Maximum_Run_Time.
 				If DateDiff(DateInterval.Second, oProcess.StartTime, Now) > miMaximum_Run_Time Then
@@ -616,3 +616,17 @@ End Class
 	End Function
 
 End Class
+
+Friend Module ProcessNames
+	''' <summary>
+	''' Whether the lower-cased process name is Like the pattern. A process that ended after it was
+	''' listed matches nothing (Mono reads the name only when asked, and then throws).
+	''' </summary>
+	Function ProcessNameMatches(ByVal oProcess As Process, ByVal sPattern As String) As Boolean
+		Try
+			Return oProcess.ProcessName.ToLower Like sPattern
+		Catch ex As InvalidOperationException
+			Return False
+		End Try
+	End Function
+End Module

@@ -61,7 +61,7 @@ Public Class FindWindows
         Dim poProcesses() As Process = Process.GetProcesses()
         For Each oProcess In poProcesses
             Trace.WriteLine("PROCESS:" & oProcess.ProcessName)
-            If oProcess.ProcessName.ToLower Like msProcessName Then
+            If ProcessNameMatches(oProcess, msProcessName) Then
                 moCurrentProcess = oProcess
                 Dim oProcessThread As ProcessThread
                 For Each oProcessThread In oProcess.Threads
