@@ -19,7 +19,7 @@ Imports gfInterface.Utils
     Public Function Start(<System.ComponentModel.Description("The directories to watch (separated by ;)")> ByVal Root_Directory As String, <System.ComponentModel.Description("File extensions (separated by ;)")> ByVal Extensions As String, <Units("seconds"), HandlerAttribute("client-WHEN"), System.ComponentModel.Description("How often to watch the folder")> ByVal Run_When As String) As folder_stalls.eReturnCode
 
 
-        Dim mReturn As eReturnCode = eReturnCode.OK
+        Dim mReturn As eReturnCode = eReturnCode.Started_OK
 
         Raise_Message(System.String.Format("{0}: {1}\{2}", ClassName, Root_Directory, Extensions), gfInterface.egfMessageCodes.Information_Low)
 
@@ -73,7 +73,7 @@ Imports gfInterface.Utils
                         mayLastDirectory = New ArrayList
                     Else
                         ' Matches the trimmed directory text exactly.
-                        mxmlDirectory = moDirectory_List.SelectSingleNode("directory_snapshot/dir[@name='" & msDir & "']")
+                        mxmlDirectory = moDirectory_List.SelectSingleNode("dir[@name='" & msDir & "']")
                         mayLastDirectory = convertXMLtoStringArray(mxmlDirectory)
                     End If
 
@@ -106,6 +106,7 @@ Imports gfInterface.Utils
             ' Set only when at least one directory warned; all warnings share one string.
             If mayWatchedDirectories.Count > 0 Then
                 Raise_SetValue(stalled_directories, ConvertStringArrayToString(mayWatchedDirectories.ToArray), False, False)
+                Raise_Event(directory_stalled, Nothing)
             End If
 
             ' Replaced whole, so a directory dropped from the list loses its count.

@@ -16,11 +16,11 @@ Imports System.ComponentModel
     Private mlThreshold As Long
     Public Function Start(<Units("seconds"), Description("How often to check uptime")> Optional ByVal Run_Every As Integer = 10, <Description("Uptime threshold"), Units("hours")> Optional ByVal Uptime_Threshold As Integer = 10) As eReturnCode
         'Nb. This function starts the timer
-        Start = eReturnCode.generalSuccess
+        Start = eReturnCode.Started_OK
         Try
             Me.RunWhen = "EVERY " & Run_Every & "s"
             mlThreshold = Uptime_Threshold
-            Raise_Message(String.Format("{0} {1}", ClassName), egfMessageCodes.Information)
+            Raise_Message(String.Format("{0} {1}", ClassName, Uptime_Threshold), egfMessageCodes.Information)
         Catch ex As Exception
             Raise_Message(gfInterface.Utils.FormatError(ex), egfMessageCodes.Err)
         End Try
@@ -28,7 +28,7 @@ Imports System.ComponentModel
     End Function
 
     Public Overrides Sub OnTimer()
-        Dim up As Long = WMIServices.GetUpTime().Hours
+        Dim up As Long = Int(WMIServices.GetUpTime().TotalHours)
         Raise_SetValue(uptime, up, False, False)
         If up > mlThreshold Then
             Raise_Event(exceeded, Nothing)

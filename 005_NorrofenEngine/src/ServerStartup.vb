@@ -14,7 +14,8 @@ Module ServerStartup
         moEngine = New NORROFENEngine
         moEngine.Run()
         Console.WriteLine("---- PRESS ENTER TO STOP ENGINE ----")
-        Console.ReadLine()
+        ' With no console input (started by the designer, or in the background) it runs until killed.
+        If Console.ReadLine() Is Nothing Then System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite)
         moEngine.Close()
         moEngine = Nothing
 
