@@ -75,7 +75,6 @@ Public Class EngineTests
         Dim sWorkload As String = "<norrofen><trigger name='no_such_trigger' status='disabled' /></norrofen>"
         Assert.True(oServer.UpdateWorkloadXML(sWorkload))
         Assert.True(IO.File.Exists(moFixture.WorkloadFile))
-        Threading.Thread.Sleep(1100)
         Assert.True(oServer.UpdateWorkloadXML(sWorkload))
         Assert.NotEmpty(IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*-workload.xml.backup*"))
         Assert.Contains("no_such_trigger", oServer.GetWorkloadXML())
@@ -102,6 +101,47 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub TasksRunTheirChainsReportWithGuidsAndStopWhileSleeping()
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath, "enginetest" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(sDir)
+        IO.File.WriteAllText(IO.Path.Combine(sDir, "a.txt"), "a")
+        Dim gCopy As Guid = Guid.NewGuid
+        Dim fCopy = Function(sFrom As String, sTo As String) <action name="copy_file"><param name="From_File"><%= IO.Path.Combine(sDir, sFrom) %></param>
+                                                                  <param name="To_File"><%= IO.Path.Combine(sDir, sTo) %></param><param name="Overwrite">True</param></action>
+        Dim xFailing As XElement = fCopy("missing.txt", "x.txt")
+        xFailing.Add(<on_event name="on_error"><%= fCopy("a.txt", "error.txt") %></on_event>)
+        Dim xCopy As XElement = fCopy("a.txt", "every.txt")
+        xCopy.@guid = gCopy.ToString
+        Dim xWorkload As XElement = <norrofen>
+                                        <trigger name="every"><param name="Run_When">1s</param><on_event name="on_timer"><%= xCopy %><%= xFailing %></on_event></trigger>
+                                        <trigger name="every"><param name="Run_When">1h</param><on_event name="on_timer"><%= fCopy("a.txt", "hourly.txt") %></on_event></trigger>
+                                    </norrofen>
+        Dim oServer As igfServerInterface = moFixture.Client()
+        Dim oSink As New MessageSink
+        oServer.SubscribeForEvents(oSink)
+        Assert.True(oServer.UpdateWorkloadXML(xWorkload.ToString))
+        Assert.True(oServer.StartServer())
+        For Each sFile As String In {"every.txt", "error.txt", "hourly.txt"}
+            Assert.True(PluginRig.WaitFor(Function() IO.File.Exists(IO.Path.Combine(sDir, sFile))), sFile)
+        Next
+        Assert.True(oSink.WaitFor(Function(m) m.Item2 = gCopy AndAlso m.Item1.StartsWith("copy_file")))
+        Dim dStop As Date = Now
+        Assert.True(oServer.StopServer())
+        Assert.InRange((Now - dStop).TotalSeconds, 0, 10)
+        Assert.Equal(eServerStatus.Not_Running, oServer.GetStatus())
+        oServer.Disconnect(oSink)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsGroupOfToolWithHandlerAnswersItsPickers()
+        Dim oMessages As New SettingsGroupMessage("performance_counter_changes", "PC", "category", "Processor", "change")
+        Dim aBuffer() As Object = {"", "", "", "GT", "0", "5s", "0s"}
+        Dim sHTML As String = moFixture.Client().GetSettingsGroupHTML("performance_counter_changes", oMessages, aBuffer, True)
+        Assert.Contains("<option value='Processor' SELECTED", sHTML)
+        Assert.Contains("performance_counter_changes%PC%instance", sHTML)
+    End Sub
+
+    <Fact>
     Public Sub SettingsGroupOfUnknownToolAnswersNotFound()
         Dim oMessages As New SettingsGroupMessage("no_such_tool", "PC", "category", "", "change")
         Dim aBuffer() As Object = {""}
@@ -121,6 +161,17 @@ Public Class TaskManagerTests
         oManager.SetAutoStart(False)
         Assert.Contains("auto_start=""False""", oManager.GetWorkloadXML())
         Assert.True(oManager.StopServer())
+    End Sub
+
+    <Fact>
+    Public Sub TestModeLoadsTheOneToolOfAnAssembly()
+        Dim sPack As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "plugins", "BasicPluginsPack.dll")
+        Dim bIsTrigger As Boolean
+        Dim oManager As New gfCore.gfPluginManager(sPack, "BasicPluginsPack.copy_file", bIsTrigger)
+        Assert.False(bIsTrigger)
+        Assert.NotNull(oManager.CreateAction("copy_file"))
+        Assert.Null(oManager.CreateAction("move_file"))
+        Assert.NotNull(oManager.CreateTrigger("dummy_trigger"))
     End Sub
 
     <Fact>

@@ -93,7 +93,8 @@ Public MustInherit Class gfTool
         For Each EvtHandler In malEventHandlers
             If EvtHandler.EventClassName = oEvent.Name Then
                 If EvtHandler.IsMultiValued Then
-                    If sValue = EvtHandler.Value Then bRaiseIt = True
+                    ' A handler with no value takes every value of the event (on_error's messages too).
+                    If sValue = EvtHandler.Value OrElse EvtHandler.Value = "" Then bRaiseIt = True
                 Else
                     bRaiseIt = True
                 End If

@@ -85,7 +85,6 @@ Public MustInherit Class gfTrigger
 
         moThread = New System.Threading.Thread(oThreadStart)
         moThread.Name = msLabel
-        moThread.IsBackground = True
         moThread.Start()
     End Function
 
