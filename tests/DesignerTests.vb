@@ -1,6 +1,7 @@
 Imports gfUserInterface
 
 ''' <summary>The designer's own classes, joined as frmMain joins them.</summary>
+<Collection("designer")>
 Public Class DesignerTests
 
     <Fact>
@@ -41,6 +42,7 @@ Public Class DesignerTests
                 Assert.Equal(ui.server_box_color.ToArgb, bmp.GetPixel(60, 40).ToArgb)
             End Using
             oServer.Disconnect(True)
+            oManager.UnregisterRemotingEventsChannels()
         End Using
     End Sub
 

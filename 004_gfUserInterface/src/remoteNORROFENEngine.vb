@@ -95,9 +95,8 @@ Class remoteNORROFENEngine
         'end call when the server comes back
         ar = RemStartServer.BeginInvoke(Nothing, Nothing)
 
-        ' True means the call finished within the timeout. It is not the engine's own result,
-        ' since EndInvoke is not called.
-        Return WaitForRemoteCallToComplete(ar)
+        ' The engine's own result, or False when the call did not finish within the timeout.
+        If WaitForRemoteCallToComplete(ar) Then Return RemStartServer.EndInvoke(ar)
 
     End Function
 
@@ -115,8 +114,8 @@ Class remoteNORROFENEngine
         'end call when the server comes back
         ar = RemStopServer.BeginInvoke(Nothing, Nothing)
 
-        ' As with StartServer, the result only reports whether the call finished in time.
-        Return WaitForRemoteCallToComplete(ar)
+        ' As with StartServer.
+        If WaitForRemoteCallToComplete(ar) Then Return RemStopServer.EndInvoke(ar)
 
     End Function
 
@@ -134,8 +133,8 @@ Class remoteNORROFENEngine
         'end call when the server comes back
         ar = RemRestartServer.BeginInvoke(Nothing, Nothing)
 
-        ' As with StartServer, the result only reports whether the call finished in time.
-        Return WaitForRemoteCallToComplete(ar)
+        ' As with StartServer.
+        If WaitForRemoteCallToComplete(ar) Then Return RemRestartServer.EndInvoke(ar)
 
     End Function
 

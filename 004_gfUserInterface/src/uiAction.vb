@@ -92,11 +92,7 @@ Partial Public NotInheritable Class uiAction
       If oMenuItem.FromPlugin Then
         Me.ParentEventHandler.InsertAction(Me, oPlugIn, bInsertBefore)
       Else
-        ' Unlike DoReplace, the whole document is handed on as a node, not its root's first
-        ' child. It is passed ByRef and the result is written back into oXML.
-        Dim oNode As XmlNode = oXML
-        Me.ParentEventHandler.InsertAction(Me, oNode, bInsertBefore)
-        oXML = oNode
+        Me.ParentEventHandler.InsertAction(Me, oXML.DocumentElement.FirstChild, bInsertBefore)
       End If
     End If
   End Function

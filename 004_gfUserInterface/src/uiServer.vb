@@ -523,6 +523,7 @@ Public NotInheritable Class uiServer
         Dim oDivs As XmlNodeList
 
 		malTasks.Clear()
+		mhtElementQuickLookup.Clear()
 		If Not oDoc Is Nothing Then
 			oDivs = oDoc.SelectNodes("norrofen/trigger")
 			For Each oDiv In oDivs
@@ -813,8 +814,9 @@ Public NotInheritable Class uiServer
         End If
     End Sub
 
-    Private Sub IfDirtyPromptForSave(ByVal sOperation As String)
+    Private Function IfDirtyPromptForSave(ByVal sOperation As String) As Boolean
         Dim vChoice As MsgBoxResult
+        IfDirtyPromptForSave = True
         If IsDirty Then
             vChoice = MsgBox("Some tasks have changed.  Do you want to update the server before continuing?  (Otherwise your changes will be lost.)", vbYesNoCancel Or vbQuestion, sOperation)
             If vChoice = vbYes Then
@@ -823,15 +825,15 @@ Public NotInheritable Class uiServer
                 ' Do nothing
             Else
                 ' Stop
-                Exit Sub
+                Return False
             End If
         End If
 
-    End Sub
+    End Function
 
     Public Sub StartServer()
 
-        IfDirtyPromptForSave("Start Server")
+        If Not IfDirtyPromptForSave("Start Server") Then Exit Sub
         ' After a successful start the workload is reloaded from the server, so unsaved edits not
         ' sent in the prompt are replaced.
         If moRemoteServer.StartServer() Then
@@ -843,7 +845,7 @@ Public NotInheritable Class uiServer
 
     End Sub
     Public Sub RestartServer()
-        IfDirtyPromptForSave("Restart Server")
+        If Not IfDirtyPromptForSave("Restart Server") Then Exit Sub
         ' Unlike StartServer, a restart does not reload the workload.
         If moRemoteServer.RestartServer() Then
             RaiseEvent gfServerStateChanged(MyBase.Name, server_states.started)

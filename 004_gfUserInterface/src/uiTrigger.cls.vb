@@ -43,7 +43,7 @@ Partial Public NotInheritable Class uiTrigger
     ' True when no drop is in progress or the dropped item is a trigger, since Not(Not a And b)
     ' equals a Or Not b.
     oItem = oMenu.AddMenuItem("Trigger", Not (Not oMenu.IsDroppedTrigger AndAlso oMenu.IsBeingDropped))
-    oMenu.AddMenuItem(oItem, eUiMenuCommand.Properties, Not (Not oMenu.IsDroppedTrigger AndAlso oMenu.IsBeingDropped))
+    oMenu.AddMenuItem(oItem, eUiMenuCommand.Replace, Not (Not oMenu.IsDroppedTrigger AndAlso oMenu.IsBeingDropped))
 
     ' Editing commands get True only while nothing is being dropped.
     oMenu.AddMenuItem(oItem, eUiMenuCommand.Remove, Not oMenu.IsBeingDropped)
