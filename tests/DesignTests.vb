@@ -4,8 +4,7 @@ Imports gfUserInterface
 <Collection("designer")>
 Public Class DesignTests
 
-    ''' <summary>A window, its server manager and a virtual server connected through it. A timer
-    ''' answers the dialogs the code opens: it types Answer into a text box and presses Press or OK.</summary>
+    ' A window, its manager and a virtual server connected through it; a timer answers dialogs.
     Private Class Designer : Implements IDisposable
         Public Form As New frmMain, Manager As uiServerConnectionManager, Server As uiServer
         Public Dialogs As New List(Of String), Messages As New List(Of String), Answer As String = "", Press As String = "Yes"
@@ -48,7 +47,7 @@ Public Class DesignTests
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(All(x)))
     End Function
 
-    ''' <summary>The first element of a type (and name) that frmMain's hit test finds in the drawing.</summary>
+    ' The first element of a type (and name) that frmMain's hit test finds.
     Private Shared Function Find(Of T As uiElement)(oServer As uiServer, Optional sName As String = Nothing) As T
         oServer.CalculatePositions(New Point(0, 0))
         For y As Integer = 0 To 400 Step 4
@@ -59,13 +58,13 @@ Public Class DesignTests
         Next
     End Function
 
-    ''' <summary>The menu frmMain shows for an element, or for a toolbox plug-in dropped on it.</summary>
+    ' The menu frmMain shows for an element, or for a plug-in dropped on it.
     Private Shared Function Menu(d As Designer, oElement As uiElement, Optional sDropped As String = Nothing) As uiContextMenu
         Dim oPlugIn = If(sDropped Is Nothing, Nothing, d.Manager.PluginManager.GetPlugIn(sDropped))
         Return New uiContextMenu(oElement, oPlugIn, oElement.ParentServer, d.Form.panFlowchart, d.Form.ttMain, Nothing)
     End Function
 
-    ''' <summary>An enabled command of a menu, from a plug-in (by name) or from the clipboard.</summary>
+    ' An enabled command, from a plug-in (by name) or from the clipboard.
     Private Shared Function Item(oMenu As Menu, eMode As eUiMenuCommand, Optional sPlugIn As String = Nothing, Optional sEvent As String = Nothing, Optional bClipboard As Boolean = False) As uiMenuItem
         For Each m As MenuItem In oMenu.MenuItems
             Dim u = TryCast(m, uiMenuItem)
@@ -87,7 +86,7 @@ Public Class DesignTests
         Return XDocument.Parse(oServer.getXML).Descendants("on_event").Elements.Select(Function(x) x.@name).ToArray
     End Function
 
-    ''' <summary>every 1s -> choose "pdf" -> on_choice "pdf" -> copy_file, built through the menus.</summary>
+    ' every 1s -> choose "pdf" -> on_choice "pdf" -> copy_file, through the menus.
     Private Shared Sub BuildCopyTask(d As Designer, sFrom As String, sTo As String)
         Menu(d, d.Server, "every")
         SetParam(Find(Of uiTrigger)(d.Server), "Run_When", "1s")
