@@ -18,7 +18,7 @@ Public Class frmToolProperties
     'Client settings handler
     Private moSettingsDoc As mshtml.HTMLDocument
 
-    Private moClientSettings As ClientSettingsHandler
+    Friend moClientSettings As ClientSettingsHandler
 
     Public Sub New()
         MyBase.New()

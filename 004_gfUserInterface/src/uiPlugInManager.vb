@@ -397,19 +397,19 @@ Public NotInheritable Class uiPlugInManager
         Dim sPath As String = IO.Path.GetDirectoryName(sDest)
 
         'copy css
-        Dim sCSS As String = IO.Path.GetFullPath(IO.Path.GetDirectoryName(Application.ExecutablePath) & "\norrofen.css")
+        Dim sCSS As String = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(Application.ExecutablePath), "norrofen.css"))
         If IO.File.Exists(sCSS) Then
             ' Overwrites an existing global.css. When the stylesheet is not beside the
             ' executable, none is copied and the page's link stays unresolved.
-            Call IO.File.Copy(sCSS, sPath & "\global.css", True)
+            Call IO.File.Copy(sCSS, IO.Path.Combine(sPath, "global.css"), True)
         End If
 
         'check image folders
-        sPath &= "\images"
+        sPath = IO.Path.Combine(sPath, "images")
         If Not IO.Directory.Exists(sPath) Then
             IO.Directory.CreateDirectory(sPath)
         End If
-        sPath &= "\tools"
+        sPath = IO.Path.Combine(sPath, "tools")
         If Not IO.Directory.Exists(sPath) Then
             IO.Directory.CreateDirectory(sPath)
         End If
@@ -481,7 +481,7 @@ Public NotInheritable Class uiPlugInManager
                 sPath_local = sPath
                 ' Icons are named after the plug-in name, so a trigger and an action with the
                 ' same name share one file.
-                sPath_local &= "\" & oPlugIn.Name & ".gif"
+                sPath_local = IO.Path.Combine(sPath_local, oPlugIn.Name & ".gif")
                 oBm.Save(sPath_local, System.Drawing.Imaging.ImageFormat.Gif)
 
                 'write plugin html
