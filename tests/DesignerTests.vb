@@ -1,6 +1,7 @@
 Imports gfUserInterface
 
 ''' <summary>The designer's own classes, joined as frmMain joins them.</summary>
+<Collection("designer")>
 Public Class DesignerTests
 
     <Fact>

@@ -176,6 +176,11 @@ Partial Public Class frmAbout
         End Try
     End Sub
 
+    ' Shown as a splash the form is modeless, where Close's DialogResult alone does not close it.
+    Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click
+        Me.Close()
+    End Sub
+
     Private Sub timAutoClose_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timAutoClose.Tick
         Try
             Me.Close()

@@ -97,8 +97,13 @@ Public Class frmError
         Dim sReportFile As String
         sReportFile = ExtendedErrorHandler.DefaultReportFile
         ExtendedErrorHandler.GenerateErrorReport(mEx, sReportFile)
-        ' The report path is passed to Notepad as its argument.
-        Process.Start("Notepad.exe ", sReportFile)
+        ' The report path is passed to Notepad as its argument; where Notepad cannot be started
+        ' the failure is presented as any other, and the designer carries on.
+        Try
+            Process.Start("Notepad.exe ", sReportFile)
+        Catch ex As Exception
+            ui.PresentError(ex, "", "")
+        End Try
         Me.Cursor = Cursors.Default
 
     End Sub

@@ -18,7 +18,7 @@ Public Class frmToolProperties
     'Client settings handler
     Private moSettingsDoc As mshtml.HTMLDocument
 
-    Friend moClientSettings As ClientSettingsHandler
+    Private moClientSettings As ClientSettingsHandler
 
     Public Sub New()
         MyBase.New()
