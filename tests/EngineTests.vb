@@ -1,5 +1,8 @@
 Imports System.Runtime.Remoting
 
+' The tests share the clipboard, the display and port 59153, so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Starts the engine in this process once, as ServerStartup does, for the tests that talk to it.</summary>
 Public Class EngineFixture
     Public ReadOnly Engine As New NorrofenEngine.NORROFENEngine
