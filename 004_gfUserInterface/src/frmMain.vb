@@ -959,15 +959,15 @@ Public Class frmMain
                         oBrush = Brushes.Orange
                         bForeColor = True
 
-                    Case egfMessageCodes.Err, egfMessageCodes.Err, egfMessageCodes.Err
+                    Case egfMessageCodes.Err
                         oBrush = Brushes.Red
                         bForeColor = True
 
-                    Case egfMessageCodes.Information, egfMessageCodes.Information, egfMessageCodes.Information_Low
+                    Case egfMessageCodes.Information, egfMessageCodes.Information_Low
                         oBrush = Brushes.Gray
                         bForeColor = True
 
-                    Case egfMessageCodes.Success, egfMessageCodes.success
+                    Case egfMessageCodes.Success
                         oBrush = Brushes.Green
                         bForeColor = True
 
