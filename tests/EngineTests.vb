@@ -39,12 +39,7 @@ Public Class MessageSink
     End Function
 
     Public Function WaitFor(ByVal fTest As Func(Of Tuple(Of String, Guid, egfMessageCodes), Boolean), Optional ByVal iSeconds As Integer = 10) As Boolean
-        Dim dEnd As Date = Now.AddSeconds(iSeconds)
-        Do
-            If Received.Any(fTest) Then Return True
-            Threading.Thread.Sleep(50)
-        Loop Until Now > dEnd
-        Return False
+        Return PluginRig.WaitFor(Function() Received.Any(fTest), iSeconds)
     End Function
 End Class
 
