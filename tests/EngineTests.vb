@@ -139,6 +139,28 @@ Public Class EngineTests
         Assert.Contains("performance_counter_changes%PC%instance", sHTML)
     End Sub
 
+    ''' <summary>Runs a remoting call, failing the test if it does not answer within its limit.</summary>
+    Private Shared Function Within(Of T)(ByVal fCall As Func(Of T), Optional ByVal iSeconds As Integer = 30) As T
+        Dim oCall As Threading.Tasks.Task(Of T) = Threading.Tasks.Task.Run(fCall)
+        Assert.True(oCall.Wait(TimeSpan.FromSeconds(iSeconds)), "the engine did not answer")
+        Return oCall.Result
+    End Function
+
+    <Fact>
+    Public Sub CallsAndMessagesKeepFlowingForAWholeSession()
+        Dim oServer As igfServerInterface = moFixture.Client()
+        Within(Function() Enumerable.Range(1, 150).Select(Function(i) oServer.GetStatus()).Count(), 60)
+        Dim oSink As New MessageSink
+        Assert.True(Within(Function() oServer.SubscribeForEvents(oSink)))
+        Dim xChain As New XElement("on_event", New XAttribute("name", "on_timer"),
+                                   Enumerable.Range(1, 150).Select(Function(i) <action name="dummy_action"><param name="Value"><%= i %></param></action>))
+        Assert.True(Within(Function() oServer.UpdateWorkloadXML(<norrofen><trigger name="every"><param name="Run_When">1h</param><%= xChain %></trigger></norrofen>.ToString)))
+        Assert.True(Within(Function() oServer.StartServer()))
+        Assert.True(PluginRig.WaitFor(Function() oSink.Received.Where(Function(m) m.Item1.Contains(" VALUE=")).Select(Function(m) m.Item1).Distinct.Count = 150, 60))
+        Assert.True(Within(Function() oServer.StopServer(), 10))
+        Within(Function() oServer.Disconnect(oSink))
+    End Sub
+
     <Fact>
     Public Sub SettingsGroupOfUnknownToolAnswersNotFound()
         Dim oMessages As New SettingsGroupMessage("no_such_tool", "PC", "category", "", "change")

@@ -47,7 +47,7 @@ Public Class gfComInterface
         Public Const client_events_port As Integer = 0
         Public Const engine_name As String = "NORROFENEngine"
         Public Const client_events_name As String = "NORROFENEngineEvents"
-        Public Const remoting_over_http As Boolean = True
+        Public Const remoting_over_http As Boolean = False
         Public Const any_free_port As Integer = 0
 
 

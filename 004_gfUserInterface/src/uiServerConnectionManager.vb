@@ -540,17 +540,20 @@ Friend Class uiServerConnectionManager
         Dim oServerSinkProvider As New System.Runtime.Remoting.Channels.BinaryServerFormatterSinkProvider
 
         oServerSinkProvider.TypeFilterLevel = System.Runtime.Serialization.Formatters.TypeFilterLevel.Full
-        ' Mono's HTTP client allows two connections per host; calls and event subscriptions to one
-        ' engine need more at once, or the later ones wait until they time out.
-        System.Net.ServicePointManager.DefaultConnectionLimit = 100
 
         ' create a channel for this consumer
         Dim oProperties As New Hashtable
         oProperties.Add("port", 0)
         oProperties.Add("name", "NORROFENEngineEvents")
 
-        moRemotingChannelHTTP = New System.Runtime.Remoting.Channels.Http.HttpChannel(oProperties, oClientSinkProvider, oServerSinkProvider)
-        System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(moRemotingChannelHTTP)
+        ' over the transport the engine serves
+        If gfInterface.gfComInterface.gfRemotingSettings.remoting_over_http Then
+            moRemotingChannelHTTP = New System.Runtime.Remoting.Channels.Http.HttpChannel(oProperties, oClientSinkProvider, oServerSinkProvider)
+            System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(moRemotingChannelHTTP)
+        Else
+            moRemotingChannelTCP = New System.Runtime.Remoting.Channels.Tcp.TcpChannel(oProperties, oClientSinkProvider, oServerSinkProvider)
+            System.Runtime.Remoting.Channels.ChannelServices.RegisterChannel(moRemotingChannelTCP)
+        End If
 
     End Sub
     Public Sub UnregisterRemotingEventsChannels()

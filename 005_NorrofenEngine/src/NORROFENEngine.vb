@@ -65,11 +65,14 @@ Public Class NORROFENEngine
         Dim objProps As Hashtable = New Hashtable
         objProps.Add("port", gfComInterface.gfRemotingSettings.engine_port)
         objProps.Add("name", gfComInterface.gfRemotingSettings.engine_name)
-        ' Engine events go back to clients over HTTP; the default of 2 connections per host stalls them.
-        System.Net.ServicePointManager.DefaultConnectionLimit = 100
 
-        ' Create the channel
-        Dim objChannel As HttpChannel = New HttpChannel(objProps, objCSP, objSFSP)
+        ' Create the channel the settings name
+        Dim objChannel As IChannel
+        If gfComInterface.gfRemotingSettings.remoting_over_http Then
+            objChannel = New HttpChannel(objProps, objCSP, objSFSP)
+        Else
+            objChannel = New Tcp.TcpChannel(objProps, objCSP, objSFSP)
+        End If
 
         ' Register the channel
         ChannelServices.RegisterChannel(objChannel)
