@@ -120,7 +120,7 @@ Public Class gfTaskManager
 
         If Not mbTestBed Then
             If IO.File.Exists(WorkloadFilename) Then
-                IO.File.Move(WorkloadFilename, WorkloadFilename & ".backup" & Now.ToString("dd-MMM-yyyy_HH-mm-ss-fff"))
+                IO.File.Move(WorkloadFilename, WorkloadFilename & ".backup" & Now.ToString("dd-MMM-yyyy_HH-mm-ss-fffffff"))
             End If
             moWorkloadXML.Save(WorkloadFilename)
         End If
