@@ -171,7 +171,7 @@ Namespace Global.AxSHDocVw
             Return If(oAttr.ContainsKey(sName), oAttr(sName), "")
         End Function
 
-        ''' <summary>The value of the selected option, else of the first.</summary>
+        ''' <summary>The value of the last selected option, as a browser posts it, else of the first.</summary>
         Public Function SelectValue(ByVal sText As String, ByVal oSelect As Match) As String
             Dim iClose As Integer = sText.IndexOf("</select", oSelect.Index, StringComparison.OrdinalIgnoreCase)
             If iClose < 0 Then iClose = sText.Length
@@ -180,7 +180,6 @@ Namespace Global.AxSHDocVw
                 Dim oAttr As Dictionary(Of String, String) = Attributes(m.Groups(1).Value)
                 Dim sOption As String = If(oAttr.ContainsKey("value"), oAttr("value"), HttpUtility.HtmlDecode(m.Groups(2).Value).Trim())
                 If sValue Is Nothing OrElse oAttr.ContainsKey("selected") Then sValue = sOption
-                If oAttr.ContainsKey("selected") Then Exit For
             Next
             Return If(sValue, "")
         End Function

@@ -24,9 +24,7 @@ Public Class DesignerTests
             ' Every plug-in the server sent stands in the toolbox, under a tab of its group.
             Dim oPlugins As New Xml.XmlDocument
             oPlugins.LoadXml(oManager.PluginManager.GetXML)
-            If IO.Directory.Exists(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "plugins")) Then
-                Assert.NotEmpty(oPlugins.DocumentElement.ChildNodes)
-            End If
+            Assert.NotEmpty(oPlugins.DocumentElement.ChildNodes)
             For Each oNode As Xml.XmlNode In oPlugins.DocumentElement.ChildNodes
                 Dim sName As String = oNode.Attributes("name").Value
                 Assert.True(frm.Toolbox.ContainsItem(sName), sName)

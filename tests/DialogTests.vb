@@ -55,7 +55,7 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub ScheduleGroupIsRewrittenAndEngineGroupShowsItsPickers()
+    Public Sub ScheduleGroupIsRewrittenAndEngineGroupPickersAreChosenAndSaved()
         Using frm As New frmMain, frmProps As New frmToolProperties
             Dim oServer As uiServer = Connect(frm)
             Dim oTask As New uiTask(oServer, oServer.PlugInManager.GetPlugIn("folder_stalls"), 1)
@@ -66,9 +66,23 @@ Public Class DialogTests
             oDoc.body.innerHTML = oDoc.body.innerHTML.Replace("Directory' value=''", "Directory' value='/tmp'").Replace("Extensions' value=''", "Extensions' value='txt'")
             frmProps.cmdOK.PerformClick()
             Assert.Equal("EVERY 7n", oTask.Trigger("Run_When"))
-            ' Another group comes from the engine's plug-in: the counter pickers.
-            oDoc = ShowPage(frmProps, New uiTask(oServer, oServer.PlugInManager.GetPlugIn("performance_counter_changes"), 2).Trigger, oSettings)
+            ' Another group comes from the engine's plug-in: the counter pickers. Each choice the user
+            ' edits into the page refreshes the group from the plug-in; OK keeps the three.
+            Dim oPC As New uiTask(oServer, oServer.PlugInManager.GetPlugIn("performance_counter_changes"), 2)
+            oDoc = ShowPage(frmProps, oPC.Trigger, oSettings)
             Assert.Contains("<select name='0%PC%category'", oDoc.getElementById("0%PC").innerHTML)
+            Dim alParams As New ArrayList
+            oPC.Trigger.AppendSettings(alParams)
+            Dim txtPage As TextBox = frmProps.Controls.OfType(Of AxSHDocVw.AxWebBrowser).First.Controls.OfType(Of TextBox).First
+            For Each sChoice As String In {"Processor", "_Total", "% Processor Time"}
+                Assert.Contains("<option value='" & sChoice & "'>", txtPage.Text)
+                txtPage.Text = txtPage.Text.Replace("<option value='" & sChoice & "'>", "<option value='" & sChoice & "' selected>")
+                Assert.False(PropertyUtils.ValidateParameters(oSettings, alParams, Nothing, Nothing))
+            Next
+            txtPage.Text = txtPage.Text.Replace("PC%value' value=''", "PC%value' value='50'").Replace("WHEN%interval' value=''", "WHEN%interval' value='5'")
+            frmProps.cmdOK.PerformClick()
+            Assert.False(frmProps.Visible)
+            Assert.Equal({"Processor", "_Total", "% Processor Time"}, {oPC.Trigger("Category"), oPC.Trigger("Instance"), oPC.Trigger("Counter")})
         End Using
     End Sub
 
@@ -96,7 +110,7 @@ Public Class DialogTests
         Dim sReport As String = ExtendedErrorHandler.GenerateErrorReport(New InvalidOperationException("forced"))
         Assert.Contains("Message = forced", sReport)
         Assert.Contains("Computer Name = " & Net.Dns.GetHostName, sReport)
-        Assert.Contains("WMI information", sReport)
+        Assert.Contains(" Version = " & ui.version, sReport)
     End Sub
 
 End Class

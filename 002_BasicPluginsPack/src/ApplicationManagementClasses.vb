@@ -415,7 +415,7 @@ End Class
 			Dim oProcess As Process
 			For Each oProcess In Process.GetProcesses
 				' on_stopped is raised once for each matching process that is not responding.
-				' An eStop result leaves the loop before the back-off time is set.
+				' A Return_StopProcessingAll result leaves the loop before the back-off time is set.
 				If ProcessNameMatches(oProcess, msProcessName) AndAlso Not oProcess.Responding Then
 					If Raise_Event(on_stopped, Nothing) = gfAction.eReturnCode.Return_StopProcessingAll Then Exit For
 					msDontCheckUntil = Now().AddSeconds(miCheckAgainAfter)
@@ -464,7 +464,7 @@ End Class
 			For Each oProcess In Process.GetProcesses
 				If ProcessNameMatches(oProcess, msProcessName) Then
 					' The back-off is set before raising the event, so it still applies when
-					' the handler answers eStop.
+					' the handler answers Return_StopProcessingAll.
 					msDontCheckUntil = Now().AddSeconds(miCheckAgainAfter)
 					If Raise_Event(on_started, Nothing) = gfAction.eReturnCode.Return_StopProcessingAll Then Exit For
 				End If
@@ -539,8 +539,9 @@ End Class
 			Raise_Message(String.Format("{0} PROCESS {1}{2} WAIT FOR {3}secs", ClassName, Application_Name, Process_Id, Wait_For), egfMessageCodes.Information)
 			Dim aoProcess() As Process
 			' A non-zero Process_Id takes priority over Application_Name. GetProcessById
-			' throws when no such process exists, and the catch turns that into eError. A name
-			' matching nothing gives an empty array and succeeds without doing anything.
+			' throws when no such process exists, and the catch turns that into
+			' Return_StopProcessingThis. A name matching nothing gives an empty array and
+			' succeeds without doing anything.
 			If Process_Id <> 0 Then
 				ReDim aoProcess(0)
 				aoProcess(0) = Process.GetProcessById(Process_Id)

@@ -21,7 +21,8 @@ Public Class copy_file
 
             Raise_Message(System.String.Format("{0} FROM {1} TO {2}", ClassName, From_File, To_File), gfInterface.egfMessageCodes.Information)
 
-            ' Failure is logged as a message, not raised as an error, and returns Unknown.
+            ' Failure is logged as a message, not raised as an error, and returns
+            ' Return_StopProcessingThis.
             If Not gfInterface.Utils.CreateAllDirectories(To_File) Then
                 Raise_Message(ClassName & " Could not create destination directory.", gfInterface.egfMessageCodes.Err)
                 Exit Function

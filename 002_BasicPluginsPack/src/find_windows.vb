@@ -22,7 +22,7 @@
       <System.ComponentModel.Description("Delimiter for the {window_text} value.")> Optional ByVal Text_Delimiter As String = " " _
       ) As eReturnCode
         Dim eResult As eReturnCode
-        ' The result stays NotOK if anything below throws.
+        ' The result stays Return_StopProcessingThis if anything below throws.
         Execute = eReturnCode.Return_StopProcessingThis
         Try
             Raise_Message(String.Format("{0} {1}", ClassName, Window_Caption), gfInterface.egfMessageCodes.Information_Low)
@@ -43,8 +43,9 @@
                     Raise_SetValue(found_parent_window_text, oWindow.msParentWindowText, False, False)
                     ' The values are set first, so the handler reads this window's details.
                     eResult = Raise_Event(for_each_window, Nothing)
-                    ' Kill aborts at once. NotOK stops the loop but is still returned. Any other
-                    ' result continues, and the last handler's result is returned.
+                    ' Return_StopProcessingAll aborts at once. Return_StopProcessingThis stops the loop
+                    ' but is still returned. Any other result continues, and the last handler's result
+                    ' is returned.
                     Select Case eResult
                         Case eReturnCode.Return_StopProcessingAll
                             Return eReturnCode.Return_StopProcessingAll

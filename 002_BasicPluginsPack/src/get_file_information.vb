@@ -31,7 +31,7 @@ Public Class get_file_information
         Try
 
             ' GetVersionInfo throws for a missing file, so no value is set and the result stays
-            ' Unknown.
+            ' Return_StopProcessingThis.
             moVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(File)
 
             ' Values are set in this order; an exception midway leaves the earlier ones set and

@@ -116,7 +116,7 @@ Public Class move_file
             Raise_Error(FormatError(ex))
         End Try
 
-        ' Unknown when nothing moved, including the early exits for empty input.
+        ' Return_StopProcessingThis when nothing moved, including the early exits for empty input.
         Return mReturn
 
     End Function

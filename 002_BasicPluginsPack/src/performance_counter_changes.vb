@@ -118,10 +118,6 @@ Public Class performance_counter_changes
         End Try
     End Function
 
-    ''' <summary>
-    ''' Builds the cascading settings page: category, then instance, then counter, then operator and
-    ''' value. Each row appears only once the row above has a selection.
-    ''' </summary>
     ''' <summary>The category's help text, or none where the runtime lacks the call behind it (Mono 6.8).</summary>
     Private Shared Function CategoryHelp(ByVal oCategory As PerformanceCounterCategory) As String
         Try
@@ -131,6 +127,10 @@ Public Class performance_counter_changes
         End Try
     End Function
 
+    ''' <summary>
+    ''' Builds the cascading settings page: category, then instance, then counter, then operator and
+    ''' value. Each row appears only once the row above has a selection.
+    ''' </summary>
     Private Shared Function HandleSettingsGroup_PC(ByVal oMessages As gfInterface.gfComInterface.SettingsGroupMessage, ByRef oValues() As Object, ByRef bValid As Boolean) As String
         ' The codes in the first column must match the Select Case in OnTimer.
         Dim anOperators(,) As String = _

@@ -61,8 +61,8 @@
                     Raise_SetValue(found_window_class, oWindow.msWindowClass, False, False)
                     Raise_SetValue(found_window_text, oWindow.msWindowText, False, False)
                     Raise_SetValue(found_parent_window_text, oWindow.msParentWindowText, False, False)
-                    ' Kill from a handler skips the remaining windows for this tick. Any other
-                    ' result goes on to the next window.
+                    ' Return_StopProcessingAll from a handler skips the remaining windows for this
+                    ' tick. Any other result goes on to the next window.
                     If Raise_Event(for_each_window, Nothing) = gfCore.gfAction.eReturnCode.Return_StopProcessingAll Then
                         Exit For
                     End If
