@@ -102,10 +102,18 @@ Public Class PluginTests
         IO.Directory.CreateDirectory(R.P("in/sub"))
         IO.File.WriteAllText(R.P("in/sub/x.txt"), "x")
         IO.File.WriteAllText(R.P("in/y.dat"), "y")
+        IO.Directory.CreateDirectory(R.P("done"))
+        IO.Directory.CreateDirectory(R.P("in/sub/deep"))
+        For Each sName As String In {"in/done.txt", "done/done.txt", "in/future.txt"}
+            IO.File.WriteAllText(R.P(sName), "z")
+        Next
+        IO.File.SetLastWriteTime(R.P("in/future.txt"), Now.AddDays(2))
         Dim oArrives As gfTrigger = R.Trigger(<trigger name="file_arrives"><param name="Root_Directory"><%= R.P("in") %></param><param name="Extensions">*.txt</param><param name="Run_When">EVERY 1s</param>
+                                                  <param name="Not_In"><%= R.P("done") %></param><param name="Dated_Before"><%= Now.AddDays(1).ToString("yyyy-MM-dd HH:mm") %></param><param name="Dir_Level_To">2</param>
                                                   <on_event name="for_each"><%= Act("move_file", "From_File", "{filepath}", "To_File", R.P("out/{filename}")) %></on_event>
                                                   <on_event name="excluded_file"><%= Act("set_value", "Value_Name", "excluded", "Value", "yes") %></on_event></trigger>)
         IO.File.Create(R.P("in/late.txt")).Close()
+        IO.File.WriteAllText(R.P("in/sub/deep/w.txt"), "w")
         Threading.Thread.Sleep(1000)
         IO.File.WriteAllText(R.P("in/late.txt"), "grown after its Created event")
         For i As Integer = 1 To 2
@@ -116,6 +124,9 @@ Public Class PluginTests
         Assert.True(IO.File.Exists(R.P("out/x.txt")))
         Assert.True(IO.File.Exists(R.P("out/late.txt")))
         Assert.False(IO.File.Exists(R.P("in/sub/x.txt")))
+        Assert.False(IO.File.Exists(R.P("out/done.txt")))
+        Assert.False(IO.File.Exists(R.P("out/future.txt")))
+        Assert.False(IO.File.Exists(R.P("out/w.txt")))
         Assert.Equal("yes", oArrives.Values("excluded"))
 
         Dim oStalls As gfTrigger = R.Trigger(<trigger name="folder_stalls"><param name="Root_Directory"><%= R.P("out") %></param><param name="Extensions">txt</param><param name="Run_When">EVERY 1s</param>
@@ -129,12 +140,15 @@ Public Class PluginTests
     <Fact>
     Public Sub FileActionsCopyMoveListsReadAndDelete()
         IO.File.WriteAllText(R.P("a.txt"), "a")
+        IO.File.WriteAllText(R.P("c.txt"), "c")
         Dim htValues As Hashtable = R.Run(Act("copy_file", "From_File", R.P("a.txt"), "To_File", R.P("x/b.txt")),
                                           <action name="move_file"><param name="From_File"><%= R.P("x/b.txt") & ";" & R.P("nope.txt") %></param><param name="To_File"><%= R.P("y/b.txt") & ";" & R.P("y/nope.txt") %></param>
                                               <on_event name="on_source_missing"><%= Act("set_value", "Value_Name", "missing", "Value", "{current_source_file}") %></on_event></action>,
                                           Act("get_file_information", "File", R.P("y/b.txt")),
-                                          Act("delete_file", "From_File", R.P("a.txt") & ";" & R.P("gone.txt"), "Skip_Errors", "false"))
-        Assert.True(IO.File.Exists(R.P("y/b.txt")))
+                                          Act("delete_file", "From_File", R.P("a.txt") & ";" & R.P("gone.txt"), "Skip_Errors", "false"),
+                                          Act("move_file", "From_File", R.P("y/b.txt") & ";" & R.P("c.txt"), "To_File", R.P("z")))
+        Assert.Equal("a", IO.File.ReadAllText(R.P("z/b.txt")))
+        Assert.Equal("c", IO.File.ReadAllText(R.P("z/c.txt")))
         Assert.False(IO.File.Exists(R.P("a.txt")))
         Assert.Equal(R.P("nope.txt"), htValues("missing"))
     End Sub
@@ -171,9 +185,10 @@ Public Class PluginTests
     <Fact>
     Public Sub ProcessesAreStartedWatchedAndClosed()
         Dim sName As String = "nsl" & New Random().Next(100000, 999999)
-        IO.File.Copy("/bin/sleep", R.P(sName))
+        IO.File.Copy("/bin/sh", R.P(sName))
         Process.Start("chmod", "+x " & R.P(sName)).WaitForExit()
-        Dim iPid As Integer = R.Run(Act("start_application", "Application", R.P(sName), "Arguments", "30"))("new_process_id")
+        Dim sScript As String = "-c ""trap 'sleep 1; echo x > " & R.P("closed") & "; exit' TERM; while :; do sleep 0.2; done"""
+        Dim iPid As Integer = R.Run(Act("start_application", "Application", R.P(sName), "Arguments", sScript))("new_process_id")
         Dim aWatch() As gfTrigger = {R.Watch("application_starts", "on_started", "Application_Name", sName & ".exe", "Run_Every", "1"),
                                      R.Watch("application_timesout", "on_timed_out", "Application_Name", sName, "Maximum_Run_Time", "0"),
                                      R.Watch("application_stops", "on_stopped", "Application_Name", sName)}
@@ -185,6 +200,7 @@ Public Class PluginTests
         Assert.Equal("yes", aWatch(1).Values("fired"))
         R.Run(Act("close_application", "Process_Id", iPid, "Wait_For", "5"))
         Assert.Empty(Process.GetProcessesByName(sName))
+        Assert.True(IO.File.Exists(R.P("closed")))
         Dim oCloses As gfTrigger = R.Watch("application_closes", "on_closed", "Application_Name", sName)
         oCloses.OnTimer()
         Assert.Equal("yes", oCloses.Values("fired"))
@@ -231,6 +247,7 @@ Public Class PluginTests
         Assert.Equal(R.P("set/red.png"), htValues("matched"))
         Assert.Equal(7.0F, htValues("result"))
         Assert.False(htValues.ContainsKey("wrong"))
+        Assert.False(R.Run(Act("calculate", "Expression", "System.Environment.GetEnvironmentVariables().Count", "Value_Name", "refused")).ContainsKey("refused"))
         Assert.True(R.Sink.WaitFor(Function(m) m.Item3 = egfMessageCodes.Err AndAlso m.Item1.Contains("calculate")))
     End Sub
 

@@ -31,13 +31,19 @@ Public Class WMIServices
 		Search = New ManagementObjectSearcher(Wmiscope, WmiQuery)
 		Results = Search.Get()
 		Dim mo As ManagementObject
-		For Each mo In Results
-			Dim strDate As String = mo.GetPropertyValue("LastBootUpTime")
-			Dim dtmLastBoot As Date = ToDateTime(strDate)
-			Dim dtmSystemUpTime As System.TimeSpan = Date.Now.Subtract(dtmLastBoot)
-			Return dtmSystemUpTime
+		Try
+			For Each mo In Results
+				Dim strDate As String = mo.GetPropertyValue("LastBootUpTime")
+				Dim dtmLastBoot As Date = ToDateTime(strDate)
+				Dim dtmSystemUpTime As System.TimeSpan = Date.Now.Subtract(dtmLastBoot)
+				mo.Dispose()
+				Return dtmSystemUpTime
 
-		Next
+			Next
+		Finally
+			Results.Dispose()
+			Search.Dispose()
+		End Try
 	End Function
 
 
@@ -512,7 +518,7 @@ End Class
 			If ProcessNameMatches(oProcess, msProcessName) Then
 				' DateDiff counts whole seconds, so the event fires only once the run time
 				' strictly exceeds Maximum_Run_Time.
-				If DateDiff(DateInterval.Second, oProcess.StartTime, Now) > miMaximum_Run_Time Then
+				If DateDiff(DateInterval.Second, ProcessStartTime(oProcess), Now) > miMaximum_Run_Time Then
 					If Raise_Event(on_timed_out, Nothing) = gfAction.eReturnCode.Return_StopProcessingAll Then Exit For
 				End If
 			End If
@@ -553,9 +559,8 @@ End Class
 			Dim oProcess As Process
 			For Each oProcess In aoProcess
 				' Kill runs whenever CloseMainWindow returns False (no main window) or the
-				' process has not exited when HasExited is read. Nothing waits between posting
-				' the close and that check.
-				If Not oProcess.CloseMainWindow OrElse Not oProcess.HasExited Then
+				' process has not exited within Wait_For seconds of the close.
+				If Not oProcess.CloseMainWindow OrElse Not oProcess.WaitForExit(Wait_For * 1000) Then
 					luTimeout = Now.AddSeconds(Wait_For)
 					oProcess.Kill()
 					' The body runs at least once, so a Wait_For of 0 still sleeps 500 ms.
@@ -609,6 +614,7 @@ End Class
 			Else
 				Raise_SetValue(new_process_id, op.Id, False, False)
 			End If
+			op.Dispose()
 			Execute = gfAction.eReturnCode.Return_KeepProcessing
 		Catch ex As System.Exception
 			Raise_Error(gfInterface.FormatError(ex))
@@ -628,6 +634,20 @@ Friend Module ProcessNames
 			Return oProcess.ProcessName.ToLower Like sPattern
 		Catch ex As InvalidOperationException
 			Return False
+		End Try
+	End Function
+
+	''' <summary>
+	''' The process's start time, or Now where it cannot be read (a process of another account or an
+	''' elevated one, or one that has ended), so that it does not time out.
+	''' </summary>
+	Function ProcessStartTime(ByVal oProcess As Process) As Date
+		Try
+			Return oProcess.StartTime
+		Catch ex As ComponentModel.Win32Exception
+			Return Now
+		Catch ex As InvalidOperationException
+			Return Now
 		End Try
 	End Function
 End Module

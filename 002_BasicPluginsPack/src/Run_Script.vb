@@ -3,6 +3,12 @@ Imports gfInterface
 Imports System.ComponentModel
 
 Public Class run_script
+    ''' <summary>
+    ''' A calculation: numbers, arithmetic operators, Mod, parentheses, commas and the members of
+    ''' System.Math, e.g. "2*3+System.Math.Sqrt(16)". Nothing else is compiled.
+    ''' </summary>
+    Private Shared ReadOnly moCalculation As New System.Text.RegularExpressions.Regex("^(\s|\d|\.|(?<=\d)E|[-+*/\\^(),]|\bMod\b|\bSystem\.Math\.[A-Z]+\b)*$", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+
     Private Shared Function Eval(ByVal sExpression As String) As Object
         Dim cc As New Microsoft.VisualBasic.VBCodeProvider
         Dim icc As System.CodeDom.Compiler.ICodeGenerator
@@ -15,6 +21,7 @@ Public Class run_script
         Dim sb As System.Text.StringBuilder
         Dim w As System.IO.TextWriter
         Dim tt As Type
+        If Not moCalculation.IsMatch(sExpression) Then Throw New ArgumentException(String.Format("'{0}' is not a calculation.", sExpression))
         icc = cc.CreateGenerator
         SourceFile = "MyClass.vb"
         OutputAssembly = "MyClass.dll"

@@ -16,7 +16,7 @@ Class Tester
             path = New ManagementPath
             path.Server = "."
             path.NamespacePath = "root\cimv2"
-            path.RelativePath = "Win32_LogicalFileSecuritySetting.Path='c:\\tmp"
+            path.RelativePath = "Win32_LogicalFileSecuritySetting.Path='c:\\tmp'"
 
             Dim thisObject As ManagementObject
             thisObject = New ManagementObject(path)
@@ -116,7 +116,7 @@ Class Tester
             flags = DirectCast(ace("AccessMask"), UInt32)
 
             Dim cnt As Integer
-            cnt = Convert.ToInt32(flags)
+            cnt = BitConverter.ToInt32(BitConverter.GetBytes(flags), 0)
             Dim result As Boolean
             Dim mask As New BitArray(New Integer() {cnt})
             Dim indx As Integer

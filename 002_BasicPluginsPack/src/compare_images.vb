@@ -92,6 +92,8 @@ Public Class compare_images
             End If
         Catch ex As Exception
             Raise_Error(Utils.FormatError(ex))
+        Finally
+            If Not image Is Nothing Then image.Dispose()
         End Try
     End Function
 

@@ -119,7 +119,8 @@ Public Class file_arrives
       End Sub
    End Structure
 
-   Private malFileList As New ArrayList()
+   ' Synchronized: the watcher's thread adds to the list while the timer's thread works through it.
+   Private malFileList As ArrayList = ArrayList.Synchronized(New ArrayList())
    Private msRoot_Directory As String
    Private malExtensions As ArrayList
    Private msNot_In As String
@@ -318,7 +319,8 @@ Public Class file_arrives
    Public Sub HandleFileChange(ByVal source As Object, _
 ByVal e As System.IO.FileSystemEventArgs)
 
-      If e.ChangeType = IO.WatcherChangeTypes.Created Then
+      ' A created directory is no file to queue; the files made in it raise their own events.
+      If e.ChangeType = IO.WatcherChangeTypes.Created AndAlso IO.File.Exists(e.FullPath) Then
          ' The record captures size, dates and name at event time. Later checks reread the file
          ' from disk.
          Me.malFileList.Add(New tFileRec(New IO.FileInfo(e.FullPath)))
@@ -414,8 +416,9 @@ ByVal e As System.IO.FileSystemEventArgs)
          If Not asLevelNames Is Nothing Then
             ' For root C:\in and directory C:\in\acme\2024, Level_Names(0) gets "acme" and
             ' Level_Names(1) gets "2024". Branch parts beyond the supplied names are ignored.
-            sBranch = dirType.Substring(sRootDir.Length + 1)
-            asBranch = sBranch.Split("\")
+            ' A file in the root itself gives an empty branch.
+            sBranch = Mid(dirType, Len(sRootDir) + 2)
+            asBranch = sBranch.Split(IO.Path.DirectorySeparatorChar)
             For iIndex = 0 To UBound(asBranch)
                If UBound(asLevelNames) >= iIndex Then
                   Me.Raise_SetValue(New gfValueClass(asLevelNames(iIndex)), asBranch(iIndex), False, True)
@@ -519,7 +522,7 @@ ByVal e As System.IO.FileSystemEventArgs)
       sBranch = uFile.Path.Substring(sRoot.Length)
       ' Depth counts path segments below the root, with root = 1. For root C:\in, a file in C:\in
       ' gives "" (1 segment), and one in C:\in\a gives "\a" (2 segments).
-      lLevel = sBranch.Split("\").Length
+      lLevel = sBranch.Split(IO.Path.DirectorySeparatorChar).Length
       isDirectoryInRange = isDirectoryInRange(lLevel, lProcessFromLevel, lProcessToLevel)
    End Function
 
@@ -577,6 +580,8 @@ ByVal e As System.IO.FileSystemEventArgs)
       Else
          isDateInRange = uFile.LastModifiedDate > dDatedAfter
       End If
+      ' Nor, for Dated_Before, an upper one.
+      If dDatedBefore <> New Date() AndAlso uFile.LastModifiedDate >= dDatedBefore Then isDateInRange = False
    End Function
 
    Private Function isStable(ByRef uFile As tFileRec, ByVal lStable_For As Long) As Object
@@ -614,6 +619,7 @@ ByVal e As System.IO.FileSystemEventArgs)
    Private Function isFileNotIn(ByVal uFile As tFileRec, ByVal sNotIn As String) As Boolean
       Dim sNotInBy As String
       If sNotIn.Length > 0 Then
+         sNotInBy = IO.Path.Combine(sNotIn, uFile.Filename)
          isFileNotIn = Not System.IO.File.Exists(sNotInBy)
       Else
          isFileNotIn = True

@@ -66,7 +66,13 @@ Public Class FindWindows
                 Dim oProcessThread As ProcessThread
                 For Each oProcessThread In oProcess.Threads
                     moProcessThread = oProcessThread
-                    Trace.WriteLine(" Thread:" & oProcessThread.StartTime & " " & oProcessThread.Id)
+                    Try
+                        Trace.WriteLine(" Thread:" & oProcessThread.StartTime & " " & oProcessThread.Id)
+                    Catch ex As ComponentModel.Win32Exception
+                        ' Another account's or an elevated process gives no start time.
+                    Catch ex As InvalidOperationException
+                        ' Nor does a thread that has ended.
+                    End Try
 
                     ' Visits the thread's non-child windows; the callback returns True so all of
                     ' them are seen. moCurrentProcess and moProcessThread are set beforehand

@@ -49,12 +49,12 @@ Public Class move_file
             masDestinationFile = To_File.Split(";")
 
             If masDestinationFile.Length <> masSourceFile.Length Then
-                ' With one destination and several sources, every source is given the same
-                ' destination text.
+                ' With one destination and several sources, the destination is the directory
+                ' they all move into, each keeping its file name.
                 If masDestinationFile.Length = 1 And masSourceFile.Length > 1 Then
-                    ReDim masDestinationFile(masSourceFile.Length)
+                    ReDim masDestinationFile(masSourceFile.Length - 1)
                     For li = 0 To masDestinationFile.Length - 1
-                        masDestinationFile(li) = To_File
+                        masDestinationFile(li) = IO.Path.Combine(To_File, IO.Path.GetFileName(masSourceFile(li)))
                     Next
                 Else
                     Raise_Error("Cannot move one file into multiple directories")

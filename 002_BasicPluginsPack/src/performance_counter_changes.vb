@@ -35,7 +35,8 @@ Public Class performance_counter_changes
         <Handler("client-WHEN"), Description("When to check the performance counter")> Optional ByVal Run_When As String = "5s", _
         <Description("Delay before rechecking.")> Optional ByVal Recheck_Delay As String = "30s")
         msCategory = Category
-        msInstance = Instance
+        ' The settings page stores "*" for a category without instances, whose counter takes none.
+        msInstance = IIf(Instance = "*", "", Instance)
         msCounter = Counter
         msOperator = [Operator]
         msngThreshold = Threshold

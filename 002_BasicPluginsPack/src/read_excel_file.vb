@@ -106,6 +106,7 @@ Imports gfInterface.Utils
                 Raise_Event(no_data, Nothing)
 
             End If
+            mReturn = eReturnCode.Return_KeepProcessing
 
         Catch ex As Exception
             Raise_Error(FormatError(ex))

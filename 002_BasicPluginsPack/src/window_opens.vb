@@ -51,6 +51,8 @@
                 ' runs again and again while no window matches.
                 Raise_Event(on_not_found, Nothing)
             Else
+                ' As in application_starts, the next search waits Check_Again_After seconds.
+                msDontCheckUntil = Now().AddSeconds(miCheckAgainAfter)
                 Dim oWindow As found_window
                 For Each oWindow In oFoundWindows
                     ' All six values are set before the event, so the handler sees only this
