@@ -11,6 +11,7 @@ Public Class ExtendedErrorHandler
         Dim frm As New frmError(sCaption, sErrorMessage, sHelpText, Ex, sEmailTo)
         Dim Result As DialogResult
         Result = frm.ShowDialog(hOwner)
+        frm.Dispose()
         ShowError = Result
     End Function
 
@@ -95,8 +96,11 @@ Public Class ExtendedErrorHandler
             End If
 
             sw = File.CreateText(sReportFile)
-            sw.Write(sReport)
-            sw.Close()
+            Try
+                sw.Write(sReport)
+            Finally
+                sw.Close()
+            End Try
 
         Catch ex As Exception
             MsgBox("Could not generate an error report.")

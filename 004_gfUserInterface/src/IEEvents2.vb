@@ -123,14 +123,13 @@ Public Class IEEvents2
     End Sub
 
     ''' <summary>
-    ''' Only titles whose first character is "%" are decoded as feedback. Text(0) needs a
-    ''' non-empty title.
+    ''' Only titles whose first character is "%" are decoded as feedback. An empty title is none.
     ''' </summary>
     Public Sub TitleChange(ByVal Text As String) Implements DWebBrowserEvents2.TitleChange
         'Use the title to set up feed back
         ' so use a tagging system
 
-        If Text(0) = "%" Then
+        If Text <> "" AndAlso Text(0) = "%" Then
             'We have feedback
             RaiseEvent FormFeedBack(ClientSettingsHandler.DecodeFormSubmitLine(Text))
         End If

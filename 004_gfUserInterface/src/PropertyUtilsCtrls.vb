@@ -33,8 +33,14 @@ Module PropertyUtilsCTRLS
         ' Remove any existing parameters/comments/add button handlers
         DisposeParamButtonHandlers(panParams, oCommentHandler, oAddValueHandler)
 
-        ' Then remove all the controls
+        ' Then remove all the controls, and dispose them with their tooltips
+        Dim aoOldControls(panParams.Controls.Count - 1) As Control
+        panParams.Controls.CopyTo(aoOldControls, 0)
         panParams.Controls.Clear()
+        For Each oOldControl As Control In aoOldControls
+            oToolTip.SetToolTip(oOldControl, Nothing)
+            oOldControl.Dispose()
+        Next
 
         For iCount = 0 To oParameters.Count - 1
             ParamHandler = oParameters.Item(iCount)

@@ -174,6 +174,11 @@ Public Class UIutils
     myFormat = New StringFormat()
     myFormat.Alignment = eHorizonalAlign
     myFormat.LineAlignment = eVerticalAlignment
+    ' The outline is drawn round the text's path first, and the text is filled over it.
+    If Not penOutliner Is Nothing Then
+      path.AddString(sText, drawFont.FontFamily, CInt(drawFont.Style), oCanvas.DpiY * drawFont.SizeInPoints / 72, oRect, myFormat)
+      oCanvas.DrawPath(penOutliner, path)
+    End If
     oCanvas.DrawString(sText, drawFont, oBrush, oRect, myFormat)
   End Sub
 
@@ -186,9 +191,9 @@ Public Class UIutils
   End Function
 
   Public Shared Sub SendEmail(ByVal sToAddress As String, ByVal sSubject As String, ByVal sBody As String, Optional ByVal sAttachment As String = Nothing)
-    ' Subject and body are inserted as given, so an "&" or "#" in them changes how the mailto link
-    ' is split. An empty attachment parameter is still appended when none is passed.
-    Process.Start("Mailto:" + sToAddress + "?subject=" & sSubject & "&body=" & sBody + "&attachment=" + sAttachment)
+    ' Subject and body are escaped, so an "&", "#", space or line break in them stays in its field.
+    ' An empty attachment parameter is still appended when none is passed.
+    Process.Start("Mailto:" + sToAddress + "?subject=" & Uri.EscapeDataString(sSubject) & "&body=" & Uri.EscapeDataString(sBody) + "&attachment=" + sAttachment)
   End Sub
 
   Public Shared Sub CreateStartUpShortCut(ByVal sApp As String)

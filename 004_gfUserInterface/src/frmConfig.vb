@@ -30,6 +30,9 @@ Public Class frmConfig
 
     ''<summary>Save and apply new changes to ui settings</summary>
     Private Sub ApplyChanges()
+        ' The fonts replaced below are disposed once the workflows are redrawn with the new ones.
+        Dim oOldFont As Font = ui.drawFont
+        Dim oOldFontBold As Font = ui.drawFontBold
         ' CInt throws on non-numeric or empty text and rounds fractions to the nearest even
         ' number, e.g. "2.5" becomes 2.
         ui.iconWidth = CInt(txtIconWidth.Text)
@@ -52,6 +55,8 @@ Public Class frmConfig
 
         '-- update visuals
         moParent.RedrawWorkflows(True)
+        If Not oOldFont Is Nothing Then oOldFont.Dispose()
+        oOldFontBold.Dispose()
     End Sub
     ''<summary>Load settings from ui into dialog items</summary>
     Private Sub LoadSettings()

@@ -47,7 +47,7 @@ Public MustInherit Class uiElement
     ' quick lookup registers it below.
     element_shared_new(sName, sLabel, sComment, sID)
     moParentTask = oTask
-    moParentServer = moParentTask.ParentServer()
+    If Not oTask Is Nothing Then moParentServer = oTask.ParentServer()
     'this is very dodgy: we need to add a real element before we add a quickLookup 
     '  but the element constructor needs a guid
     If Not oTask Is Nothing Then

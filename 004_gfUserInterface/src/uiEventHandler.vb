@@ -318,6 +318,7 @@ Public NotInheritable Class uiEventHandler
 						If ui.draw_eventhandlers Then
 							myPen = New Pen(Color.CadetBlue)
 							UIutils.drawArrow(oCanvas, midPoint, malActions(iIndex + 1).NextArrowEntryPoint, myPen, ui.tagWidth, True)
+							myPen.Dispose()
 						Else
 							UIutils.drawArrow(oCanvas, oAction.NextArrowExitPoint, malActions(iIndex + 1).NextArrowEntryPoint, myPen, ui.tagWidth, True)
 						End If

@@ -157,6 +157,8 @@ Public Class uiMenuItem
         ' The icon is scaled one pixel past the 18x18 bitmap so the last row and column are
         ' covered.
         g.DrawImage(bmSource, 0, 0, bm.Width + 1, bm.Height + 1) '21.17.2001 +1
+        g.Dispose()
+        bmSource.Dispose()
         oImage = bm
 
         'overlay with grey if disabled '17/12/2001
@@ -181,6 +183,7 @@ Public Class uiMenuItem
             ' A separator is a single line from x = 30, with no icon or text.
             If (oItem.Text = "-") Then
                 e.Graphics.DrawLine(SystemPens.ControlDark, 30, e.Bounds.Top + 1, e.Bounds.Right, e.Bounds.Top + 1)
+                bm.Dispose()
                 Exit Sub
             End If
 
@@ -199,6 +202,7 @@ Public Class uiMenuItem
         Else
             e.Graphics.DrawString(sFile(0), SystemInformation.MenuFont, SystemBrushes.ControlText, rf, sfMenuItem)
         End If
+        bm.Dispose()
 
     End Sub
 

@@ -297,7 +297,7 @@ Public NotInheritable Class uiServer
             If IsConnectionValid Then
                 moRemoteServer.Disconnect(moEventHandlerClient)
             Else
-                If bHideError Then
+                If Not bHideError Then
                     RaiseEvent gfMessage("Cannot disconnect " & MyBase.Name & " because it is not connected.", gfInterface.egfMessageCodes.INFORMATION)
                 End If
             End If

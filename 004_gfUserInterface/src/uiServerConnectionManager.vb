@@ -17,7 +17,7 @@ Friend Class uiServerConnectionManager
     Private moRemotingChannelTCP As System.Runtime.Remoting.Channels.Tcp.TcpChannel
     Private moRemotingChannelHTTP As System.Runtime.Remoting.Channels.Http.HttpChannel
 
-    Private malServers As New ArrayList
+    Private malServers As ArrayList = ArrayList.Synchronized(New ArrayList)
     Private moConfigXML As Xml.XmlDocument
     Private msMachineName As String
     Private mbConnected As Boolean = False
@@ -211,14 +211,16 @@ Friend Class uiServerConnectionManager
 
     ' watch out for servers that do not come online in a resonable time
     Private Sub StartTimoutTimer()
-        If moTimer Is Nothing Then
-            moTimer = New Timers.Timer(2000)
-        End If
+        SyncLock malServers.SyncRoot
+            If moTimer Is Nothing Then
+                moTimer = New Timers.Timer(2000)
+            End If
 
-        If Not moTimer.Enabled Then
-            miRetriesLeft = 10
-            moTimer.Start()
-        End If
+            If Not moTimer.Enabled Then
+                miRetriesLeft = 10
+                moTimer.Start()
+            End If
+        End SyncLock
     End Sub
 
     Private Sub moTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles moTimer.Elapsed
@@ -232,7 +234,7 @@ Friend Class uiServerConnectionManager
 
         ' check for un-connected listeners
         Try
-            For Each oServer In malServers
+            For Each oServer In malServers.ToArray()
                 ' look for server that may have had their connections broken
                 If oServer.ConnectionReturned Then
                     If Not oServer.IsConnectionValid Then
@@ -246,10 +248,12 @@ Friend Class uiServerConnectionManager
                 End If
             Next
 
-            If bAllConnected Or miRetriesLeft = 0 Then
-                moTimer.Stop()
-                moTimer = Nothing
-            End If
+            SyncLock malServers.SyncRoot
+                If bAllConnected Or miRetriesLeft = 0 Then
+                    moTimer.Stop()
+                    moTimer = Nothing
+                End If
+            End SyncLock
 
             If bAllConnected Then
                 RaiseEvent gfStatusMessage("All connections returned " & IIf(bAllConnectionsOK, "OK", "but some couldn't be connected."))

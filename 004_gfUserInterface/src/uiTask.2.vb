@@ -51,7 +51,7 @@ Public NotInheritable Class uiTask
 	Public Sub New(ByRef oServer As uiServer, ByRef oNode As XmlNode, ByVal iTaskId As Integer)
 
 		MyBase.New(oServer, _
-			safeGetStrAttribute(oNode, "task_label", ""), _
+			safeGetStrAttribute(oNode, "task_name", ""), _
 			safeGetStrAttribute(oNode, "task_label", ""), _
 			safeGetStrAttribute(oNode, "task_comment", ""), "")
 		moParentServer = oServer
@@ -164,7 +164,9 @@ Public NotInheritable Class uiTask
 			' painted before the first layout.
 			If Not mrectTaskTitle.Equals(RectangleF.Empty) Then
 
-				oCanvas.FillRectangle(New Drawing2D.LinearGradientBrush(mrectTaskTitle, task_bar_color, task_bar_color_end, LinearGradientMode.Horizontal), mrectTaskTitle)
+				Using oGradientBrush As New Drawing2D.LinearGradientBrush(mrectTaskTitle, task_bar_color, task_bar_color_end, LinearGradientMode.Horizontal)
+					oCanvas.FillRectangle(oGradientBrush, mrectTaskTitle)
+				End Using
 				Dim strTaskTitle As String = " Task " & CStr(miTaskId) & ": " & Label
 				If meStatus = status.disabled Then
 					strTaskTitle = strTaskTitle & " [Disabled]"
@@ -298,7 +300,7 @@ Public NotInheritable Class uiTask
 	' OUTPUT:  none
 	Public Overrides Sub writeXML(ByVal xmlWriter As XmlTextWriter)
 
-		' The loading constructor reads task_label, task_comment and status from this element,
+		' The loading constructor reads task_name, task_label, task_comment and status from this element,
 		' and the trigger writes its content inside it. The task id is not saved, because the
 		' caller supplies it on load.
 		xmlWriter.WriteStartElement("trigger")
