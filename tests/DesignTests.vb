@@ -102,6 +102,10 @@ Public Class DesignTests
     Public Sub DropsFromTheToolbox()
         Using d As New Designer
             Assert.False(d.Server.CanDrop(True)) ' an action is refused on the server
+            ' Text dragged over the chart is no toolbox item: refused, with no error shown.
+            Dim iDialogs = d.Dialogs.Count
+            GetType(Control).GetMethod("OnDragOver", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(d.Form.panFlowchart, {New DragEventArgs(New DataObject("text"), 0, 10, 10, DragDropEffects.All, DragDropEffects.All)})
+            Assert.Equal(iDialogs, d.Dialogs.Count)
             Menu(d, d.Server, "every") ' a trigger makes a task at once
             Assert.Equal(1, d.Server.TaskCount)
             Dim oTrigger = Find(Of uiTrigger)(d.Server)
@@ -112,9 +116,21 @@ Public Class DesignTests
             Item(Menu(d, oAction, "move_file"), eUiMenuCommand.Insert_After, "move_file").PerformClick()
             Item(Menu(d, oAction, "choose"), eUiMenuCommand.Replace, "choose").PerformClick()
             Assert.Equal({"delete_file", "choose", "move_file"}, Actions(d.Server))
+            ' Removing and replacing report that they were done.
+            Assert.True(Find(Of uiAction)(d.Server, "move_file").DoRemove(True))
+            oAction = Find(Of uiAction)(d.Server, "choose")
+            Assert.True(oAction.DoReplace(Item(Menu(d, oAction, "move_file"), eUiMenuCommand.Replace, "move_file"), Nothing, "Action", True))
+            Assert.Equal({"delete_file", "move_file"}, Actions(d.Server))
             Item(Menu(d, Find(Of uiEventHandler)(d.Server), "copy_file"), eUiMenuCommand.Replace, "copy_file").PerformClick()
             Assert.Equal({"copy_file"}, Actions(d.Server))
             Assert.True(d.Server.IsDirty)
+            ' A task inserted before or after the selected one.
+            Dim oTask = Find(Of uiTask)(d.Server)
+            d.Server.InsertTask(oTask, d.Manager.PluginManager.GetPlugIn("folder_stalls"), True)
+            d.Server.InsertTask(oTask, d.Manager.PluginManager.GetPlugIn("file_arrives"), False)
+            Assert.Equal({"folder_stalls", "every", "file_arrives"}, XDocument.Parse(d.Server.getXML).Root.Elements.Select(Function(x) x.@name))
+            Assert.True(Find(Of uiTrigger)(d.Server).DoRemove(True))
+            Assert.Equal(2, d.Server.TaskCount)
         End Using
     End Sub
 
@@ -143,6 +159,14 @@ Public Class DesignTests
             Assert.Equal(iDialogs + 1, d.Dialogs.Count)
             Item(Menu(d, Find(Of uiTask)(d.Server)), eUiMenuCommand.Remove).PerformClick()
             Assert.Equal(1, d.Server.TaskCount)
+            ' A task whose trigger this server lacks pastes with a message; its actions still list values.
+            Item(Menu(d, Find(Of uiTrigger)(d.Server)), eUiMenuCommand.Copy).PerformClick()
+            Clipboard.SetDataObject(Clipboard.GetText.Replace("""every""", """gone"""), True)
+            Item(Menu(d, Find(Of uiTask)(d.Server)), eUiMenuCommand.Remove).PerformClick()
+            Item(Menu(d, d.Server), eUiMenuCommand.New_Task, bClipboard:=True).PerformClick()
+            Dim oChoose = Find(Of uiAction)(d.Server, "choose"), alValues As ArrayList = Nothing
+            oChoose.GetAllowedValues(alValues, Nothing, oChoose, 0)
+            Assert.Empty(alValues)
         End Using
     End Sub
 
@@ -183,14 +207,27 @@ Public Class DesignTests
     <Fact>
     Public Sub ConnectionsAndTheSavedConfig()
         Using d As New Designer
+            Dim dtMade As Date = Now
             Dim sConfig = IO.Path.Combine(IO.Path.GetDirectoryName(Application.ExecutablePath), Net.Dns.GetHostName & "-config.xml")
             Assert.Contains(d.Server.Name, IO.File.ReadAllText(sConfig))
             Item(Menu(d, d.Server), eUiMenuCommand.Disconnect).PerformClick()
             Assert.True(Pump(Function() d.Server.ConnectionStatus = "disconnected"))
+            Pump(Function() Now > dtMade.AddSeconds(21)) ' a reconnect later than the first connect's 20 s
             Item(Menu(d, d.Server), eUiMenuCommand.Connect).PerformClick()
             Assert.True(Pump(Function() d.Server.IsConnectionValid AndAlso d.Server.ConnectionReturned), d.Server.ConnectionStatus)
             Item(Menu(d, d.Server), eUiMenuCommand.Exclude).PerformClick()
             Assert.DoesNotContain(d.Server.Name, IO.File.ReadAllText(sConfig))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PreferencesKeepTheFontWhenTheSizeIsRefused()
+        Using d As New Designer, frm As New frmConfig With {.moParent = d.Form}
+            frm.Show()
+            frm.txtSize.Text = "big"
+            frm.cmdApply.PerformClick()
+            Assert.Single(d.Dialogs)
+            Assert.NotNull(ui.drawFont)
         End Using
     End Sub
 

@@ -87,6 +87,15 @@ Public Class DialogTests
     End Sub
 
     <Fact>
+    Public Sub ServerPropertiesCancelReturnsCancel()
+        Using frm As New frmMain, frmProps As New frmServerProperties
+            frmProps.DisplayElement(Connect(frm))
+            frmProps.cmdCancel.PerformClick()
+            Assert.Equal(DialogResult.Cancel, frmProps.DialogResult)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ToolboxHelperWritesEveryPlugIn()
         Using frm As New frmMain
             Dim oServer As uiServer = Connect(frm)

@@ -51,8 +51,8 @@ Public Class ExtendedErrorHandler
             mailMsg.BodyFormat = Web.Mail.MailFormat.Text
             mailMsg.To = sToAddress
             mailMsg.From = "NORROFEN"
-            mailMsg.Subject = "NORROFEN Error Report"
-            mailMsg.Body = "Please find the error report attached."
+            mailMsg.Subject = sSubject
+            mailMsg.Body = sBody
             ' An empty path sends the message without an attachment.
             If sAttachmentFile <> "" Then
                 mailAttach = New Web.Mail.MailAttachment(sAttachmentFile)

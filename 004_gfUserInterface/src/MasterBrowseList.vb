@@ -226,7 +226,7 @@ Public Class MasterBrowseList
                 For intCounter = 0 To EntriesRead - 1
                     ' Entries lie back to back. With 24-byte entries, index 2 starts 48 bytes
                     ' past ptrInfo.
-                    infoitem = New IntPtr(ptrInfo.ToInt32 + strucSize * intCounter)
+                    infoitem = New IntPtr(ptrInfo.ToInt64 + strucSize * intCounter)
 
                     structinfo = Marshal.PtrToStructure(infoitem, GetType(SERVER_INFO_101))
 

@@ -44,7 +44,7 @@ Public Class frmConfig
 
         ui.tagWidth = CInt(txtTagWidth.Text)
 
-        ui.drawFont = Nothing
+        ' Assigned only once the new font is made, so a refused size keeps the current font.
         ui.drawFont = New System.Drawing.Font(txtFace.Text, CSng(txtSize.Text))
         ' The bold font is built from the new regular font, so it must come after that font is
         ' assigned.

@@ -530,7 +530,7 @@ Public Class frmMain
             ' The effect is reset on every move. A drop is allowed only for a trigger over empty
             ' space, or for a plug-in the element under the cursor accepts.
             e.Effect = DragDropEffects.None
-            If Not (oData.ObjectReference Is Nothing) AndAlso (TypeOf oData.ObjectReference Is uiPlugInClass) Then
+            If Not (oData Is Nothing) AndAlso Not (oData.ObjectReference Is Nothing) AndAlso (TypeOf oData.ObjectReference Is uiPlugInClass) Then
                 Dim oPlugIn As uiPlugInClass = CType(oData.ObjectReference, uiPlugInClass)
                 ' This also moves the hover highlight, so the target is lit while dragging.
                 oElement = HighlightMouseHover(ptItem.X, ptItem.Y)

@@ -131,7 +131,7 @@ Partial Public Class frmServerProperties
         'cmdCancel
         '
         Me.cmdCancel.Anchor = System.Windows.Forms.AnchorStyles.None
-        Me.cmdCancel.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.cmdCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.cmdCancel.Location = New System.Drawing.Point(226, 176)
         Me.cmdCancel.Name = "cmdCancel"
         Me.cmdCancel.Size = New System.Drawing.Size(89, 23)

@@ -63,8 +63,8 @@ Public Class frmToolProperties
 
                     PropertyUtils.DrawParameters(moClientSettings, panParams, malParameters, True, toolTip, lblParameters, AddressOf cmdParamComment_Click, AddressOf cmdAddValue_Click)
 
-                    ' The checkbox shows the parent task's Enabled, while OK writes Enabled on
-                    ' this task.
+                    ' A task is its own ParentTask, so the checkbox shows the Enabled that OK
+                    ' writes back.
                     ShowEnabled(True, .ParentTask.Enabled)
 
                 End With

@@ -103,6 +103,7 @@ Partial Public NotInheritable Class uiAction
   Public Overloads Overrides Function DoRemove(Optional ByVal bConfirmed As Boolean = False) As Boolean
     If MyBase.DoRemove(bConfirmed) Then
       Me.ParentEventHandler.RemoveAction(Me)
+      Return True
     End If
   End Function
 
@@ -115,6 +116,7 @@ Partial Public NotInheritable Class uiAction
         ' the base DoReplace.
         Me.ParentEventHandler.ReplaceAction(Me, oFragment.DocumentElement.FirstChild) 'returns the fragment element e.g <Action> within the fragment
       End If
+      Return True
     End If
   End Function
 

@@ -27,7 +27,7 @@ Public NotInheritable Class uiServer
         mbConnectionValid = False
         mbTimedOut = False
 		moParentServerManager = oParentServerManager
-		' The deadline is set only here, 20 seconds after construction; Connect does not move it.
+		' The deadline is 20 seconds after construction, and Connect sets it anew for each attempt.
 		mdConnectionTimesOut = Now.AddSeconds(20)
         msConnectionProtocol = sConnectionProtocol
         ' An empty protocol falls back to "tcp".
@@ -133,7 +133,7 @@ Public NotInheritable Class uiServer
     ''' <summary>
     ''' The timeout is enforced here and nowhere else. Past the deadline, the getter records a
     ''' timeout error and latches mbConnectionReturned, so the message is raised once and
-    ''' IsConnectionValid stays False afterwards. For example, built at 10:00:00 and polled at
+    ''' IsConnectionValid stays False afterwards. For example, connected at 10:00:00 and polled at
     ''' 10:00:21 with no reply, it reports returned with an error. The getter calls RaiseMessage,
     ''' which blocks until the main form's thread is free.
     ''' </summary>
@@ -182,6 +182,7 @@ Public NotInheritable Class uiServer
             ' Both values are reset so that a reconnect is not judged by a stale error or latch.
             mexConnectionErr = Nothing
 			mbConnectionReturned = False
+			mdConnectionTimesOut = Now.AddSeconds(20)
 
             meConnectionStatus = eConnectionStatus.connecting
 
@@ -598,7 +599,7 @@ Public NotInheritable Class uiServer
 			iPosition = malTasks.Count
 		Else
 			iPosition = malTasks.IndexOf(oSelectedTask)
-			If bInsert_Before Then ' After
+			If Not bInsert_Before Then ' After
 				iPosition += 1
 			End If
 		End If

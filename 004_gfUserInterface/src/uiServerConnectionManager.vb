@@ -155,21 +155,23 @@ Friend Class uiServerConnectionManager
     End Function
 
     Public Function DisconnectAllServers() As Boolean
-        Dim bResult As Boolean
+        Dim bResult As Boolean = True
         Dim oSvr As uiServer
 
-        Try
-
-            For iLoop As Int32 = malServers.Count - 1 To 0 Step -1
+        ' Each server is tried on its own, so one that fails leaves the rest to be disconnected.
+        For iLoop As Int32 = malServers.Count - 1 To 0 Step -1
+            Try
 
                 oSvr = malServers.Item(iLoop)
                 _RemoveServer(oSvr)
-            Next
 
-        Catch e As Exception
-            Stop
-        End Try
+            Catch e As Exception
+                RaiseError(e)
+                bResult = False
+            End Try
+        Next
 
+        Return bResult
     End Function
 
     Public Sub RemoveServer(ByVal oServer As uiServer)

@@ -309,8 +309,9 @@ Public MustInherit Class uiTool
             moParentEventHandler.GetAllowedValues(asAllowedValues, Me, iLevel)
         End If
 
-        ' The target tool's own values are never offered to itself.
-        If Not oTargetTool Is Me Then
+        ' The target tool's own values are never offered to itself, and a tool without its
+        ' plug-in has none.
+        If Not oTargetTool Is Me AndAlso Not moPlugIn Is Nothing Then
             Me.moPlugIn.AppendAllowedValues(asAllowedValues, Me, iLevel)
         End If
 

@@ -62,6 +62,7 @@ Partial Public NotInheritable Class uiTrigger
     ' The parent task is removed only after the base removal succeeds.
     If MyBase.DoRemove(bConfirmed) Then
       ParentServer.RemoveTask(ParentTask)
+      Return True
     End If
   End Function
 
@@ -75,6 +76,7 @@ Partial Public NotInheritable Class uiTrigger
       Else
         ParentServer.ReplaceTrigger(Me, oFragment.DocumentElement.FirstChild)
       End If
+      Return True
     End If
   End Function
 
