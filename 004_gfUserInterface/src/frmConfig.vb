@@ -55,7 +55,7 @@ Public Class frmConfig
 
         '-- update visuals
         moParent.RedrawWorkflows(True)
-        If Not oOldFont Is Nothing Then oOldFont.Dispose()
+        oOldFont.Dispose()
         oOldFontBold.Dispose()
     End Sub
     ''<summary>Load settings from ui into dialog items</summary>
