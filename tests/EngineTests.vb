@@ -80,6 +80,10 @@ Public Class EngineTests
         Assert.True(oServer.StartServer())
         Assert.Equal(eServerStatus.Running, oServer.GetStatus())
         Assert.True(oSink.WaitFor(Function(m) m.Item3 = egfMessageCodes.ServerStarted))
+        ' A document that does not parse is refused; the server runs on with its workload.
+        Assert.ThrowsAny(Of Exception)(Function() oServer.UpdateWorkloadXML("<norrofen>"))
+        Assert.Equal(eServerStatus.Running, oServer.GetStatus())
+        Assert.Contains("no_such_trigger", oServer.GetWorkloadXML())
         Assert.True(oServer.RestartServer())
         Assert.Equal(eServerStatus.Running, oServer.Connect())
         Assert.True(oServer.StopServer())
@@ -167,6 +171,19 @@ Public Class EngineTests
         Dim aBuffer() As Object = {""}
         Assert.Contains("Could not find tool", moFixture.Client().GetSettingsGroupHTML("no_such_tool", oMessages, aBuffer, False))
     End Sub
+
+    <Fact>
+    Public Sub SecondEngineReportsTheTakenPortAndEnds()
+        Dim psi As New ProcessStartInfo("mono", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "NorrofenEngine.exe")) With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Using oProcess As Process = Process.Start(psi)
+            oProcess.StandardInput.Close()
+            Dim bEnded As Boolean = oProcess.WaitForExit(30000)
+            If Not bEnded Then oProcess.Kill()
+            Assert.True(bEnded)
+            Assert.Contains("ERROR:", oProcess.StandardOutput.ReadToEnd())
+            Assert.Equal(1, oProcess.ExitCode)
+        End Using
+    End Sub
 End Class
 
 Public Class TaskManagerTests
@@ -181,6 +198,10 @@ Public Class TaskManagerTests
         oManager.SetAutoStart(False)
         Assert.Contains("auto_start=""False""", oManager.GetWorkloadXML())
         Assert.True(oManager.StopServer())
+        ' The next start reads the setting back.
+        Dim oNext As New gfCore.gfTaskManager
+        oNext.Start(sName)
+        Assert.False(oNext.GetAutoStart())
     End Sub
 
     <Fact>
@@ -192,14 +213,44 @@ Public Class TaskManagerTests
         Assert.NotNull(oManager.CreateAction("copy_file"))
         Assert.Null(oManager.CreateAction("move_file"))
         Assert.NotNull(oManager.CreateTrigger("dummy_trigger"))
+        ' A manager testing a trigger has no actions.
+        Assert.Null(New gfCore.gfPluginManager(sPack, "BasicPluginsPack.every", bIsTrigger).CreateTool("copy_file"))
+        Assert.True(bIsTrigger)
+        ' An action that takes its Execute from its base class is listed with its settings, and runs.
+        Dim oInherited As New gfCore.gfPluginManager(GetType(counted_action).Assembly.Location, GetType(counted_action).FullName, bIsTrigger)
+        Assert.Contains("<param name=""Count""", oInherited.GetXML())
+        Dim oDoc As New Xml.XmlDocument
+        oDoc.LoadXml("<trigger name='dummy_trigger'><param name='Dummy_Setting1'>x</param><on_event name='on_dummy_trigger_event'><action name='counted_action'><param name='Count'>3</param></action></on_event></trigger>")
+        Dim oTrigger As gfCore.gfTrigger = oInherited.CreateTrigger("dummy_trigger")
+        oTrigger.Initialise(oDoc.DocumentElement, Now, oInherited, New gfCore.gfTaskManager)
+        oTrigger.OnTimer()
+        Assert.Equal(3, CountingAction.Counted)
     End Sub
 
     <Fact>
     Public Sub PathFromNodeIndexesSiblings()
         Dim oDoc As New Xml.XmlDocument
-        oDoc.LoadXml("<norrofen><trigger/><trigger><param name='a'/></trigger></norrofen>")
+        oDoc.LoadXml("<norrofen xmlns:x='urn:x'><trigger/><trigger><param name='a' x:b='c'/></trigger></norrofen>")
         Dim oParam As Xml.XmlNode = oDoc.SelectSingleNode("//param")
         Assert.Equal("/norrofen[1]/trigger[2]/param[1]", gfCore.gfHelper.GetPathFromNode(oParam))
-        Assert.Equal("/norrofen[1]/trigger[2]/param[1]/name", gfCore.gfHelper.GetPathFromNode(oParam.Attributes("name")))
+        Assert.Equal("/norrofen[1]/trigger[2]/param[1]/@name", gfCore.gfHelper.GetPathFromNode(oParam.Attributes("name")))
+        Dim oNamespaces As New Xml.XmlNamespaceManager(oDoc.NameTable)
+        oNamespaces.AddNamespace("x", "urn:x")
+        Assert.Same(oParam.Attributes("x:b"), oDoc.SelectSingleNode(gfCore.gfHelper.GetPathFromNode(oParam.Attributes("x:b")), oNamespaces))
     End Sub
+End Class
+
+''' <summary>An action whose Execute its base class declares, as plug-ins may share one.</summary>
+Public MustInherit Class CountingAction
+    Inherits gfCore.gfAction
+    Public Shared Counted As Integer
+
+    Public Function Execute(ByVal Count As Integer) As eReturnCode
+        Counted += Count
+        Return eReturnCode.Return_KeepProcessing
+    End Function
+End Class
+
+Public Class counted_action
+    Inherits CountingAction
 End Class

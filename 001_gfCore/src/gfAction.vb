@@ -11,9 +11,8 @@ Public MustInherit Class gfAction
     Private moTrigger As gfTrigger
 
     Public Sub New()
-        ' Execute is looked up with DeclaredOnly on the concrete type, so each action must declare
-        ' its own public Execute; an inherited one is not found.
-        ExecuteMethodInfo = Me.GetType().GetMethod("Execute", System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.DeclaredOnly)
+        ' The public Execute that the concrete action, or else its nearest base class, declares.
+        ExecuteMethodInfo = gfHelper.GetDeclaredMethod(Me.GetType(), "Execute")
     End Sub
 
     Public Sub Initialise(ByRef oObjectNode As Xml.XmlNode, ByRef oPlugInManager As gfPluginManager, ByRef htValues As Hashtable, ByRef oTrigger As gfTrigger)

@@ -158,6 +158,19 @@ Public Class gfHelper
     End Function
 
     ''' <summary>
+    ''' The public instance method sName that oType declares, or else the nearest base class that
+    ''' declares one; Nothing if none does.
+    ''' </summary>
+    Shared Function GetDeclaredMethod(ByVal oType As Type, ByVal sName As String) As MethodInfo
+        Dim mi As MethodInfo = Nothing
+        Do While mi Is Nothing AndAlso oType IsNot Nothing
+            mi = oType.GetMethod(sName, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+            oType = oType.BaseType
+        Loop
+        Return mi
+    End Function
+
+    ''' <summary>
     ''' Builds one XPath step for a node. A namespaced node with no prefix needs a
     ''' local-name/namespace-uri predicate, because XPath 1.0 cannot name a default-namespace node
     ''' without a prefix.
@@ -170,7 +183,7 @@ Public Class gfHelper
         If node.NamespaceURI.CompareTo(String.Empty) Then
             If node.Prefix.CompareTo(String.Empty) Then
                 If node.NodeType = XmlNodeType.Attribute Then
-                    qname = ""
+                    qname = "@"
                 End If
                 qname = qname + node.Prefix + ":" _
                       + node.LocalName
@@ -185,7 +198,7 @@ Public Class gfHelper
             End If
         Else
             If node.NodeType = XmlNodeType.Attribute Then
-                qname = "" + node.Name
+                qname = "@" + node.Name
             Else
                 qname = node.Name
             End If

@@ -67,7 +67,7 @@ Public Class gfPluginManager
         If oType Is Nothing Then
             MsgBox("The assembly does not contain a tool class named " & sTestTool)
             Exit Sub
-        ElseIf oType.BaseType Is GetType(gfAction) Then
+        ElseIf oType.IsSubclassOf(GetType(gfAction)) Then
             moActionPlugins = New System.Type() {oType}
             bIsTrigger = False
 
@@ -81,7 +81,7 @@ Public Class gfPluginManager
 
             moTriggerPlugins = New System.Type() {oType}
 
-        ElseIf oType.BaseType Is GetType(gfTrigger) Then
+        ElseIf oType.IsSubclassOf(GetType(gfTrigger)) Then
             'We can't actually find out for sure if the target class in
             'the trigger is what we happen to be testing.  Our
             'two choices are to either check if it's a gfTrigger
@@ -113,6 +113,8 @@ Public Class gfPluginManager
     Private Function FindType(ByVal sTypeName As String, ByVal eType As plugin_type) As Type
         Dim oType As Type
         Dim types() As Type = getTypeArray(eType)
+        ' A test-mode manager has no array for the kind of tool it was not given.
+        If types Is Nothing Then Return Nothing
 
         'Iterate through all Actions until you find a name match
         For Each oType In types
@@ -232,9 +234,9 @@ Public Class gfPluginManager
 
         xmlWriter.WriteEndElement()
 
-        ' The plugin class must itself declare a public instance Start or Execute. Because of
-        ' DeclaredOnly, an inherited one is not found.
-        Dim mi As MethodInfo = oPlugIn.GetMethod(sStartFunction, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+        ' The public instance Start or Execute that the plugin class, or else its nearest base
+        ' class, declares.
+        Dim mi As MethodInfo = gfHelper.GetDeclaredMethod(oPlugIn, sStartFunction)
         For Each param As ParameterInfo In mi.GetParameters
 
             xmlWriter.WriteStartElement("param")

@@ -107,15 +107,17 @@ Public Class gfTaskManager
     End Function
     Public Function UpdateWorkloadXML(ByVal sXML As String) As Boolean
         Dim Prev_uStatus As gfInterface.eServerStatus
+        Dim oWorkloadXML As New XmlDocument
         UpdateWorkloadXML = False
         Prev_uStatus = muStatus
 
+        ' A document that does not parse throws here, before the server is stopped or its workload replaced.
+        oWorkloadXML.LoadXml(sXML)
         If muStatus = gfInterface.eServerStatus.Running Then
             If Not StopServer() Then Exit Function
         End If
 
-        moWorkloadXML = New XmlDocument
-        moWorkloadXML.LoadXml(sXML)
+        moWorkloadXML = oWorkloadXML
         addAttribute(moWorkloadXML.SelectSingleNode("/norrofen"), "auto_start", mbAutoStart)
 
         If Not mbTestBed Then
@@ -325,7 +327,11 @@ Public Class gfTaskManager
         End Try
     End Function
     Public Function Disconnect(ByVal client As gfInterface.gfComInterface.IClient) As Boolean Implements igfServerInterface.Disconnect
-        m_Clients.Remove(client)
+        ' Found by reference: ArrayList.Remove calls Equals on each remote client, which sends that
+        ' client an ObjRef its events channel does not deserialize.
+        For i As Integer = m_Clients.Count - 1 To 0 Step -1
+            If m_Clients(i) Is client Then m_Clients.RemoveAt(i)
+        Next
         FireEventClient(client, "Engine Watcher removed.", Nothing, gfInterface.egfMessageCodes.Information)
         Return True
     End Function
@@ -377,6 +383,8 @@ Public Class gfTaskManager
     Public Sub SetAutoStart(ByVal bAutoStart As Boolean) Implements igfServerInterface.SetAutoStart
         mbAutoStart = bAutoStart
         addAttribute(moWorkloadXML.SelectSingleNode("/norrofen"), "auto_start", mbAutoStart)
+        ' Saved with the workload, where Start reads it.
+        If Not mbTestBed Then moWorkloadXML.Save(WorkloadFilename)
     End Sub
     Public Function GetLicenceStatus() As String Implements igfServerInterface.GetLicenceStatus
         Return Nothing

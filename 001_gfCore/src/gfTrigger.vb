@@ -36,9 +36,9 @@ Public MustInherit Class gfTrigger
     Private msTaskLabel As String
 
     Public Sub New()
-        ' DeclaredOnly means the concrete trigger must declare its own public Start; the throwing
-        ' Start below is never found by this lookup.
-        ExecuteMethodInfo = Me.GetType().GetMethod("Start", System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.DeclaredOnly)
+        ' The Start nearest the concrete trigger; the throwing Start below is found only when no
+        ' plug-in class declares one.
+        ExecuteMethodInfo = gfHelper.GetDeclaredMethod(Me.GetType(), "Start")
     End Sub
 
     Public Property RunWhen() As String
@@ -85,6 +85,8 @@ Public MustInherit Class gfTrigger
 
         moThread = New System.Threading.Thread(oThreadStart)
         moThread.Name = msLabel
+        ' Stop requests count from here on, while Start runs too; one made earlier is cleared.
+        mbStopRequested = False
         moThread.Start()
     End Function
 
@@ -104,8 +106,6 @@ Public MustInherit Class gfTrigger
                 ' Catch, so on_stop and Stopping are not run on that path.
                 ExecuteMethodInfo.Invoke(Me, lafArgs)
                 Raise_Event(on_start, Nothing)
-                ' Stop requests only count from here on; one made earlier is cleared.
-                mbStopRequested = False
                 ' Calculate time interval to sleep between each check to see if time to do some work or if was asked to quit
                 ' In theory you could work out the time to the next time to run and sleep that long.
                 ' However in practise someone could change the time to run after we have calculated the next run time. So just in case

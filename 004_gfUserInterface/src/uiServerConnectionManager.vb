@@ -539,7 +539,8 @@ Friend Class uiServerConnectionManager
         Dim oClientSinkProvider As New System.Runtime.Remoting.Channels.BinaryClientFormatterSinkProvider
         Dim oServerSinkProvider As New System.Runtime.Remoting.Channels.BinaryServerFormatterSinkProvider
 
-        oServerSinkProvider.TypeFilterLevel = System.Runtime.Serialization.Formatters.TypeFilterLevel.Full
+        ' the engine sends this channel only its messages (text, guid, code), which the Low level takes
+        oServerSinkProvider.TypeFilterLevel = System.Runtime.Serialization.Formatters.TypeFilterLevel.Low
 
         ' create a channel for this consumer
         Dim oProperties As New Hashtable

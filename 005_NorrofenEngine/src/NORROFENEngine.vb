@@ -17,7 +17,8 @@ Public Class NORROFENEngine
     Dim moChannel As Object
 
 
-    Sub Run()
+    ''' <summary>Registers the channel, starts the task manager and publishes it; False if that failed.</summary>
+    Function Run() As Boolean
 
         Try
 
@@ -34,12 +35,13 @@ Public Class NORROFENEngine
             RemotingServices.Marshal(moTaskManager, gfComInterface.gfRemotingSettings.engine_name)
 
             RaiseEvent ServerMessage("Engine running.")
+            Return True
 
         Catch ex As Exception
             ProcessError(ex)
         End Try
 
-    End Sub
+    End Function
 
     ''' <summary>Stops the tasks and tells the clients that the engine is shutting down.</summary>
     Sub Close()
@@ -58,7 +60,8 @@ Public Class NORROFENEngine
         Dim objSFSP As BinaryServerFormatterSinkProvider = New BinaryServerFormatterSinkProvider
         Dim objCSP As BinaryClientFormatterSinkProvider = New BinaryClientFormatterSinkProvider
 
-        'allow for full serialisation of objects
+        'full serialisation: SubscribeForEvents and Disconnect bring the client's event sink as an ObjRef,
+        'which the Low level refuses
         objSFSP.TypeFilterLevel = TypeFilterLevel.Full
 
         ' Create a Dictionary to add channel properties

@@ -12,7 +12,8 @@ Module ServerStartup
 
 
         moEngine = New NORROFENEngine
-        moEngine.Run()
+        ' A start that failed (the port taken, say) has been reported; the engine then ends.
+        If Not moEngine.Run() Then Environment.Exit(1)
         Console.WriteLine("---- PRESS ENTER TO STOP ENGINE ----")
         ' With no console input (started by the designer, or in the background) it runs until killed.
         If Console.ReadLine() Is Nothing Then System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite)
