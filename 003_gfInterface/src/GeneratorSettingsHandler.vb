@@ -264,7 +264,7 @@ Public Class SettingsHander
 
     Public Function GetControlName(ByVal sControlId As String) As String
         'this ensures the full path name is used by everyone, encapsulates this stuff
-        Return msToolId & "%" & msGroupId & "%" & sControlId
+        Return msToolId & gfComInterface.cmdDelim & msGroupId & gfComInterface.cmdDelim & sControlId
     End Function
 
 

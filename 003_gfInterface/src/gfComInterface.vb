@@ -120,7 +120,7 @@ Public Class gfComInterface
 
         Public ReadOnly Property HandlerGroup() As String
             Get
-                Return ToolId & "%" & GroupId
+                Return ToolId & cmdDelim & GroupId
             End Get
         End Property
 
