@@ -14,7 +14,7 @@ Public Class NORROFENEngine
     Public Event ServerMessage(ByVal sMessage As String)
 
     Dim moTaskManager As gfTaskManager
-    Dim moChannel As Object
+    Dim moChannel As IChannel
 
 
     ''' <summary>Registers the channel, starts the task manager and publishes it; False if that failed.</summary>
@@ -53,8 +53,8 @@ Public Class NORROFENEngine
         RaiseEvent ServerMessage("ERROR: " & Utils.FormatError(ex))
     End Sub
 
-    Private Function RegisterRemotingChannel()
-        RemotingConfiguration.ApplicationName = "NORROFENEngine"
+    Private Function RegisterRemotingChannel() As IChannel
+        RemotingConfiguration.ApplicationName = gfComInterface.gfRemotingSettings.engine_name
 
         'setup our custom channel
         Dim objSFSP As BinaryServerFormatterSinkProvider = New BinaryServerFormatterSinkProvider
