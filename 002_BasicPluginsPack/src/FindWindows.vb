@@ -118,7 +118,7 @@ Public Class FindWindows
                 msSearchWindowText = msParentWindowText
                 ' Prefers the owner window. When there is none, it guesses a main window among the
                 ' same thread's windows.
-                MostLikelyMainWindow = NativeWIN32.GetWindow(hwnd, 4)
+                MostLikelyMainWindow = NativeWIN32.GetWindow(hwnd, NativeWIN32.GW_OWNER)
                 If MostLikelyMainWindow.Equals(IntPtr.Zero) Then
                     MostLikelyMainWindow = GetMostLikelyMainWindow(hwnd)
                 End If
@@ -170,8 +170,8 @@ Public Class FindWindows
             Dim sWindowTitle As String = NativeWIN32.GetWindowText(hwnd)
             Trace.WriteLine("WINDOW :" & sWindowTitle)
 
-            iStyle = NativeWIN32.GetWindowLong(hwnd, -16)
-            If Not gfInterface.Utils.TestFlag(iStyle, &H80000000) And gfInterface.Utils.TestFlag(iStyle, &H10000000) Then
+            iStyle = NativeWIN32.GetWindowLong(hwnd, NativeWIN32.GWL_STYLE)
+            If Not gfInterface.Utils.TestFlag(iStyle, NativeWIN32.WS_POPUP) And gfInterface.Utils.TestFlag(iStyle, NativeWIN32.WS_VISIBLE) Then
                 Trace.WriteLine("Candidate")
                 moParentCandidate = hwnd
             End If

@@ -6,7 +6,7 @@
             Raise_Message(String.Format("{0} WINDOW {1}", ClassName, Window_Handle.ToString), gfInterface.egfMessageCodes.Information_Low)
             ' Sends the system close command, as the close box does. SendMessage waits for the
             ' window's thread, and OK does not mean the window closed.
-            NativeWIN32.SendMessage(Window_Handle, &H112, &HF060, IntPtr.Zero)
+            NativeWIN32.SendMessage(Window_Handle, NativeWIN32.WM_SYSCOMMAND, NativeWIN32.SC_CLOSE, IntPtr.Zero)
             Execute = eReturnCode.Return_KeepProcessing
         Catch ex As System.Exception
             Raise_Error(gfInterface.Utils.FormatError(ex))
