@@ -270,11 +270,11 @@ Public Class NativeWIN32
 	End Structure
 	Public Shared Function GetWindowText(ByVal hwnd As System.IntPtr) As String
 		Dim result As Integer
-		Dim sClassName As String
+		Dim sWindowText As String
 
 		Dim windowTextLength As Integer = GetWindowTextLength(hwnd.ToInt32()) + 1
-		sClassName = New String(vbNullChar, windowTextLength)
-		result = GetWindowText(hwnd, sClassName, windowTextLength)
+		sWindowText = New String(vbNullChar, windowTextLength)
+		result = GetWindowText(hwnd, sWindowText, windowTextLength)
 
 		' A zero return means no text came back. WM_GETTEXT is tried next, using the
 		' SendMessage overload chosen by the argument types.
@@ -283,11 +283,11 @@ Public Class NativeWIN32
 			IntPtr.Zero, IntPtr.Zero)
 			Dim sb As New System.Text.StringBuilder(length + 1)
 			SendMessage(hwnd, WM_GETTEXT, sb.Capacity, sb)
-			sClassName = sb.ToString()
+			sWindowText = sb.ToString()
 		Else
-			sClassName = sClassName.Substring(0, windowTextLength - 1)
+			sWindowText = sWindowText.Substring(0, windowTextLength - 1)
 		End If
-		Return sClassName
+		Return sWindowText
 
 	End Function
 
@@ -593,13 +593,13 @@ End Class
 		Execute = gfAction.eReturnCode.Return_StopProcessingThis
 		Try
 			Raise_Message(String.Format("{0} PROCESS {1} {2} IN {3}", ClassName, Application, Arguments, Working_Directory), egfMessageCodes.Information)
-			Dim po As New ProcessStartInfo
-			po.FileName = Application
-			po.Arguments = Arguments
-			po.WorkingDirectory = Working_Directory
-			' Process.Start can return Nothing when no new process is created. op.Id then
+			Dim oStartInfo As New ProcessStartInfo
+			oStartInfo.FileName = Application
+			oStartInfo.Arguments = Arguments
+			oStartInfo.WorkingDirectory = Working_Directory
+			' Process.Start can return Nothing when no new process is created. oProcess.Id then
 			' throws, and the catch reports an error.
-			Dim op As System.Diagnostics.Process = System.Diagnostics.Process.Start(po)
+			Dim oProcess As System.Diagnostics.Process = System.Diagnostics.Process.Start(oStartInfo)
 			If Wait_For_Finish Then
 				Dim liWaitMilliseconds As Integer = Wait_For_TimeOut
 				' Seconds are widened to Long before multiplying, then capped, so 10 becomes
@@ -607,14 +607,14 @@ End Class
 				' Zero or negative values pass through unchanged: -1 waits forever, 0 returns
 				' at once, and other negatives make WaitForExit throw.
 				If Wait_For_TimeOut > 0 Then liWaitMilliseconds = CInt(Math.Min(CLng(Wait_For_TimeOut) * 1000, Integer.MaxValue))
-				op.WaitForExit(liWaitMilliseconds)
+				oProcess.WaitForExit(liWaitMilliseconds)
 				' When waiting, the stored id is 0 whether the process exited or the wait
 				' timed out. The WaitForExit result is not checked.
 				Raise_SetValue(new_process_id, 0, False, False)
 			Else
-				Raise_SetValue(new_process_id, op.Id, False, False)
+				Raise_SetValue(new_process_id, oProcess.Id, False, False)
 			End If
-			op.Dispose()
+			oProcess.Dispose()
 			Execute = gfAction.eReturnCode.Return_KeepProcessing
 		Catch ex As System.Exception
 			Raise_Error(gfInterface.FormatError(ex))
