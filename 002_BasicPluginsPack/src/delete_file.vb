@@ -11,8 +11,8 @@ Public Class delete_file
                             ) As delete_file.eReturnCode
 
         Dim mReturn As eReturnCode = eReturnCode.Return_StopProcessingThis
-        Dim mas() As String
-        Dim msFile As String
+        Dim asFiles() As String
+        Dim sFile As String
 
         Try
 
@@ -21,14 +21,14 @@ Public Class delete_file
 
             Raise_Message(System.String.Format("{0} FROM {1} SKIP {2}", ClassName, From_File, Skip_Errors), gfInterface.egfMessageCodes.Information)
 
-            mas = From_File.Split(";")
-            For Each msFile In mas
+            asFiles = From_File.Split(";")
+            For Each sFile In asFiles
                 Try
                     ' File.Delete does not throw for a missing file, so absent entries pass
                     ' silently; an empty entry throws.
-                    System.IO.File.Delete(msFile.Trim)
+                    System.IO.File.Delete(sFile.Trim)
                 Catch ex As Exception
-                    If Not Skip_Errors Then Raise_Error(System.String.Format("{0} {1} error {2}", ClassName, msFile, FormatError(ex)))
+                    If Not Skip_Errors Then Raise_Error(System.String.Format("{0} {1} error {2}", ClassName, sFile, FormatError(ex)))
                 End Try
             Next
 

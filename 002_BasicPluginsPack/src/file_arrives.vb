@@ -351,19 +351,19 @@ ByVal e As System.IO.FileSystemEventArgs)
       Dim asBranch As Object
       Dim sFullNameNoExt As String
       Dim iPos As Integer
-      Dim mangledFileName, unmangedFileName As Object
-      Dim supplierCode, new_supplierCode, dirType, orderUrn As String
-      Dim asSubDirs() As String
+      Dim mangledFileName, unmangledFileName As Object
+      Dim supplierCode, new_supplierCode, dirPath, orderUrn As String
+      Dim asNameParts() As String
 
       Try
          'Ensure filepath var is correctly set
-         dirType = uFile.Path
+         dirPath = uFile.Path
          ' The trailing backslash is trimmed so that filepath does not contain a doubled
          ' separator.
-         If Microsoft.VisualBasic.Strings.Right(dirType, 1) = "\" Then
-            dirType = Mid(dirType, 1, Len(dirType) - 1)
+         If Microsoft.VisualBasic.Strings.Right(dirPath, 1) = "\" Then
+            dirPath = Mid(dirPath, 1, Len(dirPath) - 1)
          End If
-         Me.Raise_SetValue(filepath, IO.Path.Combine(dirType, uFile.Filename), False, True)
+         Me.Raise_SetValue(filepath, IO.Path.Combine(dirPath, uFile.Filename), False, True)
          Me.Raise_SetValue(filename, uFile.Filename, False, True)
          iPos = uFile.Filename.LastIndexOf(".")
          If iPos > -1 Then
@@ -373,19 +373,19 @@ ByVal e As System.IO.FileSystemEventArgs)
          End If
          Me.Raise_SetValue(file, sFullNameNoExt, False, True)
          Me.Raise_SetValue(ext, uFile.Filename.Substring(uFile.Filename.LastIndexOf(".") + 1).ToLower, False, True)
-         Me.Raise_SetValue(path, dirType, False, True)
+         Me.Raise_SetValue(path, dirPath, False, True)
 
          orderUrn = ""
          ' The dash test looks at the whole filename, including the extension, while the split
          ' uses the name without it. For example, "F-12345678X.pdf" gives supplier "F" (converted
          ' to CMLW) and order_urn "12345678".
          If InStr(1, uFile.Filename, "-") > 0 Then
-            asSubDirs = sFullNameNoExt.Split("-")
-            supplierCode = asSubDirs(0)
+            asNameParts = sFullNameNoExt.Split("-")
+            supplierCode = asNameParts(0)
             new_supplierCode = ConvertSupplierCode(supplierCode)
 
-            If UBound(asSubDirs) > 0 Then
-               orderUrn = Left(asSubDirs(1), 8)
+            If UBound(asNameParts) > 0 Then
+               orderUrn = Left(asNameParts(1), 8)
             End If
          Else
             supplierCode = ""
@@ -405,10 +405,10 @@ ByVal e As System.IO.FileSystemEventArgs)
          'If you change the mangling code you MUST change the unmangling code too.
          mangledFileName = (sBranch & "\" & uFile.Filename).Replace("~", "~~").Replace("\", "~")
          ' This is derived from the arriving filename itself, not from mangledFileName.
-         unmangedFileName = (uFile.Filename).Replace("~", "\").Replace("~~", "~")
+         unmangledFileName = (uFile.Filename).Replace("~", "\").Replace("~~", "~")
 
          Me.Raise_SetValue(mangled_filename, mangledFileName, False, True)
-         Me.Raise_SetValue(unmangled_filename, unmangedFileName, False, True)
+         Me.Raise_SetValue(unmangled_filename, unmangledFileName, False, True)
          Me.Raise_SetValue(supplier_code, supplierCode, False, True)
          Me.Raise_SetValue(new_supplier_code, new_supplierCode, False, True)
          Me.Raise_SetValue(order_urn, orderUrn, False, True)
@@ -417,7 +417,7 @@ ByVal e As System.IO.FileSystemEventArgs)
             ' For root C:\in and directory C:\in\acme\2024, Level_Names(0) gets "acme" and
             ' Level_Names(1) gets "2024". Branch parts beyond the supplied names are ignored.
             ' A file in the root itself gives an empty branch.
-            sBranch = Mid(dirType, Len(sRootDir) + 2)
+            sBranch = Mid(dirPath, Len(sRootDir) + 2)
             asBranch = sBranch.Split(IO.Path.DirectorySeparatorChar)
             For iIndex = 0 To UBound(asBranch)
                If UBound(asLevelNames) >= iIndex Then
