@@ -10,13 +10,13 @@ Public Class TextAnalysis_functions
         'returns XML document containing matches.
         'PCRE syntax for match pattern. Literals from [  \ ^ $ . [ ] | ( ) ? * + {  } turn into working expressions.
         Dim i As Integer
-        Dim s() As String
+        Dim asGroupNames() As String
         Dim oParseExpr As Regex
         Dim oMatch As Match
         Dim oMatches As MatchCollection
         Try
             oParseExpr = New Regex(sMatchPattern, RegexOptions.IgnoreCase)
-            s = oParseExpr.GetGroupNames
+            asGroupNames = oParseExpr.GetGroupNames
             oMatches = oParseExpr.Matches(sText)
         Catch
             Throw New Exception("Cannot parse the Match Pattern '" & sMatchPattern & "'")
@@ -34,16 +34,16 @@ Public Class TextAnalysis_functions
             If oMatches.Count > 0 Then
                 For Each oMatch In oMatches
                     .WriteStartElement("match")
-                    For i = 0 To s.Length - 1
-                        If s(i) = "0" Then
+                    For i = 0 To asGroupNames.Length - 1
+                        If asGroupNames(i) = "0" Then
                             sTag = "all"
-                        ElseIf IsNumeric(s(i)) Then
+                        ElseIf IsNumeric(asGroupNames(i)) Then
                             ' An unnamed group is no field, and "1" is no XML name.
                             Continue For
                         Else
-                            sTag = s(i)
+                            sTag = asGroupNames(i)
                         End If
-                        sValue = oMatch.Groups(s(i)).Value
+                        sValue = oMatch.Groups(asGroupNames(i)).Value
                         .WriteStartElement(sTag)
                         .WriteString(sValue)
                         .WriteEndElement()

@@ -22,11 +22,11 @@ convert_text_to_xml_with_simple_template : Inherits gfAction
 
         Execute = eReturnCode.Return_StopProcessingThis
         Try
-            Dim i As Integer
+            Dim iMatches As Integer
             Raise_Message(String.Format("{0} TEXT '{1}' TEMPLATE '{2}'", ClassName, PrettySubstring(Text, 50), PrettySubstring(Match_Template, 50)), egfMessageCodes.Information)
-            Dim oResults As XmlDocument = TextAnalysis_functions.parseText2XML(Text, Match_Template, i)
+            Dim oResults As XmlDocument = TextAnalysis_functions.parseText2XML(Text, Match_Template, iMatches)
             Raise_SetValue(matched_xml, oResults, False, False)
-            If i > 0 Then
+            If iMatches > 0 Then
                 Execute = Raise_Event(matches_found, Nothing)
                 Exit Function
             End If

@@ -19,11 +19,11 @@ extract_text_with_simple_template : Inherits gfAction
 
         Execute = eReturnCode.Return_StopProcessingThis
         Try
-            Dim i As Integer
+            Dim iMatches As Integer
             Dim ret As eReturnCode
             Raise_Message(String.Format("{0} TEXT '{1}' TEMPLATE '{2}'", ClassName, PrettySubstring(Text, 50), PrettySubstring(Match_Template, 50)), egfMessageCodes.Information)
-            Dim oResults As XmlDocument = TextAnalysis_functions.parseText(Text, Match_Template, i)
-            If i > 0 Then
+            Dim oResults As XmlDocument = TextAnalysis_functions.parseText(Text, Match_Template, iMatches)
+            If iMatches > 0 Then
                 For Each node As XmlNode In oResults.SelectNodes("root/match")
                     SetValuesFromXML(node)
                     ret = Raise_Event(matches_found, Nothing)
