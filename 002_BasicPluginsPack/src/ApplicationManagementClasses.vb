@@ -53,8 +53,6 @@ Public Class WMIServices
 	''' current year, month 1, day 1 and zero for the time parts.
 	''' </summary>
 	Private Shared Function ToDateTime(ByVal dmtfDate As String) As Date
-		Dim DateTime As Date
-
 		Dim year As Integer = Date.Now.Year
 		Dim month As Integer = 1
 		Dim day As Integer = 1
@@ -105,8 +103,7 @@ Public Class WMIServices
 		If "***" <> dmTemp Then
 			millisec = Int32.Parse(dmTemp)
 		End If
-		datetime = New Date(year, month, day, hour, minute, second, millisec)
-		Return datetime
+		Return New Date(year, month, day, hour, minute, second, millisec)
 
 	End Function
 
@@ -229,7 +226,7 @@ Public Class NativeWIN32
 	Shared Function GetAPIErrorMessageDescription(ByVal ApiErrNumber As Integer) As String
 
 		Dim Result As Integer
-		Dim Message As New System.Text.StringBuilder(CInt(MAX_MESSAGE_LENGTH))
+		Dim Message As New System.Text.StringBuilder(MAX_MESSAGE_LENGTH)
 		' Returns Nothing when FormatMessage finds no text for the code. The 512-character
 		' buffer limits the message length.
 		Result = FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM, 0, ApiErrNumber, 0, Message, Message.Capacity, 0)
@@ -415,7 +412,6 @@ End Class
 	End Function
 
 	Public Overrides Sub OnTimer()
-		Dim lbIsRunning As Boolean = False
 
 		If msDontCheckUntil < Now Then
 			Dim oProcess As Process
@@ -463,7 +459,6 @@ End Class
 	End Function
 
 	Public Overrides Sub OnTimer()
-		Dim lbIsRunning As Boolean = False
 
 		If msDontCheckUntil < Now Then
 			Dim oProcess As Process
@@ -509,7 +504,6 @@ End Class
 	End Function
 
 	Public Overrides Sub OnTimer()
-		Dim lbIsRunning As Boolean = False
 
 		Dim oProcess As Process
 		' There is no back-off here. Every tick raises on_timed_out again for each matching

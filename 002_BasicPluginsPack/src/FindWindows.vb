@@ -54,7 +54,6 @@ Public Class FindWindows
     End Sub
     Public Function Find() As ArrayList
 
-        Dim bText As Boolean = False
         muFoundWindows = New ArrayList
         Dim ocb As NativeWIN32.EnumThreadProc = AddressOf _EnumThreadWindowsProc
         Dim oProcess As Process

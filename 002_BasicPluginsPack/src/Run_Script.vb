@@ -49,11 +49,7 @@ Public Class run_script
 
         mi = tt.GetMethod("MyMethod")
 
-        Dim res As Single
-
-        res = CType(mi.Invoke(Nothing, Nothing), Single)
-
-        Return (res)
+        Return CType(mi.Invoke(Nothing, Nothing), Single)
 
     End Function
 
@@ -69,7 +65,7 @@ Public Class run_script
         method.Comments.Add(New System.CodeDom.CodeCommentStatement(String.Format("Expression:{0}", Expression)))
         method.Name = "MyMethod"
         method.ReturnType = New System.CodeDom.CodeTypeReference("System.Single")
-        method.Attributes = CType(System.CodeDom.MemberAttributes.Public Or System.CodeDom.MemberAttributes.Static, System.CodeDom.MemberAttributes)
+        method.Attributes = System.CodeDom.MemberAttributes.Public Or System.CodeDom.MemberAttributes.Static
 
         method.Statements.Add(New System.CodeDom.CodeMethodReturnStatement(New System.CodeDom.CodeSnippetExpression(Expression)))
 

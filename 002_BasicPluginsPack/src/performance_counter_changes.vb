@@ -235,7 +235,7 @@ Public Class performance_counter_changes
                     If Not oCounter Is Nothing Then
                         ' RawValue is the uncooked sample, so for rate-type counters it differs
                         ' from the NextValue that OnTimer tests.
-                        .writePopupText("More Info", oCounter.CounterHelp & vbCrLf & "Current value: " & CType(oCounter.RawValue, Long) & vbCrLf & "Counter Type: " & oCounter.CounterType.ToString)
+                        .writePopupText("More Info", oCounter.CounterHelp & vbCrLf & "Current value: " & oCounter.RawValue & vbCrLf & "Counter Type: " & oCounter.CounterType.ToString)
                     End If
                     .writeRowEnd()
 
