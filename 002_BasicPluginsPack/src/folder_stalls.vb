@@ -39,7 +39,7 @@ Imports gfInterface.Utils
     Public Overrides Sub OnTimer()
 
         Dim mXMLDoc As New System.Xml.XmlDocument
-        Dim mxmlDirectorySnapshot As System.Xml.XmlNode
+        Dim mxmlSnapshotDirectory As System.Xml.XmlNode
 
         Dim mxmlDirectory_Snapshot As System.Xml.XmlNode
 
@@ -98,8 +98,8 @@ Imports gfInterface.Utils
 
                 End If
 
-                mxmlDirectorySnapshot = convertStringArrayToXML(mxmlDirectory_Snapshot, msDir, mayDirectorySnapshot, mlAlertCount)
-                mxmlDirectory_Snapshot.AppendChild(mxmlDirectorySnapshot)
+                mxmlSnapshotDirectory = convertStringArrayToXML(mxmlDirectory_Snapshot, msDir, mayDirectorySnapshot, mlAlertCount)
+                mxmlDirectory_Snapshot.AppendChild(mxmlSnapshotDirectory)
 
             Next
 
