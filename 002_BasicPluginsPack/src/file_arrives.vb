@@ -617,10 +617,10 @@ ByVal e As System.IO.FileSystemEventArgs)
    End Function
 
    Private Function isFileNotIn(ByVal uFile As tFileRec, ByVal sNotIn As String) As Boolean
-      Dim sNotInBy As String
+      Dim sNotInFile As String
       If sNotIn.Length > 0 Then
-         sNotInBy = IO.Path.Combine(sNotIn, uFile.Filename)
-         isFileNotIn = Not System.IO.File.Exists(sNotInBy)
+         sNotInFile = IO.Path.Combine(sNotIn, uFile.Filename)
+         isFileNotIn = Not System.IO.File.Exists(sNotInFile)
       Else
          isFileNotIn = True
       End If
