@@ -11,8 +11,8 @@ Public Class delete_file
                             ) As delete_file.eReturnCode
 
         Dim mReturn As eReturnCode = eReturnCode.Return_StopProcessingThis
-        Dim asFiles() As String
-        Dim sFile As String
+        Dim masFiles() As String
+        Dim msFile As String
 
         Try
 
@@ -21,14 +21,14 @@ Public Class delete_file
 
             Raise_Message(System.String.Format("{0} FROM {1} SKIP {2}", ClassName, From_File, Skip_Errors), gfInterface.egfMessageCodes.Information)
 
-            asFiles = From_File.Split(";")
-            For Each sFile In asFiles
+            masFiles = From_File.Split(";")
+            For Each msFile In masFiles
                 Try
                     ' File.Delete does not throw for a missing file, so absent entries pass
                     ' silently; an empty entry throws.
-                    System.IO.File.Delete(sFile.Trim)
+                    System.IO.File.Delete(msFile.Trim)
                 Catch ex As Exception
-                    If Not Skip_Errors Then Raise_Error(System.String.Format("{0} {1} error {2}", ClassName, sFile, FormatError(ex)))
+                    If Not Skip_Errors Then Raise_Error(System.String.Format("{0} {1} error {2}", ClassName, msFile, FormatError(ex)))
                 End Try
             Next
 
