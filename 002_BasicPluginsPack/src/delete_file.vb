@@ -11,7 +11,7 @@ Public Class delete_file
                             ) As delete_file.eReturnCode
 
         Dim mReturn As eReturnCode = eReturnCode.Return_StopProcessingThis
-        Dim mas() As String
+        Dim masFiles() As String
         Dim msFile As String
 
         Try
@@ -21,8 +21,8 @@ Public Class delete_file
 
             Raise_Message(System.String.Format("{0} FROM {1} SKIP {2}", ClassName, From_File, Skip_Errors), gfInterface.egfMessageCodes.Information)
 
-            mas = From_File.Split(";")
-            For Each msFile In mas
+            masFiles = From_File.Split(";")
+            For Each msFile In masFiles
                 Try
                     ' File.Delete does not throw for a missing file, so absent entries pass
                     ' silently; an empty entry throws.
