@@ -1,162 +1,121 @@
 Imports gfInterface
+Imports gfInterface.Utils
+Imports gfInterface.gfComInterface
+Imports System.Reflection
+Imports System.Xml
 
-Public NotInheritable Class gfEventClass
-
-    Private msName As String
-    Private mbHasValues As Boolean
-
-    Private msDescription As String
+Public MustInherit Class gfTool
+    Private mhtParameters As Hashtable
+    Private malEventHandlers As ArrayList
+    Private mhtValues As Hashtable
+    Private mmiExecute As System.Reflection.MethodInfo
+    Private mguidID As Guid
+    <ValueHint("Error Number"), IsException(), System.ComponentModel.Description("Raised when an error occurs"), AllowMultiple()> _
+      Public on_error As New gfEventClass("on_error")
 
     Public Sub New()
-
+        mhtParameters = New Hashtable
+        malEventHandlers = New ArrayList
+        mguidID = Guid.NewGuid
     End Sub
+    Public ReadOnly Property Parameters() As Hashtable
+        Get
+            Parameters = mhtParameters
+        End Get
+    End Property
+    Public ReadOnly Property Values() As Hashtable
+        Get
+            Values = mhtValues
+        End Get
+    End Property
+    Public ReadOnly Property EventHandlers() As ArrayList
+        Get
+            EventHandlers = malEventHandlers
+        End Get
+    End Property
+    Public ReadOnly Property ID() As Guid
+        Get
+            Return mguidID
+        End Get
+    End Property
+    Public Property ExecuteMethodInfo() As System.Reflection.MethodInfo
+        Get
+            ExecuteMethodInfo = mmiExecute
+        End Get
+        Set(ByVal Value As System.Reflection.MethodInfo)
+            mmiExecute = Value
+        End Set
+    End Property
+    Public Sub Initialise(ByRef oObjectNode As XmlNode, ByRef oPlugInManager As gfPluginManager, ByRef htValues As Hashtable, ByRef oTrigger As gfTrigger)
+        Dim oEventHandler As XmlNode
+        Dim ParamNode As XmlNode
 
-    Public Sub New(ByVal sName As String)
-        msName = sName
+        'before we go making up our own guid we need to see if one was set in the node parameters...
 
-        Dim loClass As System.Reflection.FieldInfo
-        Dim loStackFrame As System.Diagnostics.StackFrame
+        'If it was created from the workload then it should already have an id, if it isn't create one
+        'If it was created in a figure definition it will need to be passed one from the invocation form.
 
-        ' Get a stack trace for this thread from Me back to the caller
-
-        Dim loStackTrace As New System.Diagnostics.StackTrace(True)
-
-        ' Get the StackFrame for the code that called the internal (this) class
-        loStackFrame = loStackTrace.GetFrame(1)
-
-        ' Lookup the class declared variable that created this object - return eror if not there
-        ' So that we can check if it has the MultipleValues Attribute set
-        loClass = loStackFrame.GetMethod().ReflectedType.GetField(sName)
-
-        If loClass Is Nothing Then
-            Throw New Exception("Could not find the Public Variable representing " & sName & ". Check the variable name is the same as the Name parameter passed in New")
-        End If
-        ' An AllowMultiple attribute on the field makes handlers of this event multi-valued.
-        If Utils.GetCustomArrtibuteFlag(loClass, GetType(AllowMultipleAttribute)) Then
-            mbHasValues = True
+        If htValues Is Nothing Then
+            mhtValues = New Hashtable
         Else
-            mbHasValues = False
+            mhtValues = htValues
         End If
+        If getAttribute(oObjectNode, "guid").Length > 0 Then mguidID = New Guid(getAttribute(oObjectNode, "guid"))
+        addAttribute(oObjectNode, "guid", mguidID.ToString)
 
-        msDescription = attributeLib.getCustomDescriptionAttribute(loClass)
+        For Each ParamNode In oObjectNode.SelectNodes("param")
+            If ParamNode.ChildNodes.Count > 0 Then
+                mhtParameters.Add(getAttribute(ParamNode, "name"), ParamNode.InnerText)
+            End If
+        Next ParamNode
+
+        For Each oEventHandler In oObjectNode.SelectNodes("on_event")
+            malEventHandlers.Add(New gfEventHandler(Me, oEventHandler, oPlugInManager, mhtValues, oTrigger))
+        Next oEventHandler
     End Sub
-
-    Public ReadOnly Property Name() As String
+    Public ReadOnly Property ClassName() As String
         Get
-            Return msName
+            Return MyClass.GetType.Name
         End Get
     End Property
-
-    Public ReadOnly Property HasValues() As Boolean
-        Get
-            Return mbHasValues
-        End Get
-    End Property
-End Class
-
-Public NotInheritable Class gfValueClass
-
-    Private msName As String
-
-    Public Sub New(ByVal sName As String)
-        msName = sName
-    End Sub
-
-    Public ReadOnly Property Name() As String
-        Get
-            Return msName
-        End Get
-    End Property
-End Class
-
-Public Class gfEventHandler
-
-    Private moEventClass As gfEventClass
-    Private msLabel As String
-    Private msValue As String
-    Private malActionList As ArrayList
-    Private msComment As String
-    Private moParent As gfTool
-
-
-    Public Sub New(ByRef oParentObj As gfTool, ByRef oEventNode As System.Xml.XmlNode, ByRef oPlugInManager As gfPluginManager, ByRef mhtValues As Hashtable, ByRef oTrigger As gfTrigger)
-
-        ' The name attribute must match a public gfEventClass field on the parent, or getEvent
-        ' throws.
-        moEventClass = getEvent(oParentObj, Utils.getAttribute(oEventNode, "name"))
-
-        msLabel = Utils.getAttribute(oEventNode, "label")
-        msValue = Utils.getAttribute(oEventNode, "value")
-        msComment = Utils.getAttribute(oEventNode, "comment")
-
-        Dim layParams() As Object = {Nothing}
-        Dim loAction As gfAction
-        Dim loChildNode As Xml.XmlNode
-        Dim lsName As String
-
-        malActionList = New ArrayList
-        ' Every child node becomes an action, chosen by its name attribute. The list keeps
-        ' document order, which is the order Execute runs them.
-        For Each loChildNode In oEventNode.ChildNodes
-            ' Create instance of this object and add to list
-            ' It should be only an action at the moment
-            lsName = Utils.getAttribute(loChildNode, "name")
-            loAction = oPlugInManager.CreateAction(lsName)
-            ' Initialise it passing data we have been passed
-            loAction.Initialise(loChildNode, oPlugInManager, mhtValues, oTrigger)
-            malActionList.Add(loAction)
-        Next
-
-    End Sub
-
-    Public ReadOnly Property EventClassName() As String
-        Get
-            Return moEventClass.Name
-        End Get
-    End Property
-    Public ReadOnly Property IsMultiValued() As Boolean
-        Get
-            Return moEventClass.HasValues
-        End Get
-    End Property
-
-    Public ReadOnly Property Value() As String
-        Get
-            Return msValue
-        End Get
-    End Property
-
-    Private Function getEvent(ByRef oParentObj As gfTool, ByVal sEventName As String) As gfEventClass
-        Dim loEventFieldInfo As System.Reflection.FieldInfo = oParentObj.GetType().GetField(sEventName)
-
-        If loEventFieldInfo Is Nothing Then
-            Throw New Exception("Event " & sEventName & " not found.")
-        End If
-        ' The field must be typed gfEventClass; GetValue is cast to that type below.
-        If loEventFieldInfo.FieldType.Name <> GetType(gfEventClass).Name Then
-            Throw New Exception("Event " & sEventName & " .")
-        End If
-
-        ' its all ok !
-
-        Return CType(loEventFieldInfo.GetValue(oParentObj), gfEventClass)
-
+    Public Overridable Function HandleSettingsGroup(ByRef oMessages As SettingsGroupMessage, ByRef oValues As Object(), ByRef bValid As Boolean) As String
+        Return "There is no handler defined for settings group " & oMessages.GroupId
     End Function
+    Public Sub Raise_Error(ByVal sMessage As String)
+        Raise_Message(sMessage, egfMessageCodes.Err)
+        Raise_Event(on_error, sMessage)
+    End Sub
+    Public MustOverride Sub Raise_Message(ByVal sMessage As String, ByVal eSeverity As egfMessageCodes)
+    Public Function Raise_Event(ByVal oEvent As gfEventClass, Optional ByVal sValue As String = Nothing) As gfAction.eReturnCode
+        Dim bRaiseIt As Boolean = False
+        Dim EvtHandler As gfEventHandler
 
-    Public Function Execute() As gfAction.eReturnCode
-        Dim lrRetVal As gfAction.eReturnCode
+        For Each EvtHandler In malEventHandlers
+            If EvtHandler.EventClassName = oEvent.Name Then
+                If EvtHandler.IsMultiValued Then
+                    ' A handler with no value takes every value of the event (on_error's messages too).
+                    If sValue = EvtHandler.Value OrElse EvtHandler.Value = "" Then bRaiseIt = True
+                Else
+                    bRaiseIt = True
+                End If
+            End If
+            If bRaiseIt Then Exit For
+        Next EvtHandler
 
-        ' Either stop code ends the loop and is returned, so the caller can tell the two apart. An
-        ' empty list returns KeepProcessing.
-        For Each loAction As gfAction In malActionList
-            lrRetVal = loAction.ProcessExecute
-            Select Case lrRetVal
-                Case gfAction.eReturnCode.Return_StopProcessingThis, gfAction.eReturnCode.Return_StopProcessingAll
-                    Return lrRetVal
-            End Select
-        Next
+        If bRaiseIt Then
+            Return EvtHandler.Execute()
+        End If
         Return gfAction.eReturnCode.Return_KeepProcessing
     End Function
-
-
+    Public Sub Raise_SetValue(ByVal oValueClass As gfValueClass, ByVal oValue As Object, Optional ByVal b1 As Boolean = False, Optional ByVal b2 As Boolean = False)
+        If mhtValues.ContainsKey(oValueClass.Name) Then mhtValues.Remove(oValueClass.Name)
+        If oValue IsNot Nothing Then
+            mhtValues.Add(oValueClass.Name, oValue)
+        End If
+    End Sub
+    Public Function Raise_ReadValue(ByVal oValueClass As gfValueClass) As Object
+        If mhtValues.ContainsKey(oValueClass.Name) Then
+            Return mhtValues(oValueClass.Name)
+        End If
+    End Function
 End Class
