@@ -14,7 +14,7 @@ Public NotInheritable Class gfEventClass
     Public Sub New(ByVal sName As String)
         msName = sName
 
-        Dim loClass As System.Reflection.FieldInfo
+        Dim loField As System.Reflection.FieldInfo
         Dim loStackFrame As System.Diagnostics.StackFrame
 
         ' Get a stack trace for this thread from Me back to the caller
@@ -26,19 +26,19 @@ Public NotInheritable Class gfEventClass
 
         ' Lookup the class declared variable that created this object - return eror if not there
         ' So that we can check if it has the MultipleValues Attribute set
-        loClass = loStackFrame.GetMethod().ReflectedType.GetField(sName)
+        loField = loStackFrame.GetMethod().ReflectedType.GetField(sName)
 
-        If loClass Is Nothing Then
+        If loField Is Nothing Then
             Throw New Exception("Could not find the Public Variable representing " & sName & ". Check the variable name is the same as the Name parameter passed in New")
         End If
         ' An AllowMultiple attribute on the field makes handlers of this event multi-valued.
-        If Utils.GetCustomArrtibuteFlag(loClass, GetType(AllowMultipleAttribute)) Then
+        If Utils.GetCustomArrtibuteFlag(loField, GetType(AllowMultipleAttribute)) Then
             mbHasValues = True
         Else
             mbHasValues = False
         End If
 
-        msDescription = attributeLib.getCustomDescriptionAttribute(loClass)
+        msDescription = attributeLib.getCustomDescriptionAttribute(loField)
     End Sub
 
     Public ReadOnly Property Name() As String
@@ -79,7 +79,7 @@ Public Class gfEventHandler
     Private moParent As gfTool
 
 
-    Public Sub New(ByRef oParentObj As gfTool, ByRef oEventNode As System.Xml.XmlNode, ByRef oPlugInManager As gfPluginManager, ByRef mhtValues As Hashtable, ByRef oTrigger As gfTrigger)
+    Public Sub New(ByRef oParentObj As gfTool, ByRef oEventNode As System.Xml.XmlNode, ByRef oPlugInManager As gfPluginManager, ByRef htValues As Hashtable, ByRef oTrigger As gfTrigger)
 
         ' The name attribute must match a public gfEventClass field on the parent, or getEvent
         ' throws.
@@ -103,7 +103,7 @@ Public Class gfEventHandler
             lsName = Utils.getAttribute(loChildNode, "name")
             loAction = oPlugInManager.CreateAction(lsName)
             ' Initialise it passing data we have been passed
-            loAction.Initialise(loChildNode, oPlugInManager, mhtValues, oTrigger)
+            loAction.Initialise(loChildNode, oPlugInManager, htValues, oTrigger)
             malActionList.Add(loAction)
         Next
 
