@@ -9,17 +9,13 @@ Imports gfInterface
 Public Class attributeLib
 
     Public Shared Function getDescriptionAttr(ByVal oType As Type) As String
-        ' Passing the Type as a MemberInfo reads attributes declared on this class only, because
-        ' inherit is False.
-        Dim mi As MemberInfo = oType
-        getDescriptionAttr = getCustomDescriptionAttribute(mi)
+        ' Reads attributes declared on this class only, because inherit is False.
+        getDescriptionAttr = getCustomDescriptionAttribute(oType)
     End Function
 
     Public Shared Function getGroupAttr(ByVal oType As Type) As String
 
-        Dim mi As MemberInfo = oType
-
-        Dim attributes As Object() = mi.GetCustomAttributes(GetType(GroupAttribute), False)
+        Dim attributes As Object() = oType.GetCustomAttributes(GetType(GroupAttribute), False)
 
         Dim desc As String
         ' AllowMultiple is False, so at most one attribute is found and the loop returns its text
@@ -34,9 +30,7 @@ Public Class attributeLib
 
     Public Shared Function getLongDescriptionAttr(ByVal oType As Type) As String
 
-        Dim mi As MemberInfo = oType
-
-        Dim attributes As Object() = mi.GetCustomAttributes(GetType(LongDescriptionAttribute), False)
+        Dim attributes As Object() = oType.GetCustomAttributes(GetType(LongDescriptionAttribute), False)
 
         Dim desc As String
         For Each attr As LongDescriptionAttribute In attributes
