@@ -17,14 +17,14 @@ Public Class attributeLib
 
         Dim attributes As Object() = oType.GetCustomAttributes(GetType(GroupAttribute), False)
 
-        Dim desc As String
+        Dim sGroup As String
         ' AllowMultiple is False, so at most one attribute is found and the loop returns its text
         ' unchanged.
         For Each attr As GroupAttribute In attributes
-            desc = desc + attr.Group
+            sGroup = sGroup + attr.Group
         Next
 
-        getGroupAttr = desc
+        getGroupAttr = sGroup
 
     End Function
 
@@ -45,39 +45,39 @@ Public Class attributeLib
 
         Dim attributes As Object() = piParam.GetCustomAttributes(GetType(UnitsAttribute), False)
 
-        Dim desc As String
+        Dim sUnits As String
         For Each attr As UnitsAttribute In attributes
-            desc = desc + attr.Units
+            sUnits = sUnits + attr.Units
         Next
 
-        getUnitsAttr = desc
+        getUnitsAttr = sUnits
 
     End Function
 
     Public Shared Function getHandlerAttr(ByVal piParam As ParameterInfo) As String
         Dim attributes As Object() = piParam.GetCustomAttributes(GetType(HandlerAttribute), False)
 
-        Dim desc As String
+        Dim sHandler As String
         For Each attr As HandlerAttribute In attributes
-            desc = desc + attr.Handler
+            sHandler = sHandler + attr.Handler
             ' Only the first match is used. Since AllowMultiple is False there is no second one
             ' anyway.
             Exit For
         Next
 
-        getHandlerAttr = desc
+        getHandlerAttr = sHandler
     End Function
 
     Public Shared Function getSettingsFormatAttr(ByVal piParam As ParameterInfo) As String
         Dim attributes As Object() = piParam.GetCustomAttributes(GetType(SettingsFormatAttribute), False)
 
-        Dim desc As String
+        Dim sFormat As String
         For Each attr As SettingsFormatAttribute In attributes
-            desc = desc + attr.SettingsFormat
+            sFormat = sFormat + attr.SettingsFormat
             Exit For
         Next
 
-        getSettingsFormatAttr = desc
+        getSettingsFormatAttr = sFormat
 
     End Function
 
@@ -112,16 +112,16 @@ Public Class attributeLib
     ''' <summary>
     ''' Late-bound, and callers pass the event FieldInfo here.
     ''' </summary>
-    Public Shared Function getHintsAttr(ByVal piParam As Object) As String
+    Public Shared Function getHintsAttr(ByVal oObj As Object) As String
 
-        Dim attributes As Object() = piParam.GetCustomAttributes(GetType(ValueHintAttribute), False)
+        Dim attributes As Object() = oObj.GetCustomAttributes(GetType(ValueHintAttribute), False)
 
-        Dim desc As String
+        Dim sHint As String
         For Each attr As ValueHintAttribute In attributes
-            desc = desc + attr.Hint
+            sHint = sHint + attr.Hint
         Next
 
-        getHintsAttr = desc
+        getHintsAttr = sHint
 
 
     End Function
