@@ -26,8 +26,8 @@ Public Class gfHelper
 
         Dim i As Integer = -1
 
-        Dim btype As Type
-        Dim bvalue As Object
+        Dim oType As Type
+        Dim oValue As Object
 
         Dim bReturn As Boolean = False
 
@@ -44,32 +44,32 @@ Public Class gfHelper
                 i = param.Position
                 oArgs(i) = Nothing
 
-                btype = param.ParameterType
+                oType = param.ParameterType
                 ' Array parameters are never taken from settings. A required array parameter
                 ' always ends in the required-setting error.
-                If InStr(btype.ToString, "[]") <= 0 Then
+                If InStr(oType.ToString, "[]") <= 0 Then
                     If oParams.ContainsKey(param.Name) Then
 
-                        btype = param.ParameterType
-                        bvalue = checkValue(oParams.Item(param.Name), htValues)
+                        oType = param.ParameterType
+                        oValue = checkValue(oParams.Item(param.Name), htValues)
 
                         Try
 
                             ' Object parameters get the substituted value with no conversion,
                             ' keeping the type of a whole-token variable.
-                            If btype.Name = "Object" Then
-                                oArgs(i) = bvalue
-                            ElseIf btype Is GetType(gfInterface.gfValue) Then
+                            If oType.Name = "Object" Then
+                                oArgs(i) = oValue
+                            ElseIf oType Is GetType(gfInterface.gfValue) Then
                                 ' A value-name setting such as "result" names the value to set.
-                                oArgs(i) = New gfInterface.gfValue With {.Name = CStr(bvalue)}
+                                oArgs(i) = New gfInterface.gfValue With {.Name = CStr(oValue)}
                             Else
                                 ' For example, the setting "3" becomes Int32 3 when the parameter
                                 ' is Integer.
-                                oArgs(i) = Convert.ChangeType(bvalue, btype)
+                                oArgs(i) = Convert.ChangeType(oValue, oType)
                             End If
 
                         Catch ex As Exception
-                            Throw New Exception(String.Format("Setting {0} is {1} type.  The value of '{2}' could not be converted.", param.Name, btype.ToString, bvalue))
+                            Throw New Exception(String.Format("Setting {0} is {1} type.  The value of '{2}' could not be converted.", param.Name, oType.ToString, oValue))
                         End Try
                     End If
                 End If
@@ -83,18 +83,18 @@ Public Class gfHelper
                             Throw New Exception(String.Format("{0} missing, but has no default.", param.Name))
                         End If
 
-                        btype = param.ParameterType
+                        oType = param.ParameterType
                         ' Defaults go through the same {name} substitution as supplied settings.
-                        bvalue = checkValue(param.DefaultValue, htValues)
+                        oValue = checkValue(param.DefaultValue, htValues)
 
                         Try
-                            If btype.Name = "Object" OrElse bvalue Is Nothing Then
-                                oArgs(i) = bvalue
+                            If oType.Name = "Object" OrElse oValue Is Nothing Then
+                                oArgs(i) = oValue
                             Else
-                                oArgs(i) = Convert.ChangeType(bvalue, btype)
+                                oArgs(i) = Convert.ChangeType(oValue, oType)
                             End If
                         Catch ex As Exception
-                            Throw New Exception(String.Format("Default Setting {0} is {1} type.  The value of '{2}' could not be converted.", param.Name, btype.ToString, bvalue))
+                            Throw New Exception(String.Format("Default Setting {0} is {1} type.  The value of '{2}' could not be converted.", param.Name, oType.ToString, oValue))
                         End Try
 
                     Else
