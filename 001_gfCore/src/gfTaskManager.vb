@@ -106,10 +106,10 @@ Public Class gfTaskManager
         GetStatus = muStatus
     End Function
     Public Function UpdateWorkloadXML(ByVal sXML As String) As Boolean
-        Dim Prev_uStatus As gfInterface.eServerStatus
+        Dim uPrevStatus As gfInterface.eServerStatus
         Dim oWorkloadXML As New XmlDocument
         UpdateWorkloadXML = False
-        Prev_uStatus = muStatus
+        uPrevStatus = muStatus
 
         ' A document that does not parse throws here, before the server is stopped or its workload replaced.
         oWorkloadXML.LoadXml(sXML)
@@ -127,7 +127,7 @@ Public Class gfTaskManager
             moWorkloadXML.Save(WorkloadFilename)
         End If
         mdWorkloadLastModified = Now
-        If Not Prev_uStatus = gfInterface.eServerStatus.Not_Running Then
+        If Not uPrevStatus = gfInterface.eServerStatus.Not_Running Then
             StartServer()
         End If
         UpdateWorkloadXML = True
@@ -203,7 +203,7 @@ Public Class gfTaskManager
 
     Private Function CreateTaskList() As Boolean
         Dim oWorkload As XmlDocument
-        Dim sTrigger As XmlNode
+        Dim oTriggerNode As XmlNode
         Dim oTriggerList As XmlNodeList
         Dim objTask As gfTrigger
         Dim i As Integer
@@ -215,9 +215,9 @@ Public Class gfTaskManager
 
             oTriggerList = oWorkload.SelectNodes("/norrofen/trigger")
             i = 1
-            For Each sTrigger In oTriggerList
-                If safeGetStrAttribute(sTrigger, "status", "") <> "disabled" Then
-                    objTask = CreateTask(i, sTrigger, mdWorkloadLastModified, oPlugInManager)
+            For Each oTriggerNode In oTriggerList
+                If safeGetStrAttribute(oTriggerNode, "status", "") <> "disabled" Then
+                    objTask = CreateTask(i, oTriggerNode, mdWorkloadLastModified, oPlugInManager)
                     If objTask IsNot Nothing Then
                         moTaskList.Insert(i - 1, objTask)
                     Else
@@ -225,7 +225,7 @@ Public Class gfTaskManager
                     End If
                     i = i + 1
                 End If
-            Next sTrigger
+            Next oTriggerNode
 
         Catch ex As Exception
             Raise_Message(FormatError(ex), gfInterface.egfMessageCodes.Err)
@@ -337,14 +337,14 @@ Public Class gfTaskManager
     End Function
     Public Sub FireEvent(ByVal message As String, ByVal guidID As System.Guid, ByVal eMessageCode As gfInterface.egfMessageCodes) Implements igfServerInterface.FireEvent
         Dim i As Integer
-        Dim o As gfInterface.gfComInterface.IClient
+        Dim oClient As gfInterface.gfComInterface.IClient
 
         Try
             System.Console.WriteLine("MESSAGE: " & message)
             For i = 0 To m_Clients.Count - 1
-                o = m_Clients(i)
+                oClient = m_Clients(i)
                 Try
-                    FireEventClient(o, message, guidID, eMessageCode)
+                    FireEventClient(oClient, message, guidID, eMessageCode)
                 Catch ex As Exception
                     System.Console.WriteLine("Fire Event ERROR:" & ex.Message)
                 End Try
