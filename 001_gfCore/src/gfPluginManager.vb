@@ -255,8 +255,7 @@ Public Class gfPluginManager
         Next
 
         ' Public fields, inherited ones included. Events and values are recognised by type name.
-        Dim arrFields() As FieldInfo = oPlugIn.GetFields
-        For Each fi As FieldInfo In arrFields
+        For Each fi As FieldInfo In oPlugIn.GetFields
 
             If fi.FieldType.Name = GetType(gfEventClass).Name Then
                 xmlWriter.WriteStartElement("event")

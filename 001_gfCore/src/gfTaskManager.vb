@@ -67,8 +67,7 @@ Public Class gfTaskManager
         Return Workload.OuterXml
     End Function
     Public Function GetPluginsXML() As String
-        Dim sXML As String = PlugInManager.GetXML()
-        Return sXML
+        Return PlugInManager.GetXML()
 
     End Function
 
