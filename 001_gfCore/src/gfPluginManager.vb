@@ -191,14 +191,14 @@ Public Class gfPluginManager
 
     Private Sub WriteXMLTypes(ByRef xmlWriter As XmlTextWriter, ByVal eType As plugin_type)
 
-        Dim arr() As Type = getTypeArray(eType)
-        If arr Is Nothing Then
+        Dim types() As Type = getTypeArray(eType)
+        If types Is Nothing Then
             Exit Sub
         End If
 
-        Dim t As Type
-        For Each t In arr
-            WriteXMLTool(xmlWriter, t, eType)
+        Dim oType As Type
+        For Each oType In types
+            WriteXMLTool(xmlWriter, oType, eType)
             ' Closes the trigger or action element that WriteXMLTool leaves open.
             xmlWriter.WriteEndElement()
         Next
