@@ -47,7 +47,7 @@ Public MustInherit Class gfTool
         End Set
     End Property
     Public Sub Initialise(ByRef oObjectNode As XmlNode, ByRef oPlugInManager As gfPluginManager, ByRef htValues As Hashtable, ByRef oTrigger As gfTrigger)
-        Dim oEventHandler As XmlNode
+        Dim oEventNode As XmlNode
         Dim ParamNode As XmlNode
 
         'before we go making up our own guid we need to see if one was set in the node parameters...
@@ -69,9 +69,9 @@ Public MustInherit Class gfTool
             End If
         Next ParamNode
 
-        For Each oEventHandler In oObjectNode.SelectNodes("on_event")
-            malEventHandlers.Add(New gfEventHandler(Me, oEventHandler, oPlugInManager, mhtValues, oTrigger))
-        Next oEventHandler
+        For Each oEventNode In oObjectNode.SelectNodes("on_event")
+            malEventHandlers.Add(New gfEventHandler(Me, oEventNode, oPlugInManager, mhtValues, oTrigger))
+        Next oEventNode
     End Sub
     Public ReadOnly Property ClassName() As String
         Get
