@@ -89,7 +89,6 @@ Public Class gfEventHandler
         msValue = Utils.getAttribute(oEventNode, "value")
         msComment = Utils.getAttribute(oEventNode, "comment")
 
-        Dim layParams() As Object = {Nothing}
         Dim loAction As gfAction
         Dim loChildNode As Xml.XmlNode
         Dim lsName As String
