@@ -32,7 +32,7 @@ Public NotInheritable Class gfEventClass
             Throw New Exception("Could not find the Public Variable representing " & sName & ". Check the variable name is the same as the Name parameter passed in New")
         End If
         ' An AllowMultiple attribute on the field makes handlers of this event multi-valued.
-        If Utils.GetCustomArrtibuteFlag(loField, GetType(AllowMultipleAttribute)) Then
+        If Utils.GetCustomAttributeFlag(loField, GetType(AllowMultipleAttribute)) Then
             mbHasValues = True
         Else
             mbHasValues = False

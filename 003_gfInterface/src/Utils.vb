@@ -74,7 +74,7 @@ Public Module Utils
         End SyncLock
     End Function
 
-    Public Function GetCustomArrtibuteFlag(ByVal mi As Reflection.MemberInfo, ByVal attr As Type) As Boolean
+    Public Function GetCustomAttributeFlag(ByVal mi As Reflection.MemberInfo, ByVal attr As Type) As Boolean
         Return mi.IsDefined(attr, False)
     End Function
 
