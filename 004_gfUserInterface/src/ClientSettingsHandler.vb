@@ -40,10 +40,10 @@ Public Class ClientSettingsHandler
             oParam = malParameters.Item(CInt(.ToolId))
             oTool = oParam.Parent
 
-            Dim bert As Boolean
+            Dim bValid As Boolean
             Dim sNewSettingsHTML As String
 
-            sNewSettingsHTML = oTool.ProcessSettingsMessage(oMessage, Me, bert)
+            sNewSettingsHTML = oTool.ProcessSettingsMessage(oMessage, Me, bValid)
 
             Dim oHTMLElement As HTMLSpanElement
             ' The element id must be built the same way as in WriteGroupStart, or the lookup finds
