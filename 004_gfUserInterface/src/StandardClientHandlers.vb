@@ -33,8 +33,8 @@ Friend Class StandardClientHandlers
         Dim sAtWhen As String
         Dim sInterval As String
         Dim sIntervalType As String
-        Dim iHours As String
-        Dim iMins As String
+        Dim sHours As String
+        Dim sMins As String
         Dim sWeekDay As String
         Dim sFullType As String
         Dim sDays As String
@@ -58,9 +58,9 @@ Friend Class StandardClientHandlers
                     sDays = "mon,tue,wed,thur,fri,sat,sun"
                 End If
                 saTimes = sAtWhen.Split(":")
-                iHours = saTimes(0)
+                sHours = saTimes(0)
                 ' A time without a colon leaves the minutes empty.
-                If saTimes.Length > 1 Then iMins = saTimes(1)
+                If saTimes.Length > 1 Then sMins = saTimes(1)
                 sWeekDay = sDays
             Case Else '"Every"
                 bEvery = True
@@ -85,10 +85,10 @@ Friend Class StandardClientHandlers
                         sIntervalType = .Value
                     End If
                     If .ControlId = "timehours" Then
-                        iHours = .Value
+                        sHours = .Value
                     End If
                     If .ControlId = "timemins" Then
-                        iMins = .Value
+                        sMins = .Value
                     End If
                     ' Each day message replaces the previous one, so the last one received is
                     ' kept.
@@ -126,13 +126,13 @@ Friend Class StandardClientHandlers
             .writeRadio("type", "typeat", "AT", Not (bEvery), "At")
             .writeCellEnd()
             .writeCellStart()
-            .writeTextbox("timehours", iHours, 2)
+            .writeTextbox("timehours", sHours, 2)
             .writeText(" : ")
-            .writeTextbox("timemins", iMins, 2)
+            .writeTextbox("timemins", sMins, 2)
             'Ensure data is valid only if AT has been selected, else it will throw an error when selecting EVERY with blank value
             If Not bEvery Then
-                .validateNumeric(iHours, "Hours", bValid, 0, 23)
-                .validateNumeric(iMins, "Minutes", bValid, 0, 59)
+                .validateNumeric(sHours, "Hours", bValid, 0, 23)
+                .validateNumeric(sMins, "Minutes", bValid, 0, 59)
             End If
             .writeText(" each ")
             .writeCellEnd()
@@ -182,7 +182,7 @@ Friend Class StandardClientHandlers
                     sValue = "EVERY " & Utils.safeCInt(sInterval) & sIntervalType
                 Else
                     ' This produces, for example, "AT 9:30 mon,fri".
-                    sValue = "AT " & iHours & ":" & iMins & " " & sWeekDay
+                    sValue = "AT " & sHours & ":" & sMins & " " & sWeekDay
                 End If
 
                 oValues(iRunWhenIndex) = sValue
