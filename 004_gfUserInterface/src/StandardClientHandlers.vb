@@ -70,10 +70,10 @@ Friend Class StandardClientHandlers
         ' Only change and submit requests apply the posted controls. Other requests show the
         ' stored value as it is.
         If oMessages.Request = "change" Or oMessages.Request = "submit" Then
-            For Each vMyStructureMember As Object In oMessages.malMessages
-                Dim oLocal As SettingsControlMessage
-                oLocal = vMyStructureMember
-                With oLocal
+            For Each vMessage As Object In oMessages.malMessages
+                Dim oControlMessage As SettingsControlMessage
+                oControlMessage = vMessage
+                With oControlMessage
 
                     If .ControlId = "type" Then
                         bEvery = (.Value = "EVERY")
