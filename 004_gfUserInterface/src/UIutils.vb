@@ -77,8 +77,6 @@ Public Class UIutils
     Dim fLeft As Single
     Dim fTop As Single
     Dim pt As PointF
-    Dim rcTextonly As RectangleF
-    Dim line As RectangleF
 
     ' Empty text draws nothing.
     If sText.Length > 0 Then
@@ -122,14 +120,14 @@ Public Class UIutils
       fLeft = CSng(mpt1.X + (iLineWidth / 2) - (szText.Width / 2))
       fTop = CSng(mpt1.Y + (rectLineBounds.Height / 2) - (szText.Height / 2) + (fHeight / 2))
 
-      line = New RectangleF(0, 0, szText.Width, szText.Height)
+      rcTextBounds = New RectangleF(0, 0, szText.Width, szText.Height)
 
       ' Bounds take the line width before the union, so the union covers both line and text.
       rectLineBounds.Width = iLineWidth
 
 
-      line.Offset(fLeft, fTop)
-      rcText = RectangleF.Union(rectLineBounds, line)
+      rcTextBounds.Offset(fLeft, fTop)
+      rcText = RectangleF.Union(rectLineBounds, rcTextBounds)
 
       ' The transform is saved and restored below, so the translation and rotation do not leak
       ' into later drawing on g.
@@ -155,9 +153,8 @@ Public Class UIutils
       End Select
 
       'used to ofset txt to below tag
-      rcTextonly = New RectangleF(0, 0, rcText.Width, rcText.Height)
       ' The position now lives in the transform, so the rectangle is moved back to the origin.
-      rcText = rcTextonly
+      rcText = New RectangleF(0, 0, rcText.Width, rcText.Height)
       DrawStringOutlined(sText, rcText, g, oBrush, penOutliner, font, eHorizonalAlign, StringAlignment.Center)
       g.Transform = mt
     End If
