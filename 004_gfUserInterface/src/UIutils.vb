@@ -183,7 +183,7 @@ Public Class UIutils
     ' New Bitmap needs a positive width and height, and its pixels start transparent.
     Dim bitmap As New Bitmap(width, height)
     Dim g As Graphics = Graphics.FromImage(bitmap)
-    g.DrawEllipse(Pens.Red, 0, 0, CInt(width - 0), CInt(height - 0))
+    g.DrawEllipse(Pens.Red, 0, 0, width, height)
     GetDefaultImage = bitmap
   End Function
 
