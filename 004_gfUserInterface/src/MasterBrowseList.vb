@@ -207,7 +207,7 @@ Public Class MasterBrowseList
         End If
 
         ' A ServerType of -1 sets every bit, so machines of all types are listed.
-        intRetVal = NetServerEnum(Nothing, 101, ptrInfo, MAX_PREFERRED_LENGTH, EntriesRead, TotalEntries, -1, strDomain, 0)
+        intRetVal = NetServerEnum(Nothing, 101, ptrInfo, MAX_PREFERRED_LENGTH, EntriesRead, TotalEntries, SV_TYPE_ALL, strDomain, 0)
 
         ' The domain string is only needed for the call itself, so it is released before the
         ' results are read.
