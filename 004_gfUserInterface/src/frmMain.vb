@@ -284,7 +284,7 @@ Public Class frmMain
     Private Sub ScaleTransform(ByVal oCanvas As Graphics)
         UpdateDrawOptions()
         With moDrawOptions
-            oCanvas.TranslateTransform(CType(.ptOffset.X, Single), CType(.ptOffset.Y, Single))
+            oCanvas.TranslateTransform(.ptOffset.X, .ptOffset.Y)
             oCanvas.ScaleTransform(.ptScale.X, .ptScale.Y)
         End With
     End Sub
@@ -414,8 +414,8 @@ Public Class frmMain
         Dim sngWidth, sngHeight As Single
         Dim sSize As Size
         With panFlowchart.AutoScrollMinSize()
-            sngWidth = CType(.Width / ui.scale_factor, Single)
-            sngHeight = CType(.Height / ui.scale_factor, Single)
+            sngWidth = .Width / ui.scale_factor
+            sngHeight = .Height / ui.scale_factor
         End With
         sSize = New Size(CType(sngWidth, Integer), CType(sngHeight, Integer))
         ui.scale_factor = ui.scale_factor + sngDelta
