@@ -61,10 +61,10 @@ Public Class IEEvents2
 
     Public Sub BeforeNavigate2(ByVal pDisp As Object, ByRef URL As Object, ByRef Flags As Object, ByRef TargetFrameName As Object, ByRef PostData As Object, ByRef Headers As Object, ByRef Cancel As Boolean) Implements DWebBrowserEvents2.BeforeNavigate2
         Dim htAllSubmission As New Hashtable
-        Dim oHash As SettingsGroupMessage
+        Dim oGroupMessage As SettingsGroupMessage
         Dim oItem As SettingsGroupMessage
         Dim sParameters() As String
-        Dim sString As String
+        Dim sPostBody As String
         Dim strParameter As String
 
 
@@ -85,12 +85,12 @@ Public Class IEEvents2
                 ' Only URLs containing "submit" carry form data to decode.
                 If InStr(CStr(URL), "submit") > 0 Then
                     If TypeOf PostData Is System.Array Then
-                        sString = Encoding.UTF8.GetString(PostData)
+                        sPostBody = Encoding.UTF8.GetString(PostData)
                         ' The last character of the decoded body is dropped before splitting
                         ' on "&". An empty body makes Substring throw, which ends in the Catch
                         ' below.
-                        sString = sString.Substring(0, sString.Length - 1)
-                        sParameters = sString.Split("&")
+                        sPostBody = sPostBody.Substring(0, sPostBody.Length - 1)
+                        sParameters = sPostBody.Split("&")
                         For Each strParameter In sParameters
                             oItem = ClientSettingsHandler.DecodeFormSubmitLine(strParameter)
                             If oItem IsNot Nothing Then
@@ -98,8 +98,8 @@ Public Class IEEvents2
                                 ' group becomes the table entry, and later items are added to
                                 ' it.
                                 If htAllSubmission.Contains(oItem.HandlerGroup) Then
-                                    oHash = htAllSubmission.Item(oItem.HandlerGroup)
-                                    oHash.Add(oItem)
+                                    oGroupMessage = htAllSubmission.Item(oItem.HandlerGroup)
+                                    oGroupMessage.Add(oItem)
                                 Else
                                     htAllSubmission.Add(oItem.HandlerGroup, oItem)
                                 End If
