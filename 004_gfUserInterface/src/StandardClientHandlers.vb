@@ -16,7 +16,7 @@ Friend Class StandardClientHandlers
 
         ' The first column is the unit code that is stored after the number, e.g. five minutes is
         ' saved as "EVERY 5n".
-        Dim GridData(,) As String = {{"s", "Seconds"}, _
+        Dim aIntervalTypes(,) As String = {{"s", "Seconds"}, _
                                                 {"n", "Minutes"}, _
                                                 {"h", "Hours"}, _
                                                 {"d", "Days"}, _
@@ -113,7 +113,7 @@ Friend Class StandardClientHandlers
             .writeCellEnd()
             .writeCellStart(2)
             .writeTextbox("interval", sInterval, 5)
-            .WriteComboStart("intervaltype", False, GridData, sIntervalType)
+            .WriteComboStart("intervaltype", False, aIntervalTypes, sIntervalType)
             ' The interval is only checked when Every is chosen, so a blank interval does not
             ' block an At schedule.
             If bEvery Then
