@@ -194,24 +194,24 @@ Public Class MasterBrowseList
         Dim structinfo As SERVER_INFO_101
         Dim EntriesRead As Integer
         Dim TotalEntries As Integer
-        Dim strDomain As IntPtr
+        Dim ptrDomain As IntPtr
         Dim strucSize As Integer
         Dim intRetVal As Integer
 
         strucSize = Marshal.SizeOf(structinfo)
 
         If Domain Is Nothing Or Domain = "" Then
-            strDomain = New IntPtr(0)
+            ptrDomain = New IntPtr(0)
         Else
-            strDomain = Marshal.StringToBSTR(Domain & vbNullChar)
+            ptrDomain = Marshal.StringToBSTR(Domain & vbNullChar)
         End If
 
         ' A ServerType of -1 sets every bit, so machines of all types are listed.
-        intRetVal = NetServerEnum(Nothing, 101, ptrInfo, MAX_PREFERRED_LENGTH, EntriesRead, TotalEntries, SV_TYPE_ALL, strDomain, 0)
+        intRetVal = NetServerEnum(Nothing, 101, ptrInfo, MAX_PREFERRED_LENGTH, EntriesRead, TotalEntries, SV_TYPE_ALL, ptrDomain, 0)
 
         ' The domain string is only needed for the call itself, so it is released before the
         ' results are read.
-        Marshal.FreeBSTR(strDomain)
+        Marshal.FreeBSTR(ptrDomain)
 
         Try
             ' Only a full success is read. Any other return code, including ERROR_MORE_DATA,
