@@ -1,6 +1,6 @@
 ' Stand-in for the Internet Explorer browser control (AxSHDocVw.AxWebBrowser) and its document
 ' (mshtml.HTMLDocument), which cannot be had here. Written for this project from the designer's
-' calls (IEEvents.vb, IEEvents2.vb, frmToolProperties, TestBed). It is a plain control, not an
+' calls (ClientSettingsHandler.vb, IEEvents2.vb, frmToolProperties, TestBed). It is a plain control, not an
 ' ActiveX host: the page is kept as HTML text in a text box that the user sees and edits. It
 ' answers body/getElementById innerHTML on that text, posts a form's current values to the
 ' advised DWebBrowserEvents2 sinks' BeforeNavigate2 on "document.<form>.submit()", and when an

@@ -1,6 +1,6 @@
 ' Stand-in for the Internet Explorer browser control's interop types (SHDocVw and mshtml), which
-' cannot be had here. Written for this project from the designer's calls (IEEvents.vb,
-' IEEvents.2.vb, IEEvents2.vb): the event interfaces its sinks implement, the browser and document
+' cannot be had here. Written for this project from the designer's calls (ClientSettingsHandler.vb,
+' IEEvents.vb, IEEvents2.vb): the event interfaces its sinks implement, the browser and document
 ' interfaces it reads, and a connection point that keeps the advised sinks. The control itself
 ' and its document are in Browser.vb.
 Imports System.Runtime.InteropServices
