@@ -279,7 +279,7 @@ Public Class ClientSettingsHandler
         msbDoc.Append("<div id='" & GetGroupSpanName(sToolId, sGroupId) & "'>")
     End Sub
     Public Function GetGroupSpanName(ByVal sToolId As String, ByVal sGroupId As String) As String
-        Return sToolId & "%" & sGroupId
+        Return sToolId & cmdDelim & sGroupId
     End Function
 
     Public Sub WriteGroupEnd()
@@ -345,11 +345,11 @@ Public Class ClientSettingsHandler
             Dim sMethod As String
             Dim sValue As String
 
-            If sMessage.Chars(0) = "%" Then
+            If sMessage.Chars(0) = cmdChar Then
                 Dim sData As String()
                 ' The "%tool%group%param%method%value" form. With the limit of 5 the value keeps
                 ' any further '%', e.g. "%3%2%Name%change%a%b" gives the value "a%b".
-                sData = Split(sMessage.Substring(1), "%", 5, CompareMethod.Binary)
+                sData = Split(sMessage.Substring(1), cmdDelim, 5, CompareMethod.Binary)
                 sToolId = sData(0)
                 sGroupId = sData(1)
                 sParamId = sData(2)
@@ -361,7 +361,7 @@ Public Class ClientSettingsHandler
                 ' The "key=value" form. The key decodes to "tool%group%param" or "tool%param", and
                 ' in the two-part case the group stays Nothing.
                 sData = sMessage.Split("=")
-                sKeyValues = System.Web.HttpUtility.UrlDecode(sData(0)).Split("%")
+                sKeyValues = System.Web.HttpUtility.UrlDecode(sData(0)).Split(cmdDelim)
                 sToolId = sKeyValues(0)
                 If sKeyValues.Length = 3 Then
                     sGroupId = sKeyValues(1)

@@ -129,7 +129,7 @@ Public Class IEEvents2
         'Use the title to set up feed back
         ' so use a tagging system
 
-        If Text <> "" AndAlso Text(0) = "%" Then
+        If Text <> "" AndAlso Text(0) = cmdChar Then
             'We have feedback
             RaiseEvent FormFeedBack(ClientSettingsHandler.DecodeFormSubmitLine(Text))
         End If
