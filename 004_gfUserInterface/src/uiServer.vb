@@ -216,13 +216,13 @@ Public NotInheritable Class uiServer
             Connect_async = False
 			Call ui.SetThreadName(MyBase.Name & "Connecting")
 
-            RaiseMessage("Trying to connect to " & Name, 1)
+            RaiseMessage("Trying to connect to " & Name, gfInterface.egfMessageCodes.Information_Low)
             meLastKnowServerStatus = moRemoteServer.Connect()
             meConnectionStatus = eConnectionStatus.connected
-            RaiseMessage(Name & " responded", 1)
+            RaiseMessage(Name & " responded", gfInterface.egfMessageCodes.Information_Low)
 
             moEventHandlerClient = New uiRemotingEventHandler(System.Net.Dns.GetHostName())
-            RaiseMessage("Subscribing to messages from server " & Name, 1)
+            RaiseMessage("Subscribing to messages from server " & Name, gfInterface.egfMessageCodes.Information_Low)
             moRemoteServer.SubscribeForEvents(moEventHandlerClient)
 
 
@@ -251,9 +251,9 @@ Public NotInheritable Class uiServer
 
         Try
             If mexConnectionErr Is Nothing Then
-                RaiseMessage("Requesting plugins from " & Name, 1)
+                RaiseMessage("Requesting plugins from " & Name, gfInterface.egfMessageCodes.Information_Low)
                 InitialisePlugins()
-                RaiseMessage("Requesting workload from " & Name, 1)
+                RaiseMessage("Requesting workload from " & Name, gfInterface.egfMessageCodes.Information_Low)
                 InitialiseUIWorkload()
                 mbConnectionReturned = True
                 ' The toolbox update touches controls, so it is pushed to the form's thread.
@@ -273,9 +273,9 @@ Public NotInheritable Class uiServer
 
     Private Sub ConnectComplete_async()
         Try
-            RaiseEvent gfMessage("Updating Toolbox", 1)
+            RaiseEvent gfMessage("Updating Toolbox", gfInterface.egfMessageCodes.Information_Low)
             moParentServerManager.PlugInManager.UpdateToolbox()
-            RaiseEvent gfMessage("Updating Workload", 1)
+            RaiseEvent gfMessage("Updating Workload", gfInterface.egfMessageCodes.Information_Low)
             RaiseEvent gfMessage("Connection to " & MyBase.Name & " complete.", gfInterface.egfMessageCodes.Success)
 
             RaiseEvent gfServerStateChanged(MyBase.Name, server_states.connected)
@@ -320,7 +320,7 @@ Public NotInheritable Class uiServer
 		Try
 
 
-			RaiseEvent gfMessage("Disconnected " & MyBase.Name, 1)
+			RaiseEvent gfMessage("Disconnected " & MyBase.Name, gfInterface.egfMessageCodes.Information_Low)
 			meConnectionStatus = eConnectionStatus.disconnected
             PlugInManager.RemoveServerPlugIns(MyBase.Name)
             RaiseEvent gfServerStateChanged(MyBase.Name, server_states.disconnected)
