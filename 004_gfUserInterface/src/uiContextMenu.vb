@@ -107,11 +107,11 @@ Public Class uiContextMenu
     ''' Top-level item with no event class or handler.
     ''' </summary>
     Public Function AddMenuItem(ByVal eUiMenuCommand As eUiMenuCommand, ByVal bEnabled As Boolean) As uiMenuItem
-        Return AddMenuItem(Nothing, CType(Nothing, uiEventClass), Nothing, eUiMenuCommand, True, bEnabled)
+        Return AddMenuItem(Nothing, Nothing, Nothing, eUiMenuCommand, True, bEnabled)
     End Function
 
     Public Function AddMenuItem(ByRef oParentMenuItem As MenuItem, ByVal eUiMenuCommand As eUiMenuCommand, ByVal bEnabled As Boolean) As uiMenuItem
-        Return AddMenuItem(oParentMenuItem, CType(Nothing, uiEventClass), Nothing, eUiMenuCommand, True, bEnabled)
+        Return AddMenuItem(oParentMenuItem, Nothing, Nothing, eUiMenuCommand, True, bEnabled)
     End Function
 
     Public Function AddMenuItem(ByVal sCaption As String, ByVal bEnabled As Boolean) As MenuItem

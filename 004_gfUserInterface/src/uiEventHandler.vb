@@ -146,7 +146,7 @@ Public NotInheritable Class uiEventHandler
 					Else
 						' When the item is not from a plugin, the new action is built from the
 						' first child of the fragment's document element.
-						ReplaceAllActions(CType(oFragment.DocumentElement, XmlNode).FirstChild)
+						ReplaceAllActions(oFragment.DocumentElement.FirstChild)
 					End If
 				End If
 			Case eUiMenuCommand.Remove

@@ -277,7 +277,7 @@ Public NotInheritable Class uiPlugInManager
         For Each oGroup In alGroups
             ' Only the caption is tidied. The key stays the raw group name, which is what
             ' plug-in Group values are matched against below.
-            oMenu = New MenuItem(CType(Utils.TidyString(oGroup), String))
+            oMenu = New MenuItem(Utils.TidyString(oGroup))
             ' GetGroups returns each group once, so Add never meets a duplicate key.
             ht.Add(oGroup, oMenu)
             oParentMenu.MenuItems.Add(oMenu)

@@ -457,7 +457,7 @@ Public NotInheritable Class uiServer
 	Public ReadOnly Property Status() As String
 		Get
 			If meConnectionStatus = eConnectionStatus.connected Then
-                meLastKnowServerStatus = CInt(moRemoteServer.GetStatus())
+                meLastKnowServerStatus = moRemoteServer.GetStatus()
                 Return LastKnowServerStatus
 			Else
                 Return ConnectionStatus
