@@ -176,7 +176,6 @@ Public Class ui
     ''' If the extended dialog itself fails, a plain message box is shown instead.
     ''' </summary>
     Public Shared Sub PresentError(ByVal oEx As Exception, Optional ByVal sMessage As String = "", Optional ByVal sHint As String = "")
-        Dim sDetail As String = Utils.FormatError(oEx)
 
         Try
             If sMessage = "" Then sMessage = "The following error was detected:" & vbCrLf & oEx.Message
@@ -268,7 +267,6 @@ Public Class ui
         Dim oPen As Pen
         Dim oBoxPen As Pen
         Dim oFont As Font
-        Dim stringSize As SizeF
         Dim rectString As RectangleF
         Dim rect As Rectangle
         Dim selectionState As uiSelectionMode
@@ -727,7 +725,6 @@ Module PropertyUtilsHTML
         Dim LastGroupLabel As String = SeperatorLabel
         With oClientSettings
             .WriteSettingsDocStart()
-            Dim MY_COUNT As Integer = 0
             For i = 0 To oParameters.Count - 1
                 oParameter = oParameters(i)
                 uiTool = oParameter.Parent

@@ -467,7 +467,6 @@ Public NotInheritable Class uiEventHandler
 				If .IsPointInside(ptPosition, rectEvent) Then
 					Return Me
 				End If
-				Dim iIndex As Integer = 0
 				Dim oAction As uiAction
 				Dim oElement As uiElement
 				For Each oAction In malActions

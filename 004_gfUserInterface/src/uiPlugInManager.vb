@@ -21,7 +21,6 @@ Public NotInheritable Class uiPlugInManager
         ' left here would stay.
         moToolBox.Clear()
 
-        Dim oImageList As New ImageList
         ' Every image added in UpdateToolbox is scaled to the icon size set here.
         moToolBox.ImageList = New ImageList
         moToolBox.ImageList.ImageSize = New Size(ui.iconWidth, ui.iconHeight)
@@ -325,7 +324,6 @@ Public NotInheritable Class uiPlugInManager
             'add triggers to tab(s)
             Dim oEnum As IDictionaryEnumerator
             Dim item As DictionaryEntry
-            Dim iCount As Integer
             Dim iIndex As Integer
             Dim sName As String
             Dim sColor As System.Drawing.Color

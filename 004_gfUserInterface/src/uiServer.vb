@@ -56,7 +56,6 @@ Public NotInheritable Class uiServer
     End Sub
 
 	Private Sub shared_new(ByRef frmMainForm As Form, ByRef panFlowchart As Panel)
-        Dim iSvr As Integer = 0
 		mhtElementQuickLookup = New Hashtable
         malBlinkElements = New ArrayList
 		malTasks = New ArrayList
@@ -657,7 +656,6 @@ Public NotInheritable Class uiServer
 	''' rectangle begins at (-10,-10).
 	''' </summary>
 	Public Overrides Function CalculatePositions(ByVal ptOffset As Point) As RectangleF
-		Dim iTask As Integer = ptOffset.Y
 		' Create an area for the server
 		Dim ptEnd As Point
 		Dim oTask As uiTask
@@ -960,7 +958,6 @@ Public NotInheritable Class uiServer
     ''' </summary>
     Public Sub AddTask(ByRef oTask As uiTask, ByVal oNearestTask As uiTask)
         If Me.IsConnectionValid Then
-            oNearestTask = oNearestTask
             If Not oNearestTask Is Nothing AndAlso oNearestTask.ParentServer Is oTask.ParentServer Then
                 malTasks.Insert(malTasks.LastIndexOf(oNearestTask), oTask)
             Else

@@ -109,7 +109,6 @@ Public NotInheritable Class uiTask
 
 	Public Overrides Function CalculatePositions(ByVal ptOffset As Point) As RectangleF
 
-		Dim fY As Integer = ptOffset.Y
 		' The trigger returns its own rectangle, so the task box is rebuilt around it.
 		' ptOffset is a ByVal structure, so shifting it here leaves the caller's point
 		' unchanged.
