@@ -84,13 +84,11 @@ Public Class ui
     ''' </summary>
     Private Shared Function getSettingsRegKey() As Microsoft.Win32.RegistryKey
         Dim oReg As Microsoft.Win32.RegistryKey
-        Dim settingsReg As Microsoft.Win32.RegistryKey
         oReg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\NORROFEN\settings", True)
         If oReg Is Nothing Then
             oReg = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\NORROFEN\settings")
         End If
-        settingsReg = oReg
-        getSettingsRegKey = settingsReg
+        getSettingsRegKey = oReg
     End Function
 
     ''' <summary>

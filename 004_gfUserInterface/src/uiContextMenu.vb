@@ -123,9 +123,7 @@ Public Class uiContextMenu
     End Function
 
     Public Function AddMenuItem(ByRef oEventClass As uiEventClass, ByVal oEventHandler As uiEventHandler, ByVal eUiMenuCommand As eUiMenuCommand, ByVal bTopLevel As Boolean, ByVal bEnabled As Boolean) As uiMenuItem
-        Dim oMenuItem As uiMenuItem
-        oMenuItem = AddMenuItem(Nothing, oEventClass, oEventHandler, eUiMenuCommand, bTopLevel, bEnabled)
-        Return oMenuItem
+        Return AddMenuItem(Nothing, oEventClass, oEventHandler, eUiMenuCommand, bTopLevel, bEnabled)
     End Function
     Public Function AddMenuItem(ByRef oParentMenuItem As MenuItem, ByRef oEventClass As uiEventClass, ByVal oEventHandler As uiEventHandler, ByVal eUiMenuCommand As eUiMenuCommand, ByVal bTopLevel As Boolean, ByVal bEnabled As Boolean) As uiMenuItem
         Dim mnuContext As uiContextMenu

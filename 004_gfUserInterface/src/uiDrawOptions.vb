@@ -25,11 +25,9 @@ Public Class uiDrawOptions
   End Function
 
   Public Function TransformPtToRectCoords(ByVal ptPoint As PointF) As PointF
-    Dim ptNew As PointF
     ' For example, offset (10,20), scale (2,2) and point (50,60) give (20,20). A zero scale gives
     ' infinite or NaN coordinates.
-    ptNew = New PointF((ptPoint.X - ptOffset.X) / ptScale.X, (ptPoint.Y - ptOffset.Y) / ptScale.Y)
-    TransformPtToRectCoords = ptNew
+    TransformPtToRectCoords = New PointF((ptPoint.X - ptOffset.X) / ptScale.X, (ptPoint.Y - ptOffset.Y) / ptScale.Y)
   End Function
 
   Public Sub New()

@@ -58,9 +58,7 @@ Public NotInheritable Class uiPlugInClass
         ' With empty image text, both image fields stay Nothing. The Image properties then
         ' fall back to the default image when first read.
         If sImage.Length > 0 Then
-            Dim oNonTransImg As Image
-            oNonTransImg = gfInterface.Utils.ConvertBase64ToImage(sImage)
-            moNonTransparentImage = oNonTransImg
+            moNonTransparentImage = gfInterface.Utils.ConvertBase64ToImage(sImage)
 
             Dim oTempImage As Bitmap
             ' The icon is a copy scaled to ui.iconWidth by ui.iconHeight. The decoded image at
@@ -100,10 +98,7 @@ Public NotInheritable Class uiPlugInClass
     ''' </summary>
     Public Shared Function GetPluginIDFromNode(ByRef oNode As Xml.XmlNode)
 
-        Dim sId As String
-        sId = Utils.getAttribute(oNode, "name").ToLower
-
-        GetPluginIDFromNode = sId
+        GetPluginIDFromNode = Utils.getAttribute(oNode, "name").ToLower
 
     End Function
 

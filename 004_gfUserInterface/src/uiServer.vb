@@ -633,9 +633,7 @@ Public NotInheritable Class uiServer
     ''' </summary>
     Public ReadOnly Property PlugInManager() As uiPlugInManager
         Get
-            Dim oTestManager As uiPlugInManager
-            oTestManager = moParentServerManager.PluginManager
-            Return oTestManager
+            Return moParentServerManager.PluginManager
         End Get
     End Property
 

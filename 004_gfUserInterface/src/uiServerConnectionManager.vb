@@ -483,7 +483,6 @@ Friend Class uiServerConnectionManager
 
     Public Overrides Function CalculatePositions(ByVal ptOffset As System.Drawing.Point) As System.Drawing.RectangleF
         Try
-            Dim rectResult As RectangleF
             Dim rectChildSize As RectangleF
             Dim rectTotalSize As RectangleF
 
@@ -502,9 +501,7 @@ Friend Class uiServerConnectionManager
             Next
 
             ' add 20 from bottom and right
-            rectResult = New RectangleF(0, 0, (rectTotalSize.Width + 20) * ui.scale_factor, (rectTotalSize.Height + 20) * ui.scale_factor)
-
-            Return rectResult
+            Return New RectangleF(0, 0, (rectTotalSize.Width + 20) * ui.scale_factor, (rectTotalSize.Height + 20) * ui.scale_factor)
 
         Catch ex As Exception
             RaiseError(ex)
