@@ -766,13 +766,13 @@ Module PropertyUtilsHTML
         Dim oMessage As gfComInterface.SettingsGroupMessage
         Dim oTool As uiTool
         Dim sHTML As String
-        Dim bError As Boolean
+        Dim bValid As Boolean
         ' The loop does not stop early, so every group's HTML is refreshed.
         For Each OItem In alMessages
             oMessage = CType(OItem.Value, gfComInterface.SettingsGroupMessage)
             oTool = oClientSettings.GetMessageTool(oMessage)
-            sHTML = oTool.ProcessSettingsMessage(oMessage, oClientSettings, bError)
-            If Not bError Then
+            sHTML = oTool.ProcessSettingsMessage(oMessage, oClientSettings, bValid)
+            If Not bValid Then
                 bIsValid = False
             End If
             oClientSettings.updateDocHTML(oMessage, sHTML)

@@ -131,10 +131,10 @@ Public Class uiMenuItem
     ''' </summary>
     Public Sub On_MeasureItem(ByVal sender As Object, ByVal e As MeasureItemEventArgs)
         Dim oItem As MenuItem = CType(sender, MenuItem)
-        Dim sPath As String = oItem.Text
-        Dim sFile() As String = sPath.Split(","c)
+        Dim sText As String = oItem.Text
+        Dim asText() As String = sText.Split(","c)
         Dim sz As SizeF
-        sz = e.Graphics.MeasureString(sFile(0).Replace("&", ""), SystemInformation.MenuFont)
+        sz = e.Graphics.MeasureString(asText(0).Replace("&", ""), SystemInformation.MenuFont)
         e.ItemWidth = CType(sz.Width + 30, Integer)
         If oItem.Text = "-" Then
             e.ItemHeight = 3
@@ -146,12 +146,12 @@ Public Class uiMenuItem
     Public Sub On_DrawItem(ByVal sender As Object, ByVal e As DrawItemEventArgs)
         On Error Resume Next
         Dim oItem As MenuItem = CType(sender, MenuItem)
-        Dim sPath As String = oItem.Text
+        Dim sText As String = oItem.Text
         Dim bmSource As Bitmap = New Bitmap(moPlugIn.Image)
         Dim bm As Bitmap = New Bitmap(18, 18)
         Dim g As Graphics = Graphics.FromImage(bm)
         Dim oImage As Image
-        Dim bForeColor As Brush 'point brush
+        Dim oForeBrush As Brush 'point brush
         Dim rf As RectangleF
 
         ' The icon is scaled one pixel past the 18x18 bitmap so the last row and column are
@@ -163,7 +163,7 @@ Public Class uiMenuItem
 
         'overlay with grey if disabled '17/12/2001
         'fill background with textbox colour
-        Dim sFile() As String = sPath.Split(","c)
+        Dim asText() As String = sText.Split(","c)
 
         ' Text starts 30 pixels in, to the right of the 22-pixel icon column.
         rf = New RectangleF(30, e.Bounds.Top, e.Bounds.Width - 30, e.Bounds.Height)
@@ -172,7 +172,7 @@ Public Class uiMenuItem
         ' icon offset by 4 under the icon at 2, giving a raised look.
         If (CInt(e.State) And DrawItemState.Selected) = DrawItemState.Selected And (CInt(e.State) And DrawItemState.Disabled) <> DrawItemState.Disabled Then
             e.Graphics.FillRectangle(ui.task_box_brush, e.Bounds)
-            bForeColor.Dispose()
+            oForeBrush.Dispose()
             e.Graphics.DrawRectangle(SystemPens.Highlight, e.Bounds.X, e.Bounds.Y, e.Bounds.Width - 1, e.Bounds.Height - 1)
             ControlPaint.DrawImageDisabled(e.Graphics, oImage, e.Bounds.Left + 4, e.Bounds.Top + 4, SystemColors.InactiveCaptionText)
             e.Graphics.DrawImage(oImage, e.Bounds.Left + 2, e.Bounds.Top + 2)
@@ -196,11 +196,11 @@ Public Class uiMenuItem
 
         ' Disabled text uses GrayText. The brush is created for this one draw and disposed.
         If (CInt(e.State) And DrawItemState.Disabled) = DrawItemState.Disabled Then
-            bForeColor = New SolidBrush(SystemColors.GrayText)
-            e.Graphics.DrawString(sFile(0), SystemInformation.MenuFont, bForeColor, rf, sfMenuItem)
-            bForeColor.Dispose()
+            oForeBrush = New SolidBrush(SystemColors.GrayText)
+            e.Graphics.DrawString(asText(0), SystemInformation.MenuFont, oForeBrush, rf, sfMenuItem)
+            oForeBrush.Dispose()
         Else
-            e.Graphics.DrawString(sFile(0), SystemInformation.MenuFont, SystemBrushes.ControlText, rf, sfMenuItem)
+            e.Graphics.DrawString(asText(0), SystemInformation.MenuFont, SystemBrushes.ControlText, rf, sfMenuItem)
         End If
         bm.Dispose()
 

@@ -45,14 +45,14 @@ Public NotInheritable Class uiServer
 	End Sub
 
     ' A faked up server for self test (LOCAL)
-    Public Sub New(ByRef moSvrTaskMan As gfInterface.gfComInterface.igfServerInterface, ByRef frmMainForm As Form)
+    Public Sub New(ByRef oSvrTaskMan As gfInterface.gfComInterface.igfServerInterface, ByRef frmMainForm As Form)
         MyBase.New("TestBed", "", "", "")
         mbTimedOut = False
 
         ' The test-bed server has no panel and no parent manager, so PlugInManager, ExcludeServer
         ' and the toolbox update need the first constructor.
         Me.shared_new(frmMainForm, Nothing)
-        Me.moRemoteServer = moSvrTaskMan
+        Me.moRemoteServer = oSvrTaskMan
     End Sub
 
 	Private Sub shared_new(ByRef frmMainForm As Form, ByRef panFlowchart As Panel)

@@ -425,8 +425,8 @@ Public MustInherit Class uiTool
         Dim oNewMenuItem As MenuItem
         Dim oPlugInEvent As uiEventClass
         Dim oEventHandler As uiEventHandler
-        Dim bFound As Boolean
-        Dim sString As String
+        Dim bNoneFound As Boolean
+        Dim sCaption As String
 
         If Not Me.moPlugIn Is Nothing Then
             'add menu captions for each event
@@ -435,34 +435,34 @@ Public MustInherit Class uiTool
                 ' True means no handler exists yet for this event. For multi-value events the
                 ' "new" entry is added once, at the first existing handler, so more handlers can
                 ' still be added.
-                bFound = True
+                bNoneFound = True
 
                 For Each oEventHandler In malEvents
 
                     If oEventHandler.EventClass Is oPlugInEvent Then
 
                         If oPlugInEvent.AllowMultiple Then
-                            If bFound Then
+                            If bNoneFound Then
                                 oNewMenuItem = oMenu.AddMenuItem(oEventHandler.Name, bIsEnabled)
                                 oMenu.AddMenuItem(oNewMenuItem, oPlugInEvent, Nothing, eUiMenuCommand.New_Event_Handler, False, True)
                             End If
                             ' Multi-value handlers are captioned by their selecting value, with an
                             ' empty value shown as "<Any Value>".
                             If oEventHandler.Value.Length = 0 Then
-                                sString = "  <Any Value>"
+                                sCaption = "  <Any Value>"
                             Else
-                                sString = "   (" & oEventHandler.Value & ")"
+                                sCaption = "   (" & oEventHandler.Value & ")"
                             End If
                         Else
                             ' The label is only appended when it differs from the name, either as
                             ' given or tidied.
                             If (oEventHandler.Name = oEventHandler.Label) OrElse (oEventHandler.Name = gfInterface.Utils.TidyString(oEventHandler.Label)) Then
-                                sString = oEventHandler.Name
+                                sCaption = oEventHandler.Name
                             Else
-                                sString = oEventHandler.Name & " - " & oEventHandler.Label
+                                sCaption = oEventHandler.Name & " - " & oEventHandler.Label
                             End If
                         End If
-                        oNewMenuItem = oMenu.AddMenuItem(sString, bIsEnabled)
+                        oNewMenuItem = oMenu.AddMenuItem(sCaption, bIsEnabled)
 
                         oMenu.AddMenuItem(oNewMenuItem, oPlugInEvent, oEventHandler, eUiMenuCommand.Replace, False, True)
 
@@ -473,14 +473,14 @@ Public MustInherit Class uiTool
                         End If
 
                         oMenu.AddMenuItem(oNewMenuItem, oPlugInEvent, oEventHandler, eUiMenuCommand.Remove, False, Not oMenu.IsBeingDropped)
-                        bFound = False
+                        bNoneFound = False
 
                     End If
 
                 Next
                 ' For a single-value event that already has a handler, no "new" entry is offered;
                 ' only replace and remove are.
-                If bFound Then
+                If bNoneFound Then
                     oNewMenuItem = oMenu.AddMenuItem(gfInterface.Utils.TidyString(oPlugInEvent.Name), bIsEnabled)
                     oMenu.AddMenuItem(oNewMenuItem, oPlugInEvent, Nothing, eUiMenuCommand.New_Event_Handler, False, True)
                 End If
@@ -641,10 +641,10 @@ Public MustInherit Class uiTool
             sContents = getXML()
             ' The dialog has already asked before overwriting an existing file.
             If System.IO.File.Exists(sFilePath) Then System.IO.File.Delete(sFilePath)
-            Dim s As System.IO.StreamWriter
-            s = System.IO.File.CreateText(sFilePath)
-            s.Write(sContents)
-            s.Close()
+            Dim oWriter As System.IO.StreamWriter
+            oWriter = System.IO.File.CreateText(sFilePath)
+            oWriter.Write(sContents)
+            oWriter.Close()
         End If
 
     End Function
