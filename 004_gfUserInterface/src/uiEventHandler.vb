@@ -428,10 +428,10 @@ Public NotInheritable Class uiEventHandler
 			arrow_finish = CType(malActions(0), uiAction).ArrowEntryPoint
 			arrow_finish.X += pixWidth
 
-			Dim _top As Integer = CInt(arrow_start.Y - 20)
+			Dim iTop As Integer = CInt(arrow_start.Y - 20)
 			' Hit area for the handler itself. It runs from 20 above the arrow start down to
 			' the arrow finish, with 5 of padding on each side.
-			rectEvent = New RectangleF(arrow_start.X - 5.0F, _top - 5, arrow_finish.X - arrow_start.X + 10.0F, arrow_finish.Y - _top + 10.0F)
+			rectEvent = New RectangleF(arrow_start.X - 5.0F, iTop - 5, arrow_finish.X - arrow_start.X + 10.0F, arrow_finish.Y - iTop + 10.0F)
 			rectBounds = RectangleF.Union(rectEvent, rectBounds)
 
 			Return rectBounds

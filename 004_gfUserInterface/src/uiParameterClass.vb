@@ -154,21 +154,21 @@ Public NotInheritable Class uiParameterClass
         'min=val|max=val|width=val|rows=val"
         Dim aVals() As String
         Dim aCaptions() As String
-        Dim arr() As String
+        Dim asParts() As String
         Dim i As Integer
-        Dim temp As String
+        Dim sPart As String
         Dim iPos As Integer
         Dim sVals As String = ""
         Dim sLabels As String = ""
         If sFormat.Length > 0 Then
-            arr = sFormat.Split(New Char() {"|"})
-            For Each temp In arr
-                iPos = temp.IndexOf("=")
+            asParts = sFormat.Split(New Char() {"|"})
+            For Each sPart In asParts
+                iPos = sPart.IndexOf("=")
                 If iPos >= 0 Then
-                    Dim sAttribut As String = (temp.Substring(0, iPos)).ToLower
+                    Dim sKey As String = (sPart.Substring(0, iPos)).ToLower
                     ' Split at the first "=", so a value may itself contain "=".
-                    Dim sValue As String = temp.Substring(iPos + 1)
-                    Select Case sAttribut
+                    Dim sValue As String = sPart.Substring(iPos + 1)
+                    Select Case sKey
                         Case "dropdownvalues"
                             sVals = sValue
                         Case "dropdownlabels"
