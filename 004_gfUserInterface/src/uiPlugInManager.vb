@@ -259,11 +259,11 @@ Public NotInheritable Class uiPlugInManager
     Private Sub InitializeContextMenu(ByRef oPlugins As Collections.SortedList, ByRef oContextMenu As ContextMenu, ByRef oParentMenu As MenuItem, ByRef oEventClass As uiEventClass, ByRef oEventHandler As uiEventHandler, ByRef eMenuCommand As eUiMenuCommand, ByVal bTopLevel As Boolean)
 
         'add a fake menu for paste objects
-        Dim oGroup As String
+        Dim sGroup As String
         ' Maps the raw group name to its submenu. Groups come from GetGroups(CInt(oPlugins Is
         ' mhtActions)). True gives -1 (actions only) and False gives 0 (triggers only), so
         ' every plug-in below finds its group here.
-        Dim ht As New Hashtable
+        Dim htGroupMenus As New Hashtable
         Dim oMenu As MenuItem
 
         oParentMenu.MenuItems.Add(New uiMenuItem(oContextMenu, oEventClass, oEventHandler, eMenuCommand, eCommandSource.clipboard, bTopLevel, Nothing, ""))
@@ -273,12 +273,12 @@ Public NotInheritable Class uiPlugInManager
         Dim alGroups As ArrayList = Me.GetGroups(CInt(oPlugins Is mhtActions))
 
         'add new submenu for plugin(s)
-        For Each oGroup In alGroups
+        For Each sGroup In alGroups
             ' Only the caption is tidied. The key stays the raw group name, which is what
             ' plug-in Group values are matched against below.
-            oMenu = New MenuItem(Utils.TidyString(oGroup))
+            oMenu = New MenuItem(Utils.TidyString(sGroup))
             ' GetGroups returns each group once, so Add never meets a duplicate key.
-            ht.Add(oGroup, oMenu)
+            htGroupMenus.Add(sGroup, oMenu)
             oParentMenu.MenuItems.Add(oMenu)
         Next
 
@@ -294,7 +294,7 @@ Public NotInheritable Class uiPlugInManager
             oPlugIn = CType(item.Value, uiPlugInClass)
 
             'Get the appropriate submenu
-            oMenu = CType(ht.Item(oPlugIn.Group), MenuItem)
+            oMenu = CType(htGroupMenus.Item(oPlugIn.Group), MenuItem)
             ' Items follow the SortedList key order, that is by plug-in ID, not by the
             ' description shown as the caption.
             oItem = New uiMenuItem(oContextMenu, oEventClass, oEventHandler, eMenuCommand, eCommandSource.plugin, bTopLevel, oPlugIn, oPlugIn.Description)
@@ -600,22 +600,22 @@ Public NotInheritable Class uiPlugInManager
         'return an array of groups.
         'set iActions to vbtrue to include groups from actions
         Dim alGroups As New ArrayList
-        Dim oPlugIn As DictionaryEntry
+        Dim item As DictionaryEntry
         Dim oEnum As IDictionaryEnumerator
         Dim sGroup As String
         If iActions < 0 Then
             oEnum = Me.mhtActions.GetEnumerator
             Do While oEnum.MoveNext
-                oPlugIn = CType(oEnum.Current, DictionaryEntry)
-                sGroup = CType(oPlugIn.Value, uiPlugInClass).Group
+                item = CType(oEnum.Current, DictionaryEntry)
+                sGroup = CType(item.Value, uiPlugInClass).Group
                 If Not alGroups.Contains(sGroup) Then alGroups.Add(sGroup)
             Loop
         End If
         If iActions <> -1 Then
             oEnum = mhtTriggers.GetEnumerator
             Do While oEnum.MoveNext
-                oPlugIn = CType(oEnum.Current, DictionaryEntry)
-                sGroup = CType(oPlugIn.Value, uiPlugInClass).Group
+                item = CType(oEnum.Current, DictionaryEntry)
+                sGroup = CType(item.Value, uiPlugInClass).Group
                 If Not alGroups.Contains(sGroup) Then alGroups.Add(sGroup)
             Loop
         End If
