@@ -358,7 +358,7 @@ Public NotInheritable Class uiPlugInManager
 
                     If Not moToolBox.ContainsItem(sName) Then
                         'add to image list
-                        moToolBox.ImageList.Images.Add(CType(item.Value, uiPlugInClass).Image)
+                        moToolBox.ImageList.Images.Add(oPlugIn.Image)
                         ' Index of the image just added. AddItem refers to the icon by this
                         ' index.
                         iIndex = moToolBox.ImageList.Images.Count - 1

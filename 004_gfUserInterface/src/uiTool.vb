@@ -162,13 +162,13 @@ Public MustInherit Class uiTool
         Get
             ' Arrow points sit at the middle of the sides. For a rect at (10,20) of size 100x40,
             ' the exit is (110,40) and the entry is (10,40).
-            Return New PointF(mrectfElement.Right, CSng(mrectfElement.Top + (mrectfElement.Height / 2)))
+            Return New PointF(mrectfElement.Right, mrectfElement.Top + (mrectfElement.Height / 2))
         End Get
     End Property
 
     Public ReadOnly Property ArrowEntryPoint() As PointF
         Get
-            Return New PointF(mrectfElement.Left, CSng(mrectfElement.Top + (mrectfElement.Height / 2)))
+            Return New PointF(mrectfElement.Left, mrectfElement.Top + (mrectfElement.Height / 2))
         End Get
     End Property
 
@@ -176,13 +176,13 @@ Public MustInherit Class uiTool
         Get
             ' The "next" arrow leaves from the bottom centre and enters at the top centre; for the
             ' same rect these are (60,60) and (60,20).
-            Return New PointF(CSng(mrectfElement.Left + (mrectfElement.Width / 2)), mrectfElement.Bottom)
+            Return New PointF(mrectfElement.Left + (mrectfElement.Width / 2), mrectfElement.Bottom)
         End Get
     End Property
 
     Public ReadOnly Property NextArrowEntryPoint() As PointF
         Get
-            Return New PointF(CSng(mrectfElement.Left + (mrectfElement.Width / 2)), mrectfElement.Top)
+            Return New PointF(mrectfElement.Left + (mrectfElement.Width / 2), mrectfElement.Top)
         End Get
     End Property
 
