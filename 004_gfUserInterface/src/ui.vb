@@ -266,14 +266,12 @@ Public Class ui
         Dim oBoxPen As Pen
         Dim oFont As Font
         Dim rectString As RectangleF
-        Dim rect As Rectangle
         Dim selectionState As uiSelectionMode
 
         'get drawing variables (brush, pen)
         selectionState = InitBrushAndPen(oMe, oSelected, oHovered, oPen, oBoxPen, oBrush, oFont)
         'calculate area for drawing the string
         rectString = rectElement
-        rect = Rectangle.Round(rectString)
         ' This setting stays on the canvas after return.
         oCanvas.SmoothingMode = Drawing2D.SmoothingMode.None
         If Not oImage Is Nothing Then
@@ -302,10 +300,10 @@ Public Class ui
     Public Shared Function IsEngineRunning(ByVal frm As Form) As Boolean
         Dim bIsEngineRunning As Boolean = False
         Dim oProcess As Process
-        Dim p As Process()
+        Dim aoProcesses As Process()
         frm.Cursor = Cursors.WaitCursor
-        p = Process.GetProcesses()
-        For Each oProcess In p
+        aoProcesses = Process.GetProcesses()
+        For Each oProcess In aoProcesses
             ' Like with no wildcards compares the whole name. ProcessName has no ".exe", and it is
             ' lower-cased first. Processes of every session on the machine are seen.
             If oProcess.ProcessName.ToLower Like ("norrofenengine") OrElse IsEngineUnderMono(oProcess) Then
@@ -714,8 +712,8 @@ Module PropertyUtilsHTML
         ' parameter gets its own handler.
         Dim i As Integer = 0
         Dim oParameter As uiParameterHandler
-        Dim uiTool As uiTool
-        Dim uiPreviousTool As uiTool = Nothing
+        Dim oTool As uiTool
+        Dim oPreviousTool As uiTool = Nothing
         Dim alGroups As New ArrayList
         Dim sGroup As String
         Const SeperatorLabel As String = "--"
@@ -725,9 +723,9 @@ Module PropertyUtilsHTML
             .WriteSettingsDocStart()
             For i = 0 To oParameters.Count - 1
                 oParameter = oParameters(i)
-                uiTool = oParameter.Parent
-                If uiTool IsNot uiPreviousTool Then
-                    uiTool.CreateSettingsBuffer()
+                oTool = oParameter.Parent
+                If oTool IsNot oPreviousTool Then
+                    oTool.CreateSettingsBuffer()
                     If bShowHeaders Then
                         If LastGroupLabel <> SeperatorLabel Then
                             oClientSettings.WriteGroupSeperator()
@@ -737,7 +735,7 @@ Module PropertyUtilsHTML
                         ' group.
                         LastGroupLabel = ""
                     End If
-                    uiPreviousTool = uiTool
+                    oPreviousTool = oTool
                     alGroups.Clear()
                 End If
                 sGroup = oParameter.SettingsHandlerGroup
@@ -746,9 +744,9 @@ Module PropertyUtilsHTML
                 If sGroup = "" Then
                     ' The parameter index is the handler id, so ids are unique within the
                     ' document.
-                    uiTool.WriteGroupHandler(CStr(i), "", oClientSettings)
+                    oTool.WriteGroupHandler(CStr(i), "", oClientSettings)
                 ElseIf Not alGroups.Contains(sGroup) Then
-                    uiTool.WriteGroupHandler(CStr(i), sGroup, oClientSettings)
+                    oTool.WriteGroupHandler(CStr(i), sGroup, oClientSettings)
                     alGroups.Add(sGroup) 'add group to ignore list
                 End If
                 LastGroupLabel = sGroup
@@ -784,14 +782,14 @@ Module PropertyUtilsHTML
                                 ByRef panParams As Panel)
         Dim i As Integer = 0
         Dim oParameter As uiParameterHandler
-        Dim uiTool As uiTool
-        Dim uiPreviousTool As uiTool = Nothing
+        Dim oTool As uiTool
+        Dim oPreviousTool As uiTool = Nothing
 
         For i = 0 To alParameters.Count - 1
             oParameter = alParameters(i)
-            uiTool = oParameter.Parent
-            If uiTool IsNot uiPreviousTool Then
-                uiTool.UpdateSettingsFromBuffer()
+            oTool = oParameter.Parent
+            If oTool IsNot oPreviousTool Then
+                oTool.UpdateSettingsFromBuffer()
             End If
         Next
     End Sub
