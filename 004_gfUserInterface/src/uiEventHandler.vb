@@ -146,7 +146,7 @@ Public NotInheritable Class uiEventHandler
 					Else
 						' When the item is not from a plugin, the new action is built from the
 						' first child of the fragment's document element.
-						ReplaceAllActions(CType(oFragment.DocumentElement, XmlNode).FirstChild)
+						ReplaceAllActions(oFragment.DocumentElement.FirstChild)
 					End If
 				End If
 			Case eUiMenuCommand.Remove
@@ -428,10 +428,10 @@ Public NotInheritable Class uiEventHandler
 			arrow_finish = CType(malActions(0), uiAction).ArrowEntryPoint
 			arrow_finish.X += pixWidth
 
-			Dim _top As Integer = CInt(arrow_start.Y - 20)
+			Dim iTop As Integer = CInt(arrow_start.Y - 20)
 			' Hit area for the handler itself. It runs from 20 above the arrow start down to
 			' the arrow finish, with 5 of padding on each side.
-			rectEvent = New RectangleF(arrow_start.X - 5.0F, _top - 5, arrow_finish.X - arrow_start.X + 10.0F, arrow_finish.Y - _top + 10.0F)
+			rectEvent = New RectangleF(arrow_start.X - 5.0F, iTop - 5, arrow_finish.X - arrow_start.X + 10.0F, arrow_finish.Y - iTop + 10.0F)
 			rectBounds = RectangleF.Union(rectEvent, rectBounds)
 
 			Return rectBounds
@@ -467,7 +467,6 @@ Public NotInheritable Class uiEventHandler
 				If .IsPointInside(ptPosition, rectEvent) Then
 					Return Me
 				End If
-				Dim iIndex As Integer = 0
 				Dim oAction As uiAction
 				Dim oElement As uiElement
 				For Each oAction In malActions

@@ -45,18 +45,17 @@ Public NotInheritable Class uiServer
 	End Sub
 
     ' A faked up server for self test (LOCAL)
-    Public Sub New(ByRef moSvrTaskMan As gfInterface.gfComInterface.igfServerInterface, ByRef frmMainForm As Form)
+    Public Sub New(ByRef oSvrTaskMan As gfInterface.gfComInterface.igfServerInterface, ByRef frmMainForm As Form)
         MyBase.New("TestBed", "", "", "")
         mbTimedOut = False
 
         ' The test-bed server has no panel and no parent manager, so PlugInManager, ExcludeServer
         ' and the toolbox update need the first constructor.
         Me.shared_new(frmMainForm, Nothing)
-        Me.moRemoteServer = moSvrTaskMan
+        Me.moRemoteServer = oSvrTaskMan
     End Sub
 
 	Private Sub shared_new(ByRef frmMainForm As Form, ByRef panFlowchart As Panel)
-        Dim iSvr As Integer = 0
 		mhtElementQuickLookup = New Hashtable
         malBlinkElements = New ArrayList
 		malTasks = New ArrayList
@@ -216,13 +215,13 @@ Public NotInheritable Class uiServer
             Connect_async = False
 			Call ui.SetThreadName(MyBase.Name & "Connecting")
 
-            RaiseMessage("Trying to connect to " & Name, 1)
+            RaiseMessage("Trying to connect to " & Name, gfInterface.egfMessageCodes.Information_Low)
             meLastKnowServerStatus = moRemoteServer.Connect()
             meConnectionStatus = eConnectionStatus.connected
-            RaiseMessage(Name & " responded", 1)
+            RaiseMessage(Name & " responded", gfInterface.egfMessageCodes.Information_Low)
 
             moEventHandlerClient = New uiRemotingEventHandler(System.Net.Dns.GetHostName())
-            RaiseMessage("Subscribing to messages from server " & Name, 1)
+            RaiseMessage("Subscribing to messages from server " & Name, gfInterface.egfMessageCodes.Information_Low)
             moRemoteServer.SubscribeForEvents(moEventHandlerClient)
 
 
@@ -251,9 +250,9 @@ Public NotInheritable Class uiServer
 
         Try
             If mexConnectionErr Is Nothing Then
-                RaiseMessage("Requesting plugins from " & Name, 1)
+                RaiseMessage("Requesting plugins from " & Name, gfInterface.egfMessageCodes.Information_Low)
                 InitialisePlugins()
-                RaiseMessage("Requesting workload from " & Name, 1)
+                RaiseMessage("Requesting workload from " & Name, gfInterface.egfMessageCodes.Information_Low)
                 InitialiseUIWorkload()
                 mbConnectionReturned = True
                 ' The toolbox update touches controls, so it is pushed to the form's thread.
@@ -273,9 +272,9 @@ Public NotInheritable Class uiServer
 
     Private Sub ConnectComplete_async()
         Try
-            RaiseEvent gfMessage("Updating Toolbox", 1)
+            RaiseEvent gfMessage("Updating Toolbox", gfInterface.egfMessageCodes.Information_Low)
             moParentServerManager.PlugInManager.UpdateToolbox()
-            RaiseEvent gfMessage("Updating Workload", 1)
+            RaiseEvent gfMessage("Updating Workload", gfInterface.egfMessageCodes.Information_Low)
             RaiseEvent gfMessage("Connection to " & MyBase.Name & " complete.", gfInterface.egfMessageCodes.Success)
 
             RaiseEvent gfServerStateChanged(MyBase.Name, server_states.connected)
@@ -320,7 +319,7 @@ Public NotInheritable Class uiServer
 		Try
 
 
-			RaiseEvent gfMessage("Disconnected " & MyBase.Name, 1)
+			RaiseEvent gfMessage("Disconnected " & MyBase.Name, gfInterface.egfMessageCodes.Information_Low)
 			meConnectionStatus = eConnectionStatus.disconnected
             PlugInManager.RemoveServerPlugIns(MyBase.Name)
             RaiseEvent gfServerStateChanged(MyBase.Name, server_states.disconnected)
@@ -457,7 +456,7 @@ Public NotInheritable Class uiServer
 	Public ReadOnly Property Status() As String
 		Get
 			If meConnectionStatus = eConnectionStatus.connected Then
-                meLastKnowServerStatus = CInt(moRemoteServer.GetStatus())
+                meLastKnowServerStatus = moRemoteServer.GetStatus()
                 Return LastKnowServerStatus
 			Else
                 Return ConnectionStatus
@@ -634,9 +633,7 @@ Public NotInheritable Class uiServer
     ''' </summary>
     Public ReadOnly Property PlugInManager() As uiPlugInManager
         Get
-            Dim oTestManager As uiPlugInManager
-            oTestManager = moParentServerManager.PluginManager
-            Return oTestManager
+            Return moParentServerManager.PluginManager
         End Get
     End Property
 
@@ -657,7 +654,6 @@ Public NotInheritable Class uiServer
 	''' rectangle begins at (-10,-10).
 	''' </summary>
 	Public Overrides Function CalculatePositions(ByVal ptOffset As Point) As RectangleF
-		Dim iTask As Integer = ptOffset.Y
 		' Create an area for the server
 		Dim ptEnd As Point
 		Dim oTask As uiTask
@@ -960,7 +956,6 @@ Public NotInheritable Class uiServer
     ''' </summary>
     Public Sub AddTask(ByRef oTask As uiTask, ByVal oNearestTask As uiTask)
         If Me.IsConnectionValid Then
-            oNearestTask = oNearestTask
             If Not oNearestTask Is Nothing AndAlso oNearestTask.ParentServer Is oTask.ParentServer Then
                 malTasks.Insert(malTasks.LastIndexOf(oNearestTask), oTask)
             Else

@@ -84,13 +84,11 @@ Public Class ui
     ''' </summary>
     Private Shared Function getSettingsRegKey() As Microsoft.Win32.RegistryKey
         Dim oReg As Microsoft.Win32.RegistryKey
-        Dim settingsReg As Microsoft.Win32.RegistryKey
         oReg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\NORROFEN\settings", True)
         If oReg Is Nothing Then
             oReg = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\NORROFEN\settings")
         End If
-        settingsReg = oReg
-        getSettingsRegKey = settingsReg
+        getSettingsRegKey = oReg
     End Function
 
     ''' <summary>
@@ -176,7 +174,6 @@ Public Class ui
     ''' If the extended dialog itself fails, a plain message box is shown instead.
     ''' </summary>
     Public Shared Sub PresentError(ByVal oEx As Exception, Optional ByVal sMessage As String = "", Optional ByVal sHint As String = "")
-        Dim sDetail As String = Utils.FormatError(oEx)
 
         Try
             If sMessage = "" Then sMessage = "The following error was detected:" & vbCrLf & oEx.Message
@@ -268,16 +265,13 @@ Public Class ui
         Dim oPen As Pen
         Dim oBoxPen As Pen
         Dim oFont As Font
-        Dim stringSize As SizeF
         Dim rectString As RectangleF
-        Dim rect As Rectangle
         Dim selectionState As uiSelectionMode
 
         'get drawing variables (brush, pen)
         selectionState = InitBrushAndPen(oMe, oSelected, oHovered, oPen, oBoxPen, oBrush, oFont)
         'calculate area for drawing the string
         rectString = rectElement
-        rect = Rectangle.Round(rectString)
         ' This setting stays on the canvas after return.
         oCanvas.SmoothingMode = Drawing2D.SmoothingMode.None
         If Not oImage Is Nothing Then
@@ -306,10 +300,10 @@ Public Class ui
     Public Shared Function IsEngineRunning(ByVal frm As Form) As Boolean
         Dim bIsEngineRunning As Boolean = False
         Dim oProcess As Process
-        Dim p As Process()
+        Dim aoProcesses As Process()
         frm.Cursor = Cursors.WaitCursor
-        p = Process.GetProcesses()
-        For Each oProcess In p
+        aoProcesses = Process.GetProcesses()
+        For Each oProcess In aoProcesses
             ' Like with no wildcards compares the whole name. ProcessName has no ".exe", and it is
             ' lower-cased first. Processes of every session on the machine are seen.
             If oProcess.ProcessName.ToLower Like ("norrofenengine") OrElse IsEngineUnderMono(oProcess) Then
@@ -718,8 +712,8 @@ Module PropertyUtilsHTML
         ' parameter gets its own handler.
         Dim i As Integer = 0
         Dim oParameter As uiParameterHandler
-        Dim uiTool As uiTool
-        Dim uiPreviousTool As uiTool = Nothing
+        Dim oTool As uiTool
+        Dim oPreviousTool As uiTool = Nothing
         Dim alGroups As New ArrayList
         Dim sGroup As String
         Const SeperatorLabel As String = "--"
@@ -727,12 +721,11 @@ Module PropertyUtilsHTML
         Dim LastGroupLabel As String = SeperatorLabel
         With oClientSettings
             .WriteSettingsDocStart()
-            Dim MY_COUNT As Integer = 0
             For i = 0 To oParameters.Count - 1
                 oParameter = oParameters(i)
-                uiTool = oParameter.Parent
-                If uiTool IsNot uiPreviousTool Then
-                    uiTool.CreateSettingsBuffer()
+                oTool = oParameter.Parent
+                If oTool IsNot oPreviousTool Then
+                    oTool.CreateSettingsBuffer()
                     If bShowHeaders Then
                         If LastGroupLabel <> SeperatorLabel Then
                             oClientSettings.WriteGroupSeperator()
@@ -742,7 +735,7 @@ Module PropertyUtilsHTML
                         ' group.
                         LastGroupLabel = ""
                     End If
-                    uiPreviousTool = uiTool
+                    oPreviousTool = oTool
                     alGroups.Clear()
                 End If
                 sGroup = oParameter.SettingsHandlerGroup
@@ -751,9 +744,9 @@ Module PropertyUtilsHTML
                 If sGroup = "" Then
                     ' The parameter index is the handler id, so ids are unique within the
                     ' document.
-                    uiTool.WriteGroupHandler(CStr(i), "", oClientSettings)
+                    oTool.WriteGroupHandler(CStr(i), "", oClientSettings)
                 ElseIf Not alGroups.Contains(sGroup) Then
-                    uiTool.WriteGroupHandler(CStr(i), sGroup, oClientSettings)
+                    oTool.WriteGroupHandler(CStr(i), sGroup, oClientSettings)
                     alGroups.Add(sGroup) 'add group to ignore list
                 End If
                 LastGroupLabel = sGroup
@@ -771,13 +764,13 @@ Module PropertyUtilsHTML
         Dim oMessage As gfComInterface.SettingsGroupMessage
         Dim oTool As uiTool
         Dim sHTML As String
-        Dim bError As Boolean
+        Dim bValid As Boolean
         ' The loop does not stop early, so every group's HTML is refreshed.
         For Each OItem In alMessages
             oMessage = CType(OItem.Value, gfComInterface.SettingsGroupMessage)
             oTool = oClientSettings.GetMessageTool(oMessage)
-            sHTML = oTool.ProcessSettingsMessage(oMessage, oClientSettings, bError)
-            If Not bError Then
+            sHTML = oTool.ProcessSettingsMessage(oMessage, oClientSettings, bValid)
+            If Not bValid Then
                 bIsValid = False
             End If
             oClientSettings.updateDocHTML(oMessage, sHTML)
@@ -789,14 +782,14 @@ Module PropertyUtilsHTML
                                 ByRef panParams As Panel)
         Dim i As Integer = 0
         Dim oParameter As uiParameterHandler
-        Dim uiTool As uiTool
-        Dim uiPreviousTool As uiTool = Nothing
+        Dim oTool As uiTool
+        Dim oPreviousTool As uiTool = Nothing
 
         For i = 0 To alParameters.Count - 1
             oParameter = alParameters(i)
-            uiTool = oParameter.Parent
-            If uiTool IsNot uiPreviousTool Then
-                uiTool.UpdateSettingsFromBuffer()
+            oTool = oParameter.Parent
+            If oTool IsNot oPreviousTool Then
+                oTool.UpdateSettingsFromBuffer()
             End If
         Next
     End Sub
