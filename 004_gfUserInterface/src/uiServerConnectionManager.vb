@@ -547,8 +547,8 @@ Friend Class uiServerConnectionManager
 
         ' create a channel for this consumer
         Dim oProperties As New Hashtable
-        oProperties.Add("port", 0)
-        oProperties.Add("name", "NORROFENEngineEvents")
+        oProperties.Add("port", gfInterface.gfComInterface.gfRemotingSettings.client_events_port)
+        oProperties.Add("name", gfInterface.gfComInterface.gfRemotingSettings.client_events_name)
 
         ' over the transport the engine serves
         If gfInterface.gfComInterface.gfRemotingSettings.remoting_over_http Then
